@@ -1,0 +1,58 @@
+Imports System.Drawing.Printing
+Public Class frmParameter
+    Public useAs As Integer = 0
+    ''' <summary>
+    ''' Konstruktor
+    ''' </summary>
+    Public Sub New()
+        ' Dieser Aufruf ist für den Designer erforderlich.
+        InitializeComponent()
+        Me.Opacity = WinOpacity ' set the form opacity
+
+        Dim i As Integer
+        Dim oPaperSize As System.Drawing.Printing.PaperSize
+
+        Try
+            ' === set RightToLeft for labeling/Controls ====
+            r2lControls(Me)
+            With Me.cboPrinters
+            For Each printer As String In System.Drawing.Printing.PrinterSettings.InstalledPrinters
+                .Items.Add(printer)
+            Next
+            If .Items.Count > 0 Then
+                ' FindStringExact returns -1 when SelPrinter is not installed, which leaves no
+                ' printer selected.
+                .SelectedIndex = .FindStringExact(SelPrinter)
+            Else
+                MessageBox.Show("No printers installed, quitting!", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Me.Close()
+            End If
+            End With
+            ' paper directly from the printer
+            i = 0
+            ' Sizes come from PrintDocument1's own settings, which name the default printer, and
+            ' are not reloaded when another printer is picked.
+            For i = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
+                oPaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
+                ' you can also add/modify/delete from the created array of paper sizes 
+                cboPageSizes.Items.Add(oPaperSize.PaperName & " (" & oPaperSize.Height & " x " & oPaperSize.Width & ")")
+            Next
+
+        Catch ex As Exception
+            WriteLog("frmParameter.New: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An empty selection leaves the stored setting unchanged.
+    ''' </summary>
+    Private Sub btnOK_Click(sender As System.Object, e As System.EventArgs) Handles btnOK.Click
+        If cboPrinters.SelectedItem IsNot Nothing Then
+            SelPrinter = cboPrinters.SelectedItem.ToString
+        End If
+        If cboPageSizes.SelectedItem IsNot Nothing Then
+            SelPrinterPageSize = cboPageSizes.SelectedItem.ToString
+        End If
+        Me.Close()
+    End Sub
+End Class
