@@ -9,7 +9,7 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub Timer5min_Tick(sender As Object, e As EventArgs)
+    Private Sub Timer5min_Tick(sender As Object, e As EventArgs) Handles Timer5min.Tick
         On Error GoTo L1
 
         ' These checks run before the timer is stopped, so a busy tick just returns and the timer
@@ -90,7 +90,7 @@ Partial Public Class Form1
             clrTextArray(Patienten)
             fillcmbSuchtext("")
 
-190:        If Not chk4treeview Then
+190:        If Not Check4Treeview() Then
 200:
 210:
 220:
@@ -243,7 +243,7 @@ L1:     ' Error Handler
     ''' In kontextHilfe mode the click does nothing. The setting is stored in the local ini file.
     ''' Turning it off resets the last edited lines to 0.
     ''' </summary>
-    Private Sub SelLineToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SelLineToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelLineToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         Try
 10:         SelLineBehave = Not SelLineBehave
@@ -263,7 +263,7 @@ L1:     ' Error Handler
     ''' autoUpdate is switched off for the manual run and set back afterwards. UpdateInProgress is
     ''' cleared first so the manual request is not held back by an earlier run.
     ''' </summary>
-    Private Sub UpdateToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub UpdateToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpdateToolStripMenuItem.Click
         Try
 10:         UpdateToolStripMenuItem.Enabled = False
 20:         ScreenMousePointer(Me, MousePointer.hourglass)
@@ -400,7 +400,7 @@ L1:     ' Error Handler
         Return pMaster
     End Function
 
-    Private Sub PatAnlegenToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub PatAnlegenToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PatAnlegenToolStripMenuItem.Click, NeuerPatientToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         ' Both timers stop so autosave and tree reloads cannot run while the dialog is open.
         ' Finally starts them again even after an error.

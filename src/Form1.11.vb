@@ -90,18 +90,18 @@ err_:
 
     End Sub
 
-    Private Sub MailToToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub MailToToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles MailToToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         sendMail2Professional(Me, MsgBoxO, False, Nothing)
 
     End Sub
-    Private Sub cmbPatient_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs)
+    Private Sub cmbPatient_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) Handles cmbPatient.DrawItem
         Dim col1 As Color
         Dim col2 As Color
         BasicFunc.ComboBoxColor(cmbPatient, sender, e, col1, col2, St(235) + DelimNames + St(236))
 
     End Sub
-    Private Sub cmbPatient_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs)
+    Private Sub cmbPatient_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbPatient.KeyUp
         Dim X, Y As Integer
 
         X = Control.MousePosition.X
@@ -109,7 +109,7 @@ err_:
         Form1_KeyUp(sender, e)
 
     End Sub
-    Private Sub cmbPatient_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub cmbPatient_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles cmbPatient.MouseWheel
         If lWinOs < 10000000 Then
             ' Marking the wheel event as handled stops the combo box from changing its own
             ' selection. The form handler then gets the wheel instead.
@@ -119,7 +119,7 @@ err_:
         End If
     End Sub
 
-    Private Sub cmbPatient_SelectedValueChanged(sender As Object, e As System.EventArgs)
+    Private Sub cmbPatient_SelectedValueChanged(sender As Object, e As System.EventArgs) Handles cmbPatient.SelectedValueChanged
         Dim ex As Exception
         Dim errLine As Integer
         Try
@@ -145,7 +145,7 @@ err_:
         End Try
     End Sub
 
-    Private Sub cmbPatient_Validating(sender As System.Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub cmbPatient_Validating(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles cmbPatient.Validating
         Dim ex As Exception
         Dim errLine As Integer
         Try
@@ -236,7 +236,7 @@ err_:
             WriteLog("Form1.cmbPatient_Validating: " & ex.StackTrace & vbNewLine & ex.Message, logmode, ex.HResult, Err.Erl, True)
         End Try
     End Sub
-    Private Sub Grafik3DToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Grafik3DToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles Grafik3DToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         Try
             Dim arrTmp() As String
@@ -286,35 +286,35 @@ err_:
         ' form closes.
         System.Windows.Threading.Dispatcher.Run()
     End Sub
-    Private Sub WebCamToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub WebCamToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles WebCamToolStripMenuItem.Click
 
         If kontextHilfe Then Exit Sub
 
         Eyetracking.Show()
     End Sub
-    Private Sub EyeSwapToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub EyeSwapToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles EyeSwapToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         If Not SwapEyes() Then BasicFunc.MsgBox_(app4eyesFontMSG, "Error", MsgBoxO, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
     End Sub
-    Private Sub HelpIndexToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub HelpIndexToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles HelpIndexToolStripMenuItem.Click
 
         If FileEx(MyDocFolder & "LANLETRA-Professional" & help_ext & ".pdf", False) = False Then
             ' This branch only fetches the manual and copies it from the downloads folder. It is
             ' opened on a later click, once the file exists.
             DownloadProfManual(Me)
             Dim dwnfolder As String = GetSpecialFolder(BasicFunc.CSIDLS.CSIDL_DOWNLOADS, False, False)
-            CopyFile(dwnfolder & "LANLETRA-Professional" & help_ext & ".pdf", MyDocFolder & "LANLETRA-Professional" & help_ext & ".pdf", False, False, False, False, Nothing)
+            CopyFile(dwnfolder & GetFileName(frmDownloadFile.DownloadFileURL, True, "/", False, 0), MyDocFolder & "LANLETRA-Professional" & help_ext & ".pdf", False, False, False, False, Nothing)
         Else
             clsUpdate.Execute(MyDocFolder & "LANLETRA-Professional" & help_ext & ".pdf")
         End If
     End Sub
-    Private Sub StatisticsRToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub StatisticsRToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles StatisticsRToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
 
         Dim tt As Int32 = 0
 
     End Sub
-    Private Sub cbWatchDistance_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbWatchDistance_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbWatchDistance.CheckedChanged
         Dim dMinimum As Integer
         Dim ex As Exception
         Dim errLine As Integer
@@ -356,7 +356,7 @@ err_:
     End Sub
 
 
-    Private Sub TimerReadDist_Tick(sender As System.Object, e As System.EventArgs)
+    Private Sub TimerReadDist_Tick(sender As System.Object, e As System.EventArgs) Handles TimerReadDist.Tick
         Dim pd As Integer
         Dim dist, calcdist As Double
         Dim bret As Boolean
@@ -479,7 +479,7 @@ err_:
         End Try
     End Sub
 
-    Private Sub Timer10sec_Tick(sender As System.Object, e As System.EventArgs)
+    Private Sub Timer10sec_Tick(sender As System.Object, e As System.EventArgs) Handles Timer10sec.Tick
         Dim bret As Boolean
         Dim errline As Integer = 10
         ' The whole tick is skipped while the tree is updating or a scotoma is being drawn.
@@ -548,7 +548,7 @@ err_:
         Timer10sec.Enabled = True
     End Sub
 
-    Private Sub MNUDistanceToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub MNUDistanceToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles MNUDistanceToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         Try
             ' Changing Checked raises cbWatchDistance_CheckedChanged, which starts or stops the
@@ -562,7 +562,7 @@ err_:
         End Try
 
     End Sub
-    Private Sub HideMessToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub HideMessToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles HideMessToolStripMenuItem.Click
 
         Dim I As Integer
         Dim ex As Exception
@@ -643,11 +643,11 @@ err_:
         End Try
 
     End Sub
-    Private Sub FlickerContextMenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FlickerContextMenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FlickerContextMenToolStripMenuItem.Click
         FlickerToolStripMenuItem_Click(sender, e)
 
     End Sub
-    Private Sub FlickerToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FlickerToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FlickerToolStripMenuItem.Click
         Dim II As Integer
         On Error Resume Next
         If kontextHilfe Then Exit Sub
@@ -675,7 +675,7 @@ err_:
 
     End Sub
 
-    Private Sub NotseenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub NotseenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles NotseenToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         Dim ex As Exception
         Try
@@ -690,7 +690,7 @@ err_:
 
         End Try
     End Sub
-    Private Sub NegTrendToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub NegTrendToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles NegTrendToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         Dim ex As Exception
         Try
@@ -702,7 +702,7 @@ err_:
             WriteLog("Form1.NegTrendToolStripMenuItem: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
         End Try
     End Sub
-    Private Sub InvitationToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub InvitationToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InvitationToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
         Dim ex As Exception
         Try
@@ -716,7 +716,7 @@ err_:
         End Try
     End Sub
 
-    Private Sub RTB1_GotFocus(sender As System.Object, e As System.EventArgs)
+    Private Sub RTB1_GotFocus(sender As System.Object, e As System.EventArgs) Handles RTB1.GotFocus
         Dim ex As Exception
         Try
             RTB1.ForeColor = colText
@@ -732,14 +732,14 @@ err_:
             WriteLog("Form1.RTB1_GotFocus: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
         End Try
     End Sub
-    Private Sub RTB1_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub RTB1_KeyUp(sender As Object, e As KeyEventArgs) Handles RTB1.KeyUp
         Form1_KeyUp(sender, e)
         ' Neither empty text nor the hint text marks the record as changed.
         If RTB1.Text.Length > 0 And RTB1.Text <> St(25) Then
             HasChanged = True
         End If
     End Sub
-    Private Sub RTB1_LostFocus(sender As System.Object, e As System.EventArgs)
+    Private Sub RTB1_LostFocus(sender As System.Object, e As System.EventArgs) Handles RTB1.LostFocus
         Dim ex As Exception
         Try
             RTB1.ForeColor = colText

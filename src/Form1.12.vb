@@ -12,7 +12,7 @@ Imports Microsoft.Win32
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub RTB1_MouseUp(sender As Object, e As MouseEventArgs)
+    Private Sub RTB1_MouseUp(sender As Object, e As MouseEventArgs) Handles RTB1.MouseUp
         If kontextHilfe Then Return
         If Not notChangeable Then
             Dim frmN = New frmNotepad
@@ -34,7 +34,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub RTB1_TextChanged(sender As Object, e As EventArgs)
+    Private Sub RTB1_TextChanged(sender As Object, e As EventArgs) Handles RTB1.TextChanged
         Try
             ' Text equal to St(25) is shown in the hint color.
             If RTB1.Text = St(25) Then
@@ -58,16 +58,16 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub TicketSysToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub TicketSysToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles TicketSysToolStripMenuItem.Click
         System.Diagnostics.Process.Start(TicketsystemURL)
     End Sub
 
-    Private Sub FAQToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FAQToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FAQToolStripMenuItem.Click
         System.Diagnostics.Process.Start(FAQsystemURL)
     End Sub
 
 
-    Private Sub ListeNeuAufbauenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ListeNeuAufbauenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ListeNeuAufbauenToolStripMenuItem.Click, AktualisierenToolStripMenuItem.Click
         If kontextHilfe Then Return
         ' A rebuild is refused while the tree is locked by a running import.
         If lockNetTreeviewIsTrue() Then
@@ -79,7 +79,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub PatientenMailHolenToolStripMenuItem_Click(sender As System.Object, e As EventArgs)
+    Private Sub PatientenMailHolenToolStripMenuItem_Click(sender As System.Object, e As EventArgs) Handles PatientenMailHolenToolStripMenuItem.Click
         If kontextHilfe Then Return
         ScreenMousePointer(Me, MousePointer.hourglass)
         GetAKFfromMail(False)
@@ -346,7 +346,7 @@ Partial Public Class Form1
         Dim tmp As String = ToolStripStatusLabel1.Text
         ToolStripStatusLabel1.Text = "Get exam from eMail ..."
 
-        If UBound(GetAkf) >= 0 Then
+        If Not IsNothing(GetAkf) AndAlso UBound(GetAkf) >= 0 Then
             Dim NameStart As Integer = 0
             Dim ContentEncoding As String = ""
             Dim ContentDisposition As String = ""
@@ -474,11 +474,11 @@ Partial Public Class Form1
         Return sb.ToString()
     End Function
 
-    Private Sub CopyValuesToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CopyValuesToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyValuesToolStripMenuItem.Click
         If isSelPatVisible(Me) Then GetValues2Clipboard(TreeView1)
     End Sub
 
-    Private Sub TreeView1_Validated(sender As Object, e As EventArgs)
+    Private Sub TreeView1_Validated(sender As Object, e As EventArgs) Handles TreeView1.Validated
         Try
             If TreeviewHasChanged Then
                 If Not dontunlockTVlock Then
@@ -492,7 +492,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub CurMeasureToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub CurMeasureToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CurMeasureToolStripMenuItem.Click
         If kontextHilfe Then Return
         Try
             Dim TreeDiaShot As New SaveFileDialog()
@@ -509,7 +509,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub NotepadToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub NotepadToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NotepadToolStripMenuItem.Click
         If kontextHilfe Then Return
         Dim modifierkey As String
         modifierkey = BasicFunc.WinKey(True)
@@ -536,12 +536,12 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub PBLogoMellano_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PBLogoMellano_Click(sender As System.Object, e As System.EventArgs) Handles PBLogoMellano.Click
         Dim vURL As String = mellanoURL
         System.Diagnostics.Process.Start(vURL)
     End Sub
 
-    Private Sub cbHori_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub cbHori_Keyup(sender As Object, e As KeyEventArgs) Handles cbHori.KeyUp
         ' Passes the key to the form handler, then returns focus to the form so its keyboard
         ' handling keeps working.
         Form1_KeyUp(sender, e)
@@ -553,60 +553,60 @@ Partial Public Class Form1
         Me.Focus()
     End Sub
 
-    Private Sub cbVert_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub cbVert_Keyup(sender As Object, e As KeyEventArgs) Handles cbVert.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub cbWatchDistance_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub cbWatchDistance_Keyup(sender As Object, e As KeyEventArgs) Handles cbWatchDistance.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub CheckBox1_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub CheckBox1_Keyup(sender As Object, e As KeyEventArgs) Handles CheckBox1.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub CheckBox2_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub CheckBox2_Keyup(sender As Object, e As KeyEventArgs) Handles CheckBox2.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub cmdNull_KeyPress(sender As Object, e As KeyPressEventArgs)
+    Private Sub cmdNull_KeyPress(sender As Object, e As KeyPressEventArgs) Handles cmdNull.KeyPress
         cmbPatient.Focus()
 
     End Sub
 
-    Private Sub cmdNull_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub cmdNull_KeyUp(sender As Object, e As KeyEventArgs) Handles cmdNull.KeyUp
         Form1_KeyUp(sender, e)
         ' While CTRL is held, focus stays on cmdNull.
         If BasicFunc.WinKey(True) <> "CTRL" Then Me.Focus()
     End Sub
 
-    Private Sub cmdOpen_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub cmdOpen_Keyup(sender As Object, e As KeyEventArgs) Handles cmdOpen.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub cmdPrint_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub cmdPrint_Keyup(sender As Object, e As KeyEventArgs) Handles cmdPrint.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub cmdSave_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub cmdSave_Keyup(sender As Object, e As KeyEventArgs) Handles cmdSave.KeyUp
         Form1_KeyUp(sender, e)
         Me.Focus()
     End Sub
 
-    Private Sub LA_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub LA_Keyup(sender As Object, e As KeyEventArgs) Handles LA.KeyUp
         ' Unlike the other key handlers, this one swallows the key and does not forward it to
         ' Form1_KeyUp.
         e.SuppressKeyPress = True
         Me.Focus()
     End Sub
 
-    Private Sub RA_Keyup(sender As Object, e As KeyEventArgs)
+    Private Sub RA_Keyup(sender As Object, e As KeyEventArgs) Handles RA.KeyUp
         e.SuppressKeyPress = True
         Me.Focus()
     End Sub

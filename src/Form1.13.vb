@@ -22,7 +22,7 @@ Partial Public Class Form1
 	Inherits System.Windows.Forms.Form
 
 
-	Private Sub FehlermeldungToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub FehlermeldungToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FehlermeldungToolStripMenuItem.Click
 		Dim s() As String
 		Dim Ret As String
 		Dim s1 As String = ""
@@ -61,12 +61,12 @@ Partial Public Class Form1
 		End If
 	End Sub
 
-	Private Sub PatAkteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub PatAkteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PatAkteToolStripMenuItem.Click
 		Dim myPat As StammPatDataStrk = initStammPatData()
 		Dim PatNo As String
 		PatNo = findSelectedPatNo()
 		If PatNo.Length > 0 Then
-			myPat = GetMasterData(PatNo)
+			myPat = GetMasterData(PatNo, "", "")
 			' A customer number of zero means no master record was found, so the name is split
 			' from the node text instead.
 			If Val_(myPat.KdNr) = 0 Then
@@ -92,9 +92,9 @@ Partial Public Class Form1
 		End If
 	End Sub
 
-	Private Sub PatHistoryToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub PatHistoryToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PatHistoryToolStripMenuItem.Click
 		Dim PatNo As String = findSelectedPatNo()
-		Dim myPat As StammPatDataStrk = GetMasterData(PatNo)
+		Dim myPat As StammPatDataStrk = GetMasterData(PatNo, "", "")
 
 		Dim nForm As New frmNotepad
 		nForm.NotepadUse = 5
@@ -116,11 +116,11 @@ Partial Public Class Form1
 		Return ""
 	End Function
 
-	Private Sub DownloadManualToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub DownloadManualToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DownloadManualToolStripMenuItem.Click
 		DownloadProfManual(Me)
 	End Sub
 
-	Private Sub CalcCompleteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub CalcCompleteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CalcCompleteToolStripMenuItem.Click
 		Dim myTxt As String = ""
 		Dim CalcStr As String
 		Dim iz As Integer
@@ -195,7 +195,7 @@ Partial Public Class Form1
 		nForm.Show()
 	End Sub
 
-	Private Sub CalibrationToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub CalibrationToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CalibrationToolStripMenuItem.Click
 		Dim a1 As Integer
 		Dim a2 As Integer
 		Dim ret As MsgBoxResult
@@ -243,7 +243,7 @@ Partial Public Class Form1
 		CalibrationMode = CalibrationToolStripMenuItem.Checked
 	End Sub
 
-	Private Sub ToolStripMenuItem21_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub ToolStripMenuItem21_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripMenuItem21.Click
 		Dim sd As New SaveFileDialog
 		Dim ScaleF As Integer
 		Dim ScaledW As Long
@@ -296,7 +296,7 @@ Partial Public Class Form1
 		End If
 	End Sub
 
-	Private Sub SetDateToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub SetDateToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SetDateToolStripMenuItem.Click
 		' With Resume Next, a failing statement is logged and the statement after it runs. If
 		' CDate cannot parse a node text, GotDate keeps the previous node's date.
 		On Error GoTo ErrorHandler
@@ -364,7 +364,7 @@ ErrorHandler:
 		Resume Next
 	End Sub
 
-	Private Sub UnhideExamToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub UnhideExamToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles UnhideExamToolStripMenuItem.Click
 		Dim myFile() As String
 		Dim i As Integer
 		Dim j As Integer
@@ -381,7 +381,7 @@ ErrorHandler:
 		Next i
 	End Sub
 
-	Private Sub PutSerialToolStripMenuItem_Click(sender As Object, e As EventArgs)
+	Private Sub PutSerialToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PutSerialToolStripMenuItem.Click
 		Dim Serial_Label As String
 		Serial_Label = St(1)
 		Dim SerialF As New Serials
@@ -399,7 +399,7 @@ ErrorHandler:
 	''' finishes.
 	''' </summary>
 	Public Sub GetAllPatientenNamen2Thread()
-		Dim thr2Check1 As New Thread(AddressOf GetAllPatientenNamen2)
+		Dim thr2Check1 As New Thread(Sub() GetAllPatientenNamen())
 		thr2Check1.Start()
 	End Sub
 	Private Function GetAllPatientenNamen(Optional disableTimer As Boolean = True, Optional disablePBar As Boolean = False) As String()
@@ -467,7 +467,7 @@ ErrorHandler:
 		Return s
 	End Function
 
-	Private Sub EMailToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub EMailToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles EMailToolStripMenuItem.Click
 		PatientCommunication(1)
 	End Sub
 

@@ -15,9 +15,6 @@ Imports System.Text
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents Timer1macufix As System.Windows.Forms.Timer
-    Friend WithEvents Timer1Ablaufmacufix As System.Windows.Forms.Timer
-
 #Region "Communication with patient"
     ''' <summary>
     ''' Sends a mail or an SMS to the patient selected in the tree. The mail text comes from the
@@ -49,7 +46,7 @@ Partial Public Class Form1
                             templateTXT = GetTextFile(tplFilename, 8, True, ControlChars.CrLf)
                         End If
                         If templateTXT.Length = 0 Then ' Template neu erstellen: Notepad erzeugen
-                            ynp.NotepadUse = 5 ' TemplateMailText
+                            ynp.NotepadUse = 4 : ynp.npFileName = MyDocFolder + "TplMailCom.rtf" ' TemplateMailText
                             ynp.ShowDialog()
                             ' The ini file is re-read because the template dialog may have stored
                             ' a new template file name.
@@ -95,7 +92,7 @@ Partial Public Class Form1
                 Dim CellPhone As String = ""
                 If mData.Mobile.Length > 0 Then ' Patient hat ein Handy angegeben 
                     tplFilename = ReadFromIniFile(iniFile, "System", "TemplateSMSCom", "", IniRetVal.Text, "", 0)
-                    Dim PhonePort As String = ReadFromIniFile(localinifile, "System", "SMSPort", "", IniRetVal.Text, "", 0)
+                    Dim PhonePort As String = ReadFromIniFile(localinifile, "System", "mobilePort", "", IniRetVal.Text, "", 0)
                     ' InStr with an empty PhonePort returns 1 whenever the port list is not empty,
                     ' so an empty setting passes here. That is why the length is checked again
                     ' below.
@@ -116,11 +113,11 @@ Partial Public Class Form1
     End Sub
 #End Region
 
-    Private Sub SMSToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SMSToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SMSToolStripMenuItem.Click
         PatientCommunication(2)
     End Sub
 
-    Private Sub PatientenMailToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub PatientenMailToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles PatientenMailToolStripMenuItem1.Click
         ' In context-help mode a click only shows help, so the template editor is not opened.
         If kontextHilfe Then
             Return
@@ -133,7 +130,7 @@ Partial Public Class Form1
         ynp.ShowDialog()
     End Sub
 
-    Private Sub SMSToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub SMSToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles SMSToolStripMenuItem1.Click
         If kontextHilfe Then
             Return
         End If
@@ -145,7 +142,7 @@ Partial Public Class Form1
         ynp.ShowDialog()
     End Sub
 
-    Private Sub WizardToolStripMenuItem_Click_1(sender As Object, e As EventArgs)
+    Private Sub WizardToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles WizardToolStripMenuItem.Click
         On Error GoTo Err_
         WriteLog("Do Form1_WizardToolStripMenuItem_Click: from: " & sender.ToString, 1100, 0, 0, True)
         Wizard.wizardURL = wizardURL
@@ -158,13 +155,13 @@ Err_:
         Resume Next
     End Sub
 
-    Private Sub lblInfo1_Click(sender As Object, e As EventArgs)
+    Private Sub lblInfo1_Click(sender As Object, e As EventArgs) Handles lblInfo1.Click
         If kontextHilfe Then
             showHelp("lblInfo1")
         End If
     End Sub
 
-    Private Sub gemessenTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub gemessenTimer_Tick(sender As Object, e As EventArgs) Handles gemessenTimer.Tick
         If CheckBox1.Checked Then
             If RA.Checked Then
                 ScotomGemessenRA = "+"
@@ -237,7 +234,7 @@ Err_:
 
 #End Region
 
-    Private Sub AboutComputerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AboutComputerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutComputerToolStripMenuItem.Click
         Dim ynp As New frmNotepad
         ynp.NotepadUse = 10
         Dim xVer As String = MyStdTitle & " / " & MyShortTitle & DelimDP & _
@@ -262,10 +259,10 @@ Err_:
         Public ay As Integer
         Public Sub az()
             ' Returns at once if a setup form is already running, so no second one is opened.
-            If frmSetup2Startet Then
+            If Application.OpenForms.OfType(Of frmSetup)().Any() Then
                 Return
             End If
-            Dim x As New frmSetup2(ay)
+            frmSetup.curPageNo = ay : Dim x As New frmSetup
             x.ShowDialog()
             x = Nothing
         End Sub
@@ -428,11 +425,11 @@ Err_:
 #End Region
 
 
-    Private Sub SetupWizardToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SetupWizardToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetupWizardToolStripMenuItem.Click
         sendfrmSetup2Thread(1)
     End Sub
 
-    Private Sub HelpVideosToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub HelpVideosToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HelpVideosToolStripMenuItem.Click
         ' The page is only opened when a connection is available. Otherwise a message is shown.
         If clsNetwork.IsConnectionAvailable(True) Then
             System.Diagnostics.Process.Start(VideosURL)
@@ -441,7 +438,7 @@ Err_:
         End If
     End Sub
 
-    Private Sub HelpDSGVOToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub HelpDSGVOToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HelpDSGVOToolStripMenuItem.Click
         If clsNetwork.IsConnectionAvailable(True) Then
             System.Diagnostics.Process.Start(FormsURL)
         Else ' Kein Internet verfügbar
@@ -449,7 +446,7 @@ Err_:
         End If
     End Sub
 
-    Private Sub PatReplyMailToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PatReplyMailToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PatReplyMailToolStripMenuItem.Click
         If kontextHilfe Then
             Return
         End If
@@ -462,16 +459,16 @@ Err_:
     End Sub
 
 
-    Private Sub MoveScotMarkToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MoveScotMarkToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MoveScotMarkToolStripMenuItem.Click
         Dim cnt As Integer = 0
     End Sub
 
 
-    Private Sub cmbSuchtext_Click(sender As Object, e As EventArgs)
+    Private Sub cmbSuchtext_Click(sender As Object, e As EventArgs) Handles cmbSuchtext.Click
         cmbSuchtext_GotFocus(sender, e)
     End Sub
 
-    Private Sub cmbSuchtext_GotFocus(sender As Object, e As EventArgs)
+    Private Sub cmbSuchtext_GotFocus(sender As Object, e As EventArgs) Handles cmbSuchtext.GotFocus
         Try
 10:
             ' Hint color while Text2 still shows the St(115) placeholder.
@@ -488,7 +485,7 @@ Err_:
         End Try
     End Sub
 
-    Private Sub cmbSuchtext_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub cmbSuchtext_KeyUp(sender As Object, e As KeyEventArgs) Handles cmbSuchtext.KeyUp
         On Error GoTo Err_
 10:
         If e.KeyCode = Keys.Enter Then  ' Mit der Enter-Taste
@@ -509,7 +506,7 @@ Err_:
         WriteLog("Form1.cmbSuchtext_KeyUp: " & Err.Description, logmode, Err.Number, Erl, True)
     End Sub
 
-    Private Sub cmbSuchtext_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbSuchtext_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbSuchtext.SelectedIndexChanged
         On Error GoTo Err_
 10:
         If cmbSuchtext.SelectedIndex > -1 Then
@@ -528,7 +525,7 @@ Err_:
         WriteLog("cmbSuchtext_SelectedIndexChanged: " & Err.Description, logmode, Err.Number, Erl, True)
     End Sub
 
-    Private Sub StatusStrip1_Click(sender As Object, e As EventArgs)
+    Private Sub StatusStrip1_Click(sender As Object, e As EventArgs) Handles StatusStrip1.Click
         Try
             frmQuickProp.Show()
         Catch ex As Exception
@@ -536,7 +533,7 @@ Err_:
         End Try
     End Sub
 
-    Private Sub MnuClickSensitivityToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub MnuClickSensitivityToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MnuClickSensitivityToolStripMenuItem.Click
         Try
             frmQuickProp.Show()
         Catch ex As Exception
@@ -548,7 +545,7 @@ Err_:
         MsgBox_(mellanoFontMSG, "Diese Funktion ist noch nicht implementiert...", Me, MessageBoxButtons.OK, "", MessageBoxIcon.Asterisk, 0)
     End Sub
 
-    Private Sub StandardCardToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub StandardCardToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StandardCardToolStripMenuItem.Click
         On Error GoTo Err_
 
         If kontextHilfe Then Return
@@ -611,11 +608,11 @@ Err_:
 
     End Sub
 
-    Private Sub ChatToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ChatToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ChatToolStripMenuItem.Click
         StartChat()
     End Sub
 
-    Private Sub btnStart_Click(sender As Object, e As EventArgs)
+    Private Sub btnStart_Click(sender As Object, e As EventArgs) Handles btnStart.Click
         MacufixClickStartButton(Me)
     End Sub
 
@@ -667,7 +664,7 @@ Err_:
 
 #Region "MacuFix-Button Starten/Prescreening etc."
 
-    Private Sub Timer1macufix_Tick(sender As Object, e As EventArgs)
+    Private Sub Timer1macufix_Tick(sender As Object, e As EventArgs) Handles Timer1macufix.Tick
         ' A negative card counter ends the run and resets the progress bar.
         If MfCardcounter < 0 Then
             Timer1macufix.Enabled = False
@@ -685,7 +682,7 @@ Err_:
         End If
     End Sub
 
-    Private Sub Timer1Ablaufmacufix_Tick(sender As Object, e As EventArgs)
+    Private Sub Timer1Ablaufmacufix_Tick(sender As Object, e As EventArgs) Handles Timer1Ablaufmacufix.Tick
         ' The bar only advances while the start button shows St(260). Any other caption ends this
         ' timer.
         If btnStart.Text.Equals(St(260)) Then

@@ -11,9 +11,6 @@ Imports BasicFunc
 Partial Public Class Form1
    Inherits System.Windows.Forms.Form
 
-   Friend Docum As New PrintDocument
-   Friend PrnPreview As New PrintPreviewDialog
-   Friend UsrControl3D As New UserControl3D
    Friend lastScrollbar As Integer = 0
    Friend crypt As New clsCrypto
    Friend chk4treeview As Boolean = False
@@ -853,7 +850,7 @@ Partial Public Class Form1
 
 8570: Me.Enabled = True
 8580: Me.Focus()
-8600: myTabButton(PrgMode - 1).PerformClick()
+8600: myTabButton(If(myTabButton(PrgMode - 1) Is Nothing, 0, PrgMode - 1)).PerformClick()
    End Sub
 
 End Class

@@ -315,7 +315,7 @@ ErrorHandler:
 480:        RTB1.ForeColor = colHintText
 490:        RTBTxtChanged = True
 500:        LastLoadFiNa = ""
-510:        LastLoadFileFormat = aktuellesFileFormat - 48
+510:        LastLoadFileFormat = AscW(aktuellesFileFormat) - 48
 520:        ToolStripStatusLabel1.Text = ""
         End If
         If PrgMode = 0 Or PrgMode = 3 Then
@@ -328,7 +328,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub Form1_Activated(sender As Object, e As EventArgs)
+    Private Sub Form1_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         If MailToToolStripMenuItem IsNot Nothing Then
             ' Re-read on every activation, so a mail host checked in another window takes effect
             ' without restarting.
@@ -342,7 +342,7 @@ ErrorHandler:
         Call setMouseSpeed(ClickSensitivity * 100 / 5)
     End Sub
 
-    Private Sub Form1_DoubleClick(sender As Object, e As EventArgs)
+    Private Sub Form1_DoubleClick(sender As Object, e As EventArgs) Handles Me.DoubleClick
         If TreeviewManualHide Then
             TreeviewManualHide = False
             AusblendenToolStripMenuItem.Text = St(124)
@@ -350,11 +350,11 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub Form1_DragDrop(sender As Object, e As DragEventArgs)
+    Private Sub Form1_DragDrop(sender As Object, e As DragEventArgs) Handles Me.DragDrop
         Call DragDropEvent(e.Data.GetData(DataFormats.FileDrop))
     End Sub
 
-    Private Sub Form1_DragEnter(sender As Object, e As DragEventArgs)
+    Private Sub Form1_DragEnter(sender As Object, e As DragEventArgs) Handles Me.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             ' Only file drops are accepted. Other data leaves the effect at None, so no drop
             ' occurs.
@@ -403,7 +403,7 @@ ErrorHandler:
         NoRuningLANLETRA = False
     End Function
 
-    Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs)
+    Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         WriteLog("Do Form1_FormClosing: from: " & sender.ToString, 1100, 0, 0, True)
         Dim couNt As Integer
         Dim str As String = ""

@@ -86,7 +86,7 @@ Partial Public Class Form1
     ''' On Error Resume Next lets each remaining step run even if an earlier one fails. The mouse
     ''' speed changed in Form1_Resize is restored here from merkMouseSpeed.
     ''' </summary>
-    Private Sub Form1_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub Form1_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         'Save Settings
         On Error Resume Next
         If AutoBackup Then backItUp(Me, "")
@@ -175,15 +175,15 @@ ende:
 #End Region
 
 #Region "Form Geometry"
-    Private Sub Form1_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub Form1_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
         Form1__KeyUp(Me, sender, e, MousePosition, MsgBoxO)
     End Sub
 
-    Private Sub Form1_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub Form1_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
 
     End Sub
 
-    Public Sub Form1_MouseMove(sender As Object, e As MouseEventArgs)
+    Public Sub Form1_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
 
         Form1__MouseMove(Me, sender, e)
     End Sub
@@ -192,14 +192,14 @@ ende:
     ''' PicB1_MouseUp is forwarded only while lWinOs is below 10000000. Otherwise a form-level
     ''' mouse-up is ignored.
     ''' </summary>
-    Private Sub Form1_MouseUp(sender As Object, e As MouseEventArgs)
+    Private Sub Form1_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
         ' Bug in Win10 - MouseWheel feuert auch MouseUp ??
         If lWinOs < 10000000 Then
             PicB1_MouseUp(sender, e)
         End If
     End Sub
 
-    Private Sub Form1_MouseWheel(sender As Object, e As MouseEventArgs)
+    Private Sub Form1_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
         ' Wheel input is ignored during a redraw. It is forwarded only while lWinOs is below
         ' 640000 and the pointer is within the bounds tested below.
         If Not bRedrawActiv Then
@@ -219,7 +219,7 @@ ende:
         End If
     End Sub
 
-    Private Sub Form1_Resize(sender As Object, e As System.EventArgs)
+    Private Sub Form1_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
 
         Me.StartPosition = FormStartPosition.Manual
 

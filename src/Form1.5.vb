@@ -311,7 +311,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSave.Click, SpeichernToolStripMenuItem.Click, SaveAsToolStripMenuItem.Click, FeldSpeichernToolStripMenuItem.Click
         ' Clicks do nothing while context help is on.
         If kontextHilfe Then Exit Sub
 
@@ -321,7 +321,7 @@ ErrorHandler:
         Check2SaveFile("", True, True, "")
     End Sub
 
-    Private Sub cmdOpen_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmdOpen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOpen.Click, AnzeigenToolStripMenuItem.Click
 
         If kontextHilfe Then Exit Sub
 
@@ -333,7 +333,7 @@ ErrorHandler:
 
     ' JEDER Eintrag im Treeview wird durch Tag definiert: Tag.ToString = xml-Datei.akf 
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CheckBox1.CheckedChanged
         ' When checked, both grid-line boxes are forced on and locked. When unchecked, the change
         ' controls are enabled only at zoom factor 1. The measuring timer then follows this box
         ' and the selected eye.

@@ -25,7 +25,7 @@ Partial Public Class Form1
 
     ' Das PrintPage Ereignis wird für jede Seite aufgerufen,
     ' Solange - bis  "e.HasMorePages = False" gesetzt wird
-    Private Sub PrintDocument1_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
+    Private Sub PrintDocument1_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
         ' Any failing statement is logged with its numeric label (Err.Erl) and execution resumes
         ' at the next one, so the restore steps at the end still run after an error.
         On Error GoTo ErrorHandler
@@ -279,7 +279,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub cmdPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click, DruckenToolStripMenuItem.Click, DruckenToolStripMenuItem1.Click
 
         If kontextHilfe = True Then
             Exit Sub
@@ -289,18 +289,18 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub PicB1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub PicB1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles PicB1.DragDrop
         Form1_DragDrop(sender, e)
     End Sub
 
-    Private Sub PicB1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub PicB1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles PicB1.DragEnter
         Form1_DragEnter(sender, e)
     End Sub
 
     ''' <summary>
     ''' The click is logged first and then ignored while a redraw is running.
     ''' </summary>
-    Private Sub PicB1_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseClick
         Dim testS As String = ""
         testS = "do MouseClick from: " + sender.ToString
 
@@ -311,11 +311,11 @@ ErrorHandler:
         If bRedrawActiv Then Exit Sub
         PicB1__MouseClick(Me, e)
     End Sub
-    Private Sub PicB1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseDown
         PicB1__MouseDown(Me, sender, e)
     End Sub
 
-    Private Sub PicB1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseMove
         PicB1__MouseMove(Me, sender, e)
     End Sub
 
@@ -323,7 +323,7 @@ ErrorHandler:
     ''' The right button only opens the context menu at the screen cursor position; it never reaches
     ''' PicB1__MouseUp.
     ''' </summary>
-    Private Sub PicB1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseUp
 
         WriteLog("Do Form1_PicB1_MouseUp: from: " + sender.ToString, 1100, 0, 0, True)
 
@@ -338,7 +338,7 @@ ErrorHandler:
     ''' <summary>
     ''' Wheel input is ignored during a redraw. That check runs before the error handler is set.
     ''' </summary>
-    Private Sub PicB1_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseWheel
         WriteLog("Do PicB1_MouseWheel, Value bRedrawActiv: " & bRedrawActiv, 1100, 0, 0, True)
         If bRedrawActiv Then Exit Sub
 
@@ -363,7 +363,7 @@ ErrorHandler:
     ''' at the new bitmap before DrawAmsler runs, and the bitmap is then copied to the screen at
     ''' 0,0.
     ''' </summary>
-    Private Sub PicB1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub PicB1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PicB1.Paint
 
         On Error GoTo ErrorHandler
         WriteLog("Do Form1_PicB1_Paint: from:" + sender.ToString, 1100, 0, 0, True)
@@ -391,7 +391,7 @@ ErrorHandler:
     ''' Each toggle inverts every button background once more, so two toggles bring back the
     ''' original images. If there are no buttons, only InversColor runs.
     ''' </summary>
-    Private Sub CheckBox2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckBox2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox2.CheckedChanged
         Dim i As Integer
 
         ' In context help mode the click changes nothing; the same guard sits in the other
@@ -412,7 +412,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub cmdNull_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdNull_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNull.Click
         If kontextHilfe = True Then
             Exit Sub
         End If
@@ -421,7 +421,7 @@ ErrorHandler:
     End Sub
 
 
-    Private Sub LA_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LA_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LA.CheckedChanged
         If kontextHilfe = True Then
             Exit Sub
         End If
@@ -432,14 +432,14 @@ ErrorHandler:
     ''' Click fires only on user input, not when Checked is set in code. So switching eyes while
     ''' printing does not change LastSelEye.
     ''' </summary>
-    Private Sub LA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LA.Click
         LastSelEye = Eye.Left
     End Sub
     ''' <summary>
     ''' Only the right-eye handler starts or stops the gemessen timer before delegating; the
     ''' left-eye handler does not.
     ''' </summary>
-    Private Sub RA_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RA_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RA.CheckedChanged
 
         If kontextHilfe = True Then
             Exit Sub
@@ -451,7 +451,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub RA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RA.Click
         LastSelEye = Eye.Right
     End Sub
 
@@ -495,7 +495,7 @@ ErrorHandler:
     ''' patient file is loaded. A level-2 node is a result entry: its parent's file is loaded with
     ''' the current aesKey, and a 3D view is opened.
     ''' </summary>
-    Private Sub FeldLadenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FeldLadenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FeldLadenToolStripMenuItem.Click
 
 
         Dim strBasePatientFile As String = "" ' Patientenakte

@@ -8,7 +8,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
 #Region "LANLETRA"
-    Private Sub TreeView1_DrawNode(sender As Object, e As DrawTreeNodeEventArgs)
+    Private Sub TreeView1_DrawNode(sender As Object, e As DrawTreeNodeEventArgs) Handles TreeView1.DrawNode
         Dim bgColor As Color = Color.Blue
         Dim bghintergrundfarbe As New SolidBrush(bgColor)
         Dim bghintergrundfarben As New SolidBrush(TreeView1.BackColor)
@@ -124,19 +124,19 @@ Err_:
         Resume Next
     End Sub
 
-    Private Sub TreeView1_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub TreeView1_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeView1.KeyDown
         ' PageDown (Keys.Next) and PageUp (Keys.Prior) never reach the tree.
         If e.KeyCode = Keys.Next Or e.KeyCode = Keys.Prior Then
             e.SuppressKeyPress = True
         End If
     End Sub
 
-    Private Sub TreeView1_KeyUP(sender As Object, e As KeyEventArgs)
+    Private Sub TreeView1_KeyUP(sender As Object, e As KeyEventArgs) Handles TreeView1.KeyUp
         ' Lets the form's key handling run while the tree has focus.
         Form1_KeyUp(sender, e)
     End Sub
 
-    Private Sub TreeView1_MouseUp(sender As Object, e As MouseEventArgs)
+    Private Sub TreeView1_MouseUp(sender As Object, e As MouseEventArgs) Handles TreeView1.MouseUp
 
         On Error GoTo Err_
 10:
@@ -199,7 +199,7 @@ Err_:
         Resume Next
     End Sub
 
-    Private Sub AlleAuffächernToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AlleAuffächernToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AlleAuffächernToolStripMenuItem.Click
         Dim [cStr] As String = WinKey(True)
         ' CTRL expands the whole tree, otherwise only the selected branch.
         If [cStr] = "CTRL" Then
@@ -212,7 +212,7 @@ Err_:
         End If
     End Sub
 
-    Private Sub AlleReduzierenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AlleReduzierenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AlleReduzierenToolStripMenuItem.Click
         Dim [cStr] As String = WinKey(True)
 
         ' Reversed from expanding: CTRL collapses only the selected node, and plain collapses
@@ -228,7 +228,7 @@ Err_:
         End If
     End Sub
 
-    Private Sub PatientenAuswertenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PatientenAuswertenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PatientenAuswertenToolStripMenuItem.Click, PatientenAuswertenToolStripMenuItem1.Click
 
         On Error GoTo Err_
         WriteLog("Do Form1_PatientenAuswertenToolsStripMenuItem: from:" & sender.ToString, 1100, 0, 0, True)
@@ -324,7 +324,7 @@ Err_:
 270:
             iwert = InStr(tswegrecha(i), "\") '---1. nur Datum
 280:
-            iwheilung = InStr(iwert + 1, tswegrecha(i), "\") '---2.nur Datum
+            iwheilung = InStr(CInt(iwert + 1), tswegrecha(i), "\") '---2.nur Datum
 290:
             Datum = Mid(tswegrecha(i), iwert + 1, iwheilung - iwert - 1)
 300:
@@ -340,7 +340,7 @@ Err_:
 330:
             iwert = InStr(tsweglista(i), "\") '---1. nur Datum
 340:
-            iwheilung = InStr(iwert + 1, tsweglista(i), "\") '---2.nur Datum
+            iwheilung = InStr(CInt(iwert + 1), tsweglista(i), "\") '---2.nur Datum
 350:
             Datum = Mid(tsweglista(i), iwert + 1, iwheilung - iwert - 1)
 360:

@@ -12,14 +12,14 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
 
-    Private Sub PatientenlisteToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub PatientenlisteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PatientenlisteToolStripMenuItem.Click
 
         MsgBox_(mellanoFontMSG, "Sorry, diese Funktionalität ist noch nicht programmiert." & vbLf & "Wenn Sie Ideen haben, wie die Patientenliste aussehen soll, so schreiben Sie mir eine Mail:" & vbLf &
                          "support@praxis-software.example", MsgBoxO, MessageBoxButtons.OK, "", MessageBoxIcon.Warning)
 
     End Sub
 
-    Private Sub DatensicherungToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DatensicherungToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DatensicherungToolStripMenuItem.Click
         On Error GoTo Err_
 
         ' In kontextHilfe mode the click starts no backup.
@@ -46,7 +46,7 @@ Err_:
 
     End Sub
 
-    Private Sub RestoreToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RestoreToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RestoreToolStripMenuItem.Click
         On Error GoTo Err_
 
         WriteLog("Do Form1_RestoreToolStripMenuItem_Click: from: " & sender.ToString, , , , True)
@@ -100,7 +100,7 @@ Err_:
 
     End Sub
 
-    Private Sub ÜberUnsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ÜberUnsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ÜberUnsToolStripMenuItem.Click
         On Error GoTo Err_
 
 10:
@@ -118,7 +118,7 @@ Err_:
 
     End Sub
 
-    Private Sub OCTAnzeigenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub OCTAnzeigenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OCTAnzeigenToolStripMenuItem.Click
         ' aesKey is set back to this saved array in Finally, so a reassignment made while opening
         ' the viewer does not outlast this handler, even on error.
         Dim ksave() As Byte = aesKey

@@ -259,11 +259,11 @@ Partial Public Class Form1
 1610:   FlickerToolStripMenuItem.ToolTipText = FlickerContextMenToolStripMenuItem.ToolTipText
 
 1620:   If St(297).Length > 0 Then ReportsToolStripMenuItem.Text = St(297)
-1630:   If St(296).Length > 0 Then NotseenToolStripMenuItem.Text = St(296)
+1630:   If St(292).Length > 0 Then NotseenToolStripMenuItem.Text = St(292)
 1640:   NotseenToolStripMenuItem.ToolTipText = Sh(102)
 1650:   If St(293).Length > 0 Then NegTrendToolStripMenuItem.Text = St(293)
 1660:   NegTrendToolStripMenuItem.ToolTipText = Sh(103)
-1670:   If St(292).Length > 0 Then InvitationToolStripMenuItem.Text = St(292)
+1670:   If St(296).Length > 0 Then InvitationToolStripMenuItem.Text = St(296)
 1680:   If St(268).Length > 0 Then StatisticsRToolStripMenuItem.Text = St(268)
 1700:   StatisticsRToolStripMenuItem.ToolTipText = Sh(110)
 1710:   If St(356).Length > 0 Then HideMessToolStripMenuItem.Text = St(356)

@@ -221,11 +221,11 @@ Partial Public Class Form1
     Friend WithEvents ChatToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents ToolStripMenuItem25 As ToolStripSeparator
     ''' <summary>
-    ''' Fully qualified like the other form timers, so both cymelia timers raise Tick on the UI
+    ''' Fully qualified like the other form timers, so both MacuFix timers raise Tick on the UI
     ''' thread.
     ''' </summary>
-    Friend WithEvents Timer1cymelia As System.Windows.Forms.Timer
-    Friend WithEvents Timer1Ablaufcymelia As System.Windows.Forms.Timer
+    Friend WithEvents Timer1macufix As System.Windows.Forms.Timer
+    Friend WithEvents Timer1Ablaufmacufix As System.Windows.Forms.Timer
     Friend WithEvents cmbFormat As ComboBox
     Friend WithEvents btnStart As Button
     ''' <summary>

@@ -1267,7 +1267,7 @@ L0:     ' Fehlerausgang
 
         ' Suggests a name built from the window title, with characters outside the listed set
         ' replaced by "_".
-        sfd.FileName = BasicFunc.Erlaubt(Trim(BasicFunc.Left_(Me.Text, InStr(Me.Text, BasicFunc.dDelim))), " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890.-_+)(äöüÄÖÜ[]~", "_", False)
+        sfd.FileName = BasicFunc.Erlaubt(Trim(BasicFunc.Left_(Me.Text, InStr(Me.Text, ModLANLETRA.dDelim))), " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890.-_+)(äöüÄÖÜ[]~", "_", False)
 
         If sfd.ShowDialog() = DialogResult.OK Then
             Dim bf As BitmapFrame

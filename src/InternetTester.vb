@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Net.NetworkInformation
 Imports System.Timers
 
+Partial Public Class clsNetwork
 Public Class InternetTester
     ''' <summary>
     ''' One Ping serves all instances; Ping rejects a new request while an asynchronous one is
@@ -60,6 +61,7 @@ Public Class InternetTester
         End Try
     End Function
 
+End Class
 End Class
 
 Public Class InternetCheckerEventArgs

@@ -11,7 +11,6 @@ Imports System.Drawing.Printing
 
 
 Partial Module ModLANLETRA
-    Private Const VERTRES As Integer = 10
 
 
 #Region "filehandling"

@@ -6,8 +6,6 @@ Imports WindowsApplication1.BasicFunc
 Imports WindowsApplication1.clsCrypto
 
 Partial Module ModLANLETRA
-    Public Const lWinOSThres As Long = &H9C400
-    Public Const MaxPwdCount As Integer = 1000
     ''' <summary>
     ''' Updates the dated measurement node of the patient whose tree Tag equals sd.KdNr, or adds a
     ''' new entry if none is found.

@@ -2,8 +2,6 @@ Imports System.Drawing.Drawing2D
 
 Partial Module ModLANLETRA
 
-    Private Const VERTRES As Integer = 10
-    Public Const wWidAdd As Integer = 120
 
     Public Function FormatLabel1_text( _
     ByVal gDeviation As Double, _
@@ -338,7 +336,7 @@ L0:     WriteLog("ModLANLETRA.CalcEllipsenAreaIntersection: " & Err.Description,
         Dim fd1 As Date
 
         Dim dif As Integer
-        Dim gff(), fNum As Integer
+        Dim gff() As String, fNum As Integer
 
         Dim FilNa, aFil As String
 

@@ -1,7 +1,5 @@
 Partial Module ModLANLETRA
 
-	Const VERTRES As Integer = 10
-	Public Const lWinOSThres As Long = 640000
 
 	''' <summary>
 	''' Handles a left click on the grid. It returns early while a freehand path has more than two

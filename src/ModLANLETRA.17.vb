@@ -1,7 +1,6 @@
 Imports System.Management
 
 Partial Module ModLANLETRA
-    Private Const VERTRES As Integer = 10
     Public Sub showHelp(was As String)
         Dim h As String = ""
         Dim MyHelp As frmWebHelp
@@ -197,7 +196,6 @@ Partial Module ModLANLETRA
             cnvDiop2mm = 1 / diop * 1000
         End If
     End Function
-    Public Const wHeiAdd As Integer = 50
     Public Function calcRetinaDistance(ByVal dioptrien As Double, ByVal EyeLengthDpt As Double) As Double
         Dim eyeLenMm As Double
         Dim tanA As Double
@@ -288,7 +286,7 @@ Partial Module ModLANLETRA
             frmDownloadFile.startProcessAfterDownload = True
 
             frmDownloadFile.TopMost = True
-            frmDownloadFile.Show()
+            frmDownloadFile.ShowDialog()
         Else
             FiNa = GetSpecialFolder(CSIDLS.CSIDL_DOWNLOADS) & "LANLETRA-Professional" & help_ext & ".pdf"
             If Not FileEx(FiNa) Then MsgBox_(mellanoFontMSG, St(217), frm, MessageBoxButtons.OK, St(39), MessageBoxIcon.Warning)

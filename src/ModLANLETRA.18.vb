@@ -1,19 +1,5 @@
 Module ModLANLETRA
-    Public Const macufixExt = ".ak1"
-    Public macufix1datafolder As String
-    Public DelimNames As String
-    Public DelimDP As String
-    Public localinifile As String
-    Private Const VERTRES = 10
-    Public UserVersion As String
-    Public AvailFunct() As Boolean
     Public aesKey() As Byte
-    Public St() As String
-    Public MyDocFolder As String
-    Public ImportantMsgURL As String
-    Public HasChangedMacuFix As Boolean
-    Public FiNa As String
-    Public btnWidth As String
     Public Structure PrinterMarginsS
         Dim MarginLeft As Single
         Dim MarginTop As Single
@@ -313,7 +299,6 @@ Module ModLANLETRA
         voneins = voneins & St(421) & DelimDP & MfCardcounter & dataDelim & St(422) & DelimDP & MfreaktMittel
         Return voneins
     End Function
-    Public MfCardcounter As Integer
     Public Sub getGraphicsMacuFix(ByRef frm As Form1)
         ScreenMousePointer(frm, MousePointer.hourglass)
         Dim i As Integer
@@ -384,15 +369,7 @@ Module ModLANLETRA
         frm.ToolStripStatusLabel1.Text = tsl
         ScreenMousePointer(frm, MousePointer.normal)
     End Sub
-    Public Const wWidAdd = 120
-    Public Const wHeiAdd = 50
     Public myMacuFixButtons() As Button
-    Public MfErgebnisse() As Byte
-    Public MfErgebnis_Klassen() As Byte
-    Public Mfreakt() As Integer
-    Public MfreaktMittel As Integer
-    Public MfImgX As Integer
-    Public MfImgY As Integer
     Public Sub saveRawDataMacufix(ByRef frm As Form1, ByVal resultClass As Integer, ByVal uLimit As Integer, ByVal oLimit As Integer)
         ' Any error is logged and execution continues at the following statement, so the later
         ' lines still run.
@@ -475,7 +452,6 @@ ErrHandler:
 noErr:
     End Sub
     Public bitMapsMacuFix() As System.Drawing.Bitmap
-    Public MfusedFolder As String
     Public MfWelcheWieOft0() As Integer
     Public MfWelcheWieOft1() As Integer
     ''' <summary>

@@ -30,12 +30,6 @@ Partial Module ModLANLETRA
         jahr = 9
     End Enum
 
-    Public Enum EncFromOS
-        none = 0
-        Java = 1
-        Windows = 2
-    End Enum
-
     ''' <summary>
     ''' none is 0, so it is the value of any unset Eye variable.
     ''' </summary>

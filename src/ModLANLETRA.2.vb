@@ -15,7 +15,6 @@ Partial Module ModLANLETRA
     Public dummycount As Integer = 0
     Public AlteFehlerKorrektur As Boolean = False
 
-    Public printPicture As New PrintDocument
 
 
     'public RSA key string
@@ -659,18 +658,6 @@ Partial Module ModLANLETRA
     Public FlickerMode As Boolean = False
     Public searchStr As String = ""
 
-    ''' <summary>
-    ''' Members take the implicit values 0, 1 and 2 in order. Reordering them changes the integer
-    ''' each one converts to.
-    ''' </summary>
-    Public Enum loginas
-        'for resetpassword
-        passwd
-        'else doctor - password
-        login
-        'create doctor interface
-        createDr
-    End Enum
     Public howToUseLoginFrm As loginas = loginas.login
 
     Public ShowTreeviewPerm As Boolean = False

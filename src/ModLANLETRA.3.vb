@@ -18,7 +18,6 @@ Partial Module ModLANLETRA
 
 
 
-    Public Const wHeiAdd As Integer = 50
 
 
     Public Sub ReadIniValues()
@@ -49,7 +48,7 @@ Partial Module ModLANLETRA
         MyMailSSL = CBool(ReadFromIniFile(localinifile, "System", "MyMailSSL", "True", IniRetVal.Logisch))
         MyIMAPSSL = CBool(ReadFromIniFile(localinifile, "System", "MyIMAPSSL", "True", IniRetVal.Logisch))
 
-        MyIMAPTlsSSLVers = CInt(ReadFromIniFile(localinifile, "System", "MyIMAPSSLVers", "1", IniRetVal.ZahlInt))
+        MyIMAPTlsSSLVers = CInt(ReadFromIniFile(localinifile, "System", "MyIMAPTlsSSLVers", "1", IniRetVal.ZahlInt))
 
         ' get printer from local ini
         SelPrinter = cvtNothingStr(CStr(ReadFromIniFile(localinifile, "System", "Printer", "", IniRetVal.Text)))

@@ -13,9 +13,7 @@ Imports System.Runtime.InteropServices
 
 Partial Module ModLANLETRA
 
-    Public Const MaxPwdCount As Integer = 1000
 
-    Public Const wWidAdd As Integer = 120 ' Für RTB Locks, verschiebt den Indexzeiger in den String
 
 
     '#############################################################################
@@ -371,17 +369,17 @@ fehler:
         ' and tanXdeg 0.35 give 28.57, stored as 29.
         dAbstand = (AFeldBreite / ppix) * ZoomFaktorAmsler
         AbstandCm = CInt(dAbstand / tanXdeg)
-        AbstandInch = AbstandCm * cm1Zoll
+        AbstandInch = AbstandCm / cm1Zoll
         AbstandNorm = AbstandInch
         scou = GetLocalCountry()
         Select Case scou
             Case "US", "GB", "CA", "IE", "NE", "MY", "AU", "NZ"
                 ' US bereich
-                AbstandNorm = AbstandCm
+                AbstandNorm = AbstandInch
                 curEinheit = St(147) ' inch
                 bDistincm = False
             Case Else
-                AbstandNorm = AbstandInch
+                AbstandNorm = AbstandCm
                 curEinheit = St(139) ' cm
                 bDistincm = True
         End Select

@@ -15,9 +15,7 @@ Partial Module ModLANLETRA
     ''' <summary>
     ''' Offset from the start of the older marker to the data it precedes.
     ''' </summary>
-    Private Const VERTRES As Integer = 10
 
-    Public Const wHeiAdd As Integer = 50
 
     ''' <summary>
     ''' Searches the descendants of tn for a Tag containing SuchTagTxt, ignoring case. level counts

@@ -10,10 +10,7 @@ Imports Microsoft.Win32
 
 Partial Module ModLANLETRA
 
-    Private Const VERTRES As Integer = 10	'	verticla resolution of rectangle
 
-    Public Const wWidAdd As Integer = 120
-    Public Const wHeiAdd As Integer = 50
 
     ''' <summary>
     ''' Encrypts the current measurement with a random one-off key and wraps that key with the

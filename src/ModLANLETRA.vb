@@ -26,7 +26,7 @@ Partial Module ModLANLETRA
     ''' WithEvents lets Handles clauses bind to PrintPage and the other PrintDocument events.
     ''' Assigning a new instance moves those handlers to it, and assigning Nothing detaches them.
     ''' </summary>
-    Public WithEvents printPicture As PrintDocument
+    Public WithEvents printPicture As New PrintDocument
     Private PicBox2Printer As PictureBox
 
 #Region "declarations for AES encryption"

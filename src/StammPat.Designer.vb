@@ -355,7 +355,7 @@ Partial Class StammPat
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.AddRange(New System.Drawing.Image() {CType(resources.GetObject("ImageList1.Image0"), System.Drawing.Image), CType(resources.GetObject("ImageList1.Image1"), System.Drawing.Image)})
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "nusrmgr_cpl_Ico14_ico_Ico1.ico")
         Me.ImageList1.Images.SetKeyName(1, "keymgr_dll_Ico7_ico_Ico1.ico")

@@ -6,7 +6,6 @@ Imports System.Security.Cryptography
 Imports System.Text
 
 Public Class clsCrypto
-    Private Declare Auto Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     Private Declare Function CryptAcquireContext Lib "advapi32.dll" Alias "CryptAcquireContextA" (ByVal phProv As Long, ByVal pszContainer As String, ByVal pszProvider As String, ByVal dwProvType As Long, ByVal dwFlags As Long) As Long
 #Region " declarations "
     Public Enum EncFromOS
@@ -1144,7 +1143,7 @@ Public Class clsCrypto
 140:                col = ProgressBarColor.Red
                 End If
         End Select
-400:    SendMessage(pb.Handle, &H410, col, 0)
+400:    pb.ForeColor = Color.FromName(col.ToString)
 410:    pb.Refresh()
 420:    If Value < pb.Value Then
 430:        pb.Value = 1
@@ -1152,7 +1151,7 @@ Public Class clsCrypto
 450:        pb.Refresh()
 460:        pb.Value = pbval
         End If
-600:    SendMessage(pb.Handle, &H410, col, 0)
+600:    pb.ForeColor = Color.FromName(col.ToString)
 605:    System.Windows.Forms.Application.DoEvents()
 610:    If Value <> pb.Value Then
 620:        pb.Value = Value - 1

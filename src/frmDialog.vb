@@ -20,7 +20,7 @@ Public Class frmDialog
     End Sub
 
     Private Sub frmDialog_Shown(sender As Object, e As System.EventArgs) Handles Me.Shown
-
+        Me.lblMsg.Text = Message : Me.CheckBox1.Text = cbText1 : Me.CheckBox2.Text = cbText2
         Me.lblMsg.AutoSize = False
         Me.lblMsg.BorderStyle = BorderStyle.None
         Me.lblMsg.BackColor = Color.WhiteSmoke

@@ -235,7 +235,7 @@ Public Class frmReports
                         ' A patient is listed when the last visit lies on or before the cutoff,
                         ' e.g. a visit five days earlier gives -5. A patient with no date nodes
                         ' keeps the 1900 value and is listed too.
-                        If DateDiff(DateInterval.Day, mBx1.Text, LastDate) <= 0 Then
+                        If DateDiff(DateInterval.Day, CDate(mBx1.Text), LastDate) <= 0 Then
                             ' Einladen
                             Dim mdata As StammPatDataStrk = GetMasterData(lastName, "", "")
                             ' The name cell is surname, DelimNames, first name. btnMail splits it
@@ -298,7 +298,7 @@ Public Class frmReports
                             ' Values are read only for dates on or before the cutoff in mBx1.
                             ' Later date nodes keep the zeros from the ReDim above, so a newest
                             ' node past the cutoff cannot show a rise.
-                            If DateDiff(DateInterval.Day, mBx1.Text, mDate) <= 0 Then ' wird nur im Original eingetragen, somit jeweils einmal in der Schleife
+                            If DateDiff(DateInterval.Day, CDate(mBx1.Text), mDate) <= 0 Then ' wird nur im Original eingetragen, somit jeweils einmal in der Schleife
                                 dim1mx = Form1.TreeView1.Nodes.Item(i).Nodes.Item(j).Nodes.Count - 1
                                 For k = 0 To dim1mx
                                     s = Form1.TreeView1.Nodes.Item(i).Nodes.Item(j).Nodes.Item(k).Text
@@ -343,7 +343,7 @@ Public Class frmReports
                         ' visit falls on the cutoff day, and such a patient is dropped.
                         If ReportNo = 3 Then
                             If (bd_enlarged Or ud_enlarged) Then
-                                If DateDiff(DateInterval.Day, LastDate, mBx1.Text) <= 0 Then
+                                If DateDiff(DateInterval.Day, LastDate, CDate(mBx1.Text)) <= 0 Then
                                     bd_enlarged = False
                                     ud_enlarged = False
                                 End If

@@ -38,7 +38,6 @@ Partial Public Class frmSetup
 
         formResize()
         LoadSetupHelpPages()
-        Me.Visible = True
     End Sub
 
     Private Sub frmSetup_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize

@@ -8,14 +8,12 @@ Partial Module ModLANLETRA
     ''' <summary>
     ''' The % suffix makes this the Integer 10, the pixel gap kept above the status strip.
     ''' </summary>
-    Const VERTRES = 10%
 
 
 
     ''' <summary>
     ''' Offsets added to the line indices in GetMouseLine.
     ''' </summary>
-    Public LineCalibX%, LineCalibY%
 
     Public Sub CtrlKeyWheel(ByRef frm As Form1, ByVal k As Keys, ByVal MausPos As Point, ByRef e As KeyEventArgs)
         On Error GoTo ErrorHandler
@@ -359,7 +357,7 @@ ErrorHandler:
     End Function
     Public Sub UpdateHandling(MsgBoxO As Form)
         Try
-            If clsNetwork.IsInetAvail() Then Exit Sub
+            If Not clsNetwork.IsInetAvail() Then Exit Sub
             If UpdateInProgress Then Exit Sub
             UpdateInProgress = True
             If autoUpdate Then
@@ -443,7 +441,7 @@ ErrorHandler:
         BiggestScreen = GetBiggestScreen(-2)
         WriteLog("ModLANLETRA.calcMainFormSize.New BiggestScreen: " & BiggestScreen, 900)
         Dim scrSizeAppArea As Rectangle
-        scrSizeMainWin = GetWinSizePos("MainWin", "WinSize")
+        scrSizeMainWin = GetWinSizePos("MainWin", "WinSize", "0,0,0,0")
 
         If resize Then
             If scrSizeMainWin.X <= 0 Or scrSizeMainWin.Y <= 0 Or

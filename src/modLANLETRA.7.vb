@@ -4,8 +4,6 @@ Imports System.IO
 Imports System.Net.Mail
 Partial Module ModLANLETRA
 
-    Public Const wWidAdd As Integer = 120
-    Public Const wHeiAdd As Integer = 50
 
     ''' <summary>
     ''' Every kept record is followed by one trailing default slot, because the array is grown after
@@ -121,7 +119,7 @@ Partial Module ModLANLETRA
 160:    For i = 0 To UBound(sArr)
 170:        pb.Value = i
 180:        If sArr(i).Length > 0 Then
-190:            stamp = GetMasterData(sArr(i))
+190:            stamp = GetMasterData(sArr(i), "", "")
 200:            sRet(i) = getName(stamp.NachName, stamp.Vorname)
             End If
             Application.DoEvents()

@@ -1,0 +1,47 @@
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Private Sub EinstellungenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EinstellungenToolStripMenuItem.Click
+        If kontextHilfe Then Exit Sub
+        Try
+            ' The dialog opens on the tab it was left on (Properties.propertyTab).
+            Dim props As New Properties
+            props.ShowDialog(Me)
+            props = Nothing
+        Catch ex As Exception
+            WriteLog("Form1.EinstellungenToolStripMenuItem: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
+        End Try
+    End Sub
+
+    Private Sub ProgrammBeendenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ProgrammBeendenToolStripMenuItem.Click
+        If kontextHilfe Then Exit Sub
+        ' Form1_FormClosing asks to save and cleans up.
+        Me.Close()
+    End Sub
+
+    Private Sub chgPasswordToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles chgPasswordToolStripMenuItem.Click
+        If kontextHilfe Then Exit Sub
+        If ChangePwd() Then
+            MsgBox_(mellanoFontMSG, St(426), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
+        End If
+    End Sub
+
+    Private Sub PatientenMailToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PatientenMailToolStripMenuItem.Click
+        If kontextHilfe Then Exit Sub
+        ' Opens the import list of the exams already received (ImportPatMess) without a new fetch.
+        ImportPatientenMail()
+    End Sub
+
+    Private Sub AddDataToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AddDataToolStripMenuItem.Click, AddDataToolStripMenuItem1.Click
+        If kontextHilfe Then Exit Sub
+        Try
+            ' addData shows the values of the patient selected in the tree.
+            Dim frm As New addData
+            frm.ShowDialog(Me)
+            frm = Nothing
+        Catch ex As Exception
+            WriteLog("Form1.AddDataToolStripMenuItem: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' A helper window that Form1_FormClosed closes when the program ends.
+''' </summary>
+Public Class wa
+End Class
