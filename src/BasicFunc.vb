@@ -14,6 +14,8 @@ Partial Public Module BasicFunc
     Public TempDir As String = ""
     Public freeOnLogDisc As Double = 0
     Public Const htmlCrLf As String = "<br>" & vbCrLf
+    ' Stands for "@" in the stored mail address (it is also part of file names).
+    Public Const at As String = "_at_"
 
     Public mellanoFont As New Font("Microsoft Sans Serif", 9.0!, FontStyle.Regular)
     Public mellanoFontMSG As New Font("Microsoft Sans Serif", 10.0!, FontStyle.Regular)
@@ -25,8 +27,9 @@ Partial Public Module BasicFunc
     Private ReadOnly logLock As New Object
     Private ReadOnly iniLock As New Object
 
-    ' Values are the code page numbers; _Default keeps every byte (Latin-1), so binary data
-    ' survives the trip through a string.
+    ' Values are the code page numbers. _Default is the ANSI code page (1252) as on the Windows
+    ' the program was written for, also on Mono: it keeps every byte, so binary data survives
+    ' the trip through a string, and ANSI and _Default strings mix.
     Public Enum CodePages
         _Default = 0
         UTF8 = 65001
@@ -206,9 +209,7 @@ Partial Public Module BasicFunc
                 If Trim(value).Length = 0 Then value = defaultValue
                 Return Val_(value, True, False, False)
             Case IniRetVal.eMailString
-                value = Trim(value)
-                If Not value Like "*?@?*.?*" Then value = cvtNothingStr(defaultValue)
-                Return value
+                Return Replace(Trim(value), "@", at)
             Case Else
                 Return value
         End Select
@@ -386,7 +387,7 @@ Partial Public Module BasicFunc
 #Region "Conversions"
     Private Function GetEnc(ByVal cp As CodePages) As Encoding
         Select Case cp
-            Case CodePages._Default, CodePages.iso_8859_1 : Return Encoding.GetEncoding(28591)
+            Case CodePages._Default : Return Encoding.GetEncoding(1252)
             Case CodePages.UTF8 : Return New UTF8Encoding(False)
             Case CodePages.ASCII : Return Encoding.ASCII
             Case CodePages.UTF32 : Return Encoding.UTF32
@@ -537,12 +538,12 @@ Partial Public Module BasicFunc
         Return s
     End Function
 
-    ''' <summary>"#AARRGGBB" or "#RRGGBB" to a Color.</summary>
-    Public Function mediaHexToRbg(ByVal sHex As String) As Color
+    ''' <summary>"#AARRGGBB" or "#RRGGBB" to a WPF (System.Windows.Media) colour.</summary>
+    Public Function mediaHexToRbg(ByVal sHex As String) As System.Windows.Media.Color
         Dim h As String = Replace(Trim(sHex), "#", "")
         If h.Length = 6 Then h = "FF" & h
         Dim v As UInteger = Convert.ToUInt32(h, 16)
-        Return Color.FromArgb(CInt(v >> 24), CInt((v >> 16) And &HFF), CInt((v >> 8) And &HFF), CInt(v And &HFF))
+        Return System.Windows.Media.Color.FromArgb(CByte(v >> 24), CByte((v >> 16) And &HFF), CByte((v >> 8) And &HFF), CByte(v And &HFF))
     End Function
 #End Region
 
@@ -712,10 +713,15 @@ Partial Public Module BasicFunc
         Return False
     End Function
 
-    Public Function StrArrayAppend(ByVal arr() As String, ByVal s As String) As String()
+''' <summary>arr with a string or with all strings of a second array appended.</summary>
+    Public Function StrArrayAppend(ByVal arr() As String, ByVal was As Object) As String()
         Dim l As New List(Of String)
         If arr IsNot Nothing Then l.AddRange(arr)
-        l.Add(s)
+        If TypeOf was Is String() Then
+            l.AddRange(CType(was, String()))
+        ElseIf was IsNot Nothing Then
+            l.Add(CStr(was))
+        End If
         Return l.ToArray
     End Function
 
@@ -1214,30 +1220,35 @@ Partial Public Module BasicFunc
 
     ''' <summary>
     ''' Files matching muster (Windows wildcards, case ignored) in folder and ebenen levels of
-    ''' subfolders (True or a negative value: all). mitPfad: full paths, else names; sortiert:
-    ''' sorted by name. Nothing found: an empty array.
+    ''' subfolders (True or a negative value: all), as a 0-based array (nothing found: empty).
+    ''' mitPfad: full paths, else names; mitOrdnern: matching folders too, ending with "\".
     ''' </summary>
     Public Function GetSubFiles(ByVal FolNa As String, ByVal muster As String, Optional ByVal ebenen As Integer = 0,
-                                Optional ByVal mitPfad As Boolean = True, Optional ByVal sortiert As Boolean = False) As String()
+                                Optional ByVal mitPfad As Boolean = True, Optional ByVal mitOrdnern As Boolean = False) As String()
         Dim l As New List(Of String)
         Try
             Dim root As String = nP(AddSlash(FolNa, True, "\", True))
-            If Directory.Exists(root) Then collectFiles(root, LCase(muster), ebenen, l)
+            If muster = "*.*" Then muster = "*"   ' as on Windows: also names without a dot
+            If Directory.Exists(root) Then collectFiles(root, LCase(muster), ebenen, mitOrdnern, l)
         Catch ex As Exception
             WriteLog("BasicFunc.GetSubFiles " & FolNa & ": " & ex.Message, logmode, Err.Number)
         End Try
-        If sortiert Then l.Sort(StringComparer.OrdinalIgnoreCase)
-        If Not mitPfad Then l = l.Select(Function(x) Path.GetFileName(x)).ToList
+        If Not mitPfad Then l = l.Select(Function(x) If(x.EndsWith("\"), GetFileName(Left_(x, x.Length - 1)) & "\", Path.GetFileName(x))).ToList
         Return l.ToArray
     End Function
 
-    Private Sub collectFiles(ByVal folder As String, ByVal muster As String, ByVal ebenen As Integer, ByVal l As List(Of String))
-        For Each f As String In Directory.GetFiles(folder)
+    Private Sub collectFiles(ByVal folder As String, ByVal muster As String, ByVal ebenen As Integer, ByVal mitOrdnern As Boolean, ByVal l As List(Of String))
+        Dim files() As String = Directory.GetFiles(folder)
+        Array.Sort(files, StringComparer.OrdinalIgnoreCase)
+        For Each f As String In files
             If LCase(Path.GetFileName(f)) Like muster Then l.Add(f)
         Next
-        If ebenen = 0 Then Exit Sub
-        For Each d As String In Directory.GetDirectories(folder)
-            collectFiles(d, muster, ebenen - 1, l)
+        If ebenen = 0 And Not mitOrdnern Then Exit Sub
+        Dim dirs() As String = Directory.GetDirectories(folder)
+        Array.Sort(dirs, StringComparer.OrdinalIgnoreCase)
+        For Each d As String In dirs
+            If mitOrdnern AndAlso LCase(Path.GetFileName(d)) Like muster Then l.Add(d & "\")
+            If ebenen <> 0 Then collectFiles(d, muster, ebenen - 1, mitOrdnern, l)
         Next
     End Sub
 

@@ -168,7 +168,7 @@ Partial Public Class Form1
 					Case 1
 						CalcStr = CalcStr & CalculateAmsler_2(AmslerBezierFeldHrA, AmslerBezierFeldVrA, scotomaRA, scotomaRA_Meta, myTxt, cbHori.Checked, cbVert.Checked, CheckBox1.Checked, True, True, iz, theRet)
 					Case Else
-						CalcStr = CalcStr & CalculateAmsler_3(AmslerBezierFeldHrA, AmslerBezierFeldVrA, scotomaRA, scotoma_Meta, myTxt, cbHori.Checked, cbVert.Checked, False, True, True, iz, theRet)
+						CalcStr = CalcStr & CalculateAmsler_3(AmslerBezierFeldHrA, AmslerBezierFeldVrA, scotomaRA, scotomaRA_Meta, myTxt, cbHori.Checked, cbVert.Checked, False, True, True, iz, theRet)
 				End Select
 				CalcStr = CalcStr & vbNewLine
 			End If
@@ -214,13 +214,13 @@ Partial Public Class Form1
 			initAmslerBezier(Me, , , 2)
 			CalibrationMode = False
 			DrawAmsler(Me, PicB1, cbHori.Checked, cbVert.Checked, CheckBox1.Checked, TreeView1)
-			' When a separate local ini file is used, Yes writes the value and makes the extra
-			' call, No writes only the value, and Cancel saves nothing. With a single ini file the
-			' value is always written.
+			' When a separate local ini file is used, Yes stores the value in the shared iniFile and
+			' removes the local entry, No stores it only locally, and Cancel saves nothing. With a
+			' single ini file the value is always written.
 			If localinifile <> iniFile Then
 				ret = MsgBox_(mellanoFontMSG, St(16) & vbLf & "x: " & MouseCalibX & " / y: " & MouseCalibY & vbLf & St(17), MsgBoxO, MessageBoxButtons.YesNoCancel, " ", MessageBoxIcon.Question)
 				If ret = MsgBoxResult.Yes Then
-					WriteToIniFile(localinifile, "System", "MouseCalibration", CStr(MouseCalibX) & "," & CStr(MouseCalibY))
+					WriteToIniFile(iniFile, "System", "MouseCalibration", CStr(MouseCalibX) & "," & CStr(MouseCalibY))
 					WriteToIniFile(localinifile, "System", "MouseCalibration", "", , True)
 				ElseIf ret = MsgBoxResult.No Then
 					WriteToIniFile(localinifile, "System", "MouseCalibration", CStr(MouseCalibX) & "," & CStr(MouseCalibY))

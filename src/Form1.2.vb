@@ -322,12 +322,12 @@ Partial Public Class Form1
 
 1744:    WriteLog("InitializeComponents done: ", 900, 0, 0, True)
 
-         addCymeliaControls(Me)
+         addMacuFixControls(Me)
 
          Dim maxPointer = -1
          Dim combo_Source = New Dictionary(Of String, String)()
 
-         If FolderEx(MyDocFolder & "CymeLia1b\") Then
+         If FolderEx(MyDocFolder & macuFolder1) Then
 1752:       combo_Source.Add("1", St(416))
             If maxPointer = -1 Then
                maxPointer = 0
@@ -335,7 +335,7 @@ Partial Public Class Form1
          Else
 1753:       combo_Source.Add("-1", St(416))
          End If
-         If FolderEx(MyDocFolder & "CymeLia1h\") Then
+         If FolderEx(MyDocFolder & macuFolder1h) Then
 1754:       combo_Source.Add("2", St(417))
             If maxPointer = -1 Then
                maxPointer = 1
@@ -343,7 +343,7 @@ Partial Public Class Form1
          Else
             combo_Source.Add("-2", St(417))
          End If
-         If FolderEx(MyDocFolder & "CymeLia1v\") Then
+         If FolderEx(MyDocFolder & macuFolder1v) Then
 1755:       combo_Source.Add("3", St(418))
             If maxPointer = -1 Then
                maxPointer = 2
@@ -819,13 +819,13 @@ Partial Public Class Form1
             End If
 
             If AvailFunct(2) Then
-               If Not FolderEx(MyDocFolder & "CymeLia1b\") Then
-                  If FolderEx(App_Path() & "CymeLia1b\") Then
-                     CreateDir(MyDocFolder & "CymeLia1b\")
-                     CopyFolder(App_Path() & "CymeLia1b\", MyDocFolder & "CymeLia1b\")
+               If Not FolderEx(MyDocFolder & macuFolder1) Then
+                  If FolderEx(App_Path() & macuFolder1) Then
+                     CreateDir(MyDocFolder & macuFolder1)
+                     CopyFolder(App_Path() & macuFolder1, MyDocFolder & macuFolder1)
                   End If
                End If
-               getGraphicsCymeLia(Me)
+               getGraphicsMacuFix(Me)
             End If
 
          End If

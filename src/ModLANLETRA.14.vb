@@ -226,8 +226,9 @@ Partial Module ModLANLETRA
                             Dim r2 As New Region(gP(cy))
                             reg.Intersect(r2)
                             ' Anzahl Quadrate im Schnittbereich
-                            scans = reg.GetRegionScans(mygraphics.Transform)
+                            scans = reg.GetRegionScans(New Matrix())
                             gscans = scans.Length
+                            a = 0
                             If gscans > 0 Then
                                 For i = 0 To UBound(scans)
                                     a = a + scans(i).Height * scans(i).Width

@@ -5,7 +5,7 @@ Partial Module ModLANLETRA
         Dim h As String = ""
         Dim MyHelp As frmWebHelp
         Select Case was
-            Case "lblinfo"
+            Case "lblInfo1"
                 h = "======" & Sh(198) & "======" & vbLf & Sh(199) & vbLf
         End Select
         h = BasicFunc.cvtWiki2html(h)

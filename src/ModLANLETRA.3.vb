@@ -63,7 +63,7 @@ Partial Module ModLANLETRA
 
         inclsub = CBool(ReadFromIniFile(iniFile, "View", "InclSub", "False", IniRetVal.Logisch))
         ShowGesIndex = CBool(ReadFromIniFile(localinifile, "View", "GesIndex", "False", IniRetVal.Logisch))
-        ShowAllFiles = CBool(ReadFromIniFile(iniFile, "View", "ShowAllinTree", "False", IniRetVal.Logisch))
+        ShowAllFiles = CBool(ReadFromIniFile(localinifile, "View", "ShowAllinTree", "False", IniRetVal.Logisch))
 
         SelLineBehave = CBool(ReadFromIniFile(localinifile, "View", "SelectALine", "False", IniRetVal.Logisch))
         SelLineThick = CSng(ReadFromIniFile(localinifile, "View", "SelectLineThickness", "1", IniRetVal.ZahlInt))
@@ -148,7 +148,7 @@ Partial Module ModLANLETRA
         MouseCalibY = 0
 
         If iniFile <> localinifile Then
-            tmpStr = cvtNothingStr(CStr(ReadFromIniFile(localinifile, "System", "MouseCalibration", "", IniRetVal.Text)))
+            tmpStr = cvtNothingStr(CStr(ReadFromIniFile(iniFile, "System", "MouseCalibration", "", IniRetVal.Text)))
             If tmpStr.Length > 0 Then
                 arrTemp = Split(tmpStr, ",")
                 ' A single value sets only X and resets Y to 0. For "12,-3", X is 12 and Y is -3.

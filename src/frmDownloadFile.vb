@@ -100,7 +100,7 @@ Public Class frmDownloadFile
     End Sub
 
     Private Sub Form_Resize()
-        Dim winsizepos As Rectangle = GetWinSizePos("WizardWin", "WinSize", "10,10,350,600")
+        Dim winsizepos As Rectangle = GetWinSizePos("DownloadWin", "WinSize", "10,10,350,600")
         Me.Top = winsizepos.Top
         Me.Left = winsizepos.Left
         Me.Width = winsizepos.Width

@@ -1,5 +1,5 @@
 #!/bin/bash
-# Stand-in starter for the devices: the distance sensor and the GSM modem on pseudo-terminals (socat), and Debian's CUPS with a PDF printer "PDF" (cups-pdf, files in /var/spool/cups-pdf/<user>); installs what is missing (Debian, as root); idempotent.
+# Stand-in starter for the devices: the distance sensor and the GSM modem on pseudo-terminals (socat; Mono's System.dll is pointed at devices/ptyserial.c so SerialPort can open them), and Debian's CUPS with a PDF printer "PDF" (cups-pdf, files in /var/spool/cups-pdf/<user>); installs what is missing (Debian, as root); idempotent.
 set -e
 HERE="$(cd "$(dirname "$0")" && pwd)"
 DEV=/var/lib/lanletra-stubs/devices

@@ -55,7 +55,7 @@ Public Class DevicesTests
         SelPrinter = "PDF"
         Dim ps As New Printing.PrinterSettings With {.PrinterName = "PDF"}
         Assert.Equal("A4", ps.PaperSizes(SelPrinterPageSizesExist("A4", True)).PaperName)
-        Assert.StartsWith("A4", ps.PaperSizes(SelPrinterPageSizesExist("a4", False)).PaperName)
-        Assert.Equal(0, SelPrinterPageSizesExist("NoSuchPaper", False))
+        Assert.Equal("B5 (ISO)", ps.PaperSizes(SelPrinterPageSizesExist("b5", False)).PaperName)
+        Assert.Equal(0, SelPrinterPageSizesExist("B5", True))
     End Sub
 End Class
