@@ -13,7 +13,8 @@ Partial Public Module BasicFunc
     Public EigeneDateienPfad As String = ""
     Public TempDir As String = ""
     Public freeOnLogDisc As Double = 0
-    Public Const htmlCrLf As String = "<br>" & vbCrLf
+    ' Line break of mail bodies handed to CreateEmail, which URL-encodes the body itself.
+    Public Const htmlCrLf As String = vbCrLf
     ' Stands for "@" in the stored mail address (it is also part of file names).
     Public Const at As String = "_at_"
 
@@ -201,10 +202,10 @@ Partial Public Module BasicFunc
                 Return False
             Case IniRetVal.ZahlInt
                 If Trim(value).Length = 0 Then value = defaultValue
-                Return CInt(Val_(value, True, True, False))
+                Return CInt(Fix(Val_(value, True, False, False)))
             Case IniRetVal.ZahlLong
                 If Trim(value).Length = 0 Then value = defaultValue
-                Return CLng(Val_(value, True, True, False))
+                Return CLng(Fix(Val_(value, True, False, False)))
             Case IniRetVal.ZahlDouble
                 If Trim(value).Length = 0 Then value = defaultValue
                 Return Val_(value, True, False, False)
@@ -499,15 +500,18 @@ Partial Public Module BasicFunc
         Return clsCrypto.CreateSHA256Hash(b)
     End Function
 
+    ''' <summary>Characters outside ASCII (umlauts) as HTML entities; the markup stays as it is.</summary>
     Public Function cvtTxt2html(ByVal s As String) As String
-        s = Net.WebUtility.HtmlEncode(cvtNothingStr(s))
-        Return Replace(Replace(s, vbCrLf, vbLf), vbLf, "<br>" & vbLf)
+        Dim sb As New StringBuilder
+        For Each c As Char In cvtNothingStr(s)
+            If AscW(c) > 127 Then sb.Append("&#" & AscW(c) & ";") Else sb.Append(c)
+        Next
+        Return sb.ToString
     End Function
 
+    ''' <summary>HTML entities (&amp;amp; &amp;ouml; &amp;#252; ...) back to characters.</summary>
     Public Function cvtHtml2Txt(ByVal s As String) As String
-        s = cvtNothingStr(s)
-        s = Text.RegularExpressions.Regex.Replace(s, "<br\s*/?>", vbCrLf, Text.RegularExpressions.RegexOptions.IgnoreCase)
-        Return Net.WebUtility.HtmlDecode(s)
+        Return Net.WebUtility.HtmlDecode(cvtNothingStr(s))
     End Function
 
     ''' <summary>Wiki text to HTML: ====== headings ======, **bold**, //italic//, line breaks.</summary>
@@ -549,16 +553,19 @@ Partial Public Module BasicFunc
 
 #Region "Strings and arrays"
     ''' <summary>
-    ''' Val for program texts: KommaIstDezimal reads "1,5" as 1.5; nurGanzzahl cuts the decimals;
-    ''' mitTausender drops "." thousands separators first ("1.000,5").
+    ''' Val for program texts: KommaIstDezimal reads "1,5" as 1.5; textDavorUeberspringen starts
+    ''' at the first number (": 0,3 deg" gives 0.3, a name without digits 0); mitTausender
+    ''' drops "." thousands separators first ("1.000,5").
     ''' </summary>
-    Public Function Val_(ByVal s As Object, Optional ByVal KommaIstDezimal As Boolean = True, Optional ByVal nurGanzzahl As Boolean = False, Optional ByVal mitTausender As Boolean = False) As Double
+    Public Function Val_(ByVal s As Object, Optional ByVal KommaIstDezimal As Boolean = True, Optional ByVal textDavorUeberspringen As Boolean = False, Optional ByVal mitTausender As Boolean = False) As Double
         Dim t As String = Trim(cvtNothingStr(s))
         If mitTausender Then t = Replace(t, ".", "")
         If KommaIstDezimal Then t = Replace(t, ",", ".")
-        Dim v As Double = Val(t)
-        If nurGanzzahl Then v = Fix(v)
-        Return v
+        If textDavorUeberspringen Then
+            Dim m = Text.RegularExpressions.Regex.Match(t, "[-+]?\.?[0-9]")
+            t = If(m.Success, t.Substring(m.Index), "")
+        End If
+        Return Val(t)
     End Function
 
     Public Function Left_(ByVal s As String, ByVal n As Integer) As String
@@ -942,11 +949,16 @@ Partial Public Module BasicFunc
     ''' <summary>Path of a special folder; anlegen creates it, mitSlash ends it with a separator.</summary>
     Public Function GetSpecialFolder(ByVal csidl As CSIDLS, Optional ByVal anlegen As Boolean = False, Optional ByVal mitSlash As Boolean = False) As String
         Dim p As String
+        ' On Unix the documents are the home folder; HOME is read now (GetFolderPath keeps the
+        ' value from the process start).
+        Dim home As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+        If Path.DirectorySeparatorChar = "/"c AndAlso Len(Environment.GetEnvironmentVariable("HOME")) > 0 Then home = Environment.GetEnvironmentVariable("HOME")
         Select Case csidl
             Case CSIDLS.CSIDL_DOWNLOADS
-                p = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "Downloads")
+                If Path.DirectorySeparatorChar <> "/"c Then home = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
+                p = Path.Combine(home, "Downloads")
             Case Else
-                p = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+                p = home
         End Select
         If anlegen AndAlso Not Directory.Exists(p) Then Directory.CreateDirectory(p)
         If mitSlash Then p = AddSlash(p, False, "\", True)

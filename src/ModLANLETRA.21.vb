@@ -28,9 +28,17 @@ Partial Module ModLANLETRA
                 MaxAnzFelder = CInt(mussINInt(CDbl(ReadFromIniFile(localinifile, "View", "AmslerLines", CStr(maximalesGesichtsfeld), IniRetVal.ZahlInt)),
                                               minimalesGesichtsfeld, maximalesGesichtsfeld))
             End If
+            Dim alteAnzahl As Integer = UBound(AmslerBezierFeldH, 1) + 1
             AnzFelder = MaxAnzFelder
             AFeldBreite = AFeldDim / AnzFelder
             redimAmslerField(AnzFelder)
+            ' A new line count empties the arrays (ReDim): they get the straight grid of that size,
+            ' as does a grid that holds nothing yet (DrawAmsler's test: first control point 0).
+            If alteAnzahl <> AnzFelder Or AmslerBezierFeldH(1, 1, 0).X = 0 Then
+                setStraightLines(AmslerBezierFeldH, AmslerBezierFeldV, -1, -1)
+                setStraightLines(AmslerBezierFeldHlA, AmslerBezierFeldVlA, -1, -1)
+                setStraightLines(AmslerBezierFeldHrA, AmslerBezierFeldVrA, -1, -1)
+            End If
         Catch ex As Exception
             WriteLog("ModLANLETRA.initAmslerFieldDim: " & ex.StackTrace & vbCrLf & ex.Message, logmode, 0, 0, True)
         End Try
@@ -597,6 +605,8 @@ Partial Module ModLANLETRA
     ' Class (row number from the file name) of each loaded card picture, parallel to bitMapsMacuFix.
     Private MfBildKlasse() As Integer
     Private MfLaeuft As Boolean = False
+    ' The window of the running test, for the answer buttons.
+    Private MfForm As Form1
 
     ''' <summary>
     ''' Creates the answer buttons (maxButtons, laid out by Form1Resize) and puts them and the
@@ -604,7 +614,9 @@ Partial Module ModLANLETRA
     ''' </summary>
     Public Sub addMacuFixControls(ByRef frm As Form1)
         Try
-            If myMacuFixButtons Is Nothing Then MacufixErzeugeButtons()
+            ' Controls of a closed window are disposed with it: a new window gets new ones.
+            If myMacuFixButtons Is Nothing OrElse myMacuFixButtons(0).IsDisposed Then MacufixErzeugeButtons()
+            If MfproBarTimer.IsDisposed Then MfproBarTimer = New MyProgressBar
             For Each b As Button In myMacuFixButtons
                 If Not frm.Controls.Contains(b) Then frm.Controls.Add(b)
                 b.Visible = (PrgMode = 3)
@@ -706,10 +718,9 @@ Partial Module ModLANLETRA
                 Exit Sub
             End If
 
-            If bitMapsMacuFix Is Nothing Or MfBildKlasse Is Nothing Or MfWelcheWieOft0 Is Nothing Then
-                getGraphicsMacuFix(frm)
-                If bitMapsMacuFix Is Nothing Then Exit Sub
-            End If
+            ' The cards are loaded by getGraphicsMacuFix (start-up with AvailFunct(2), card set
+            ' choice); without them there is nothing to show.
+            If bitMapsMacuFix Is Nothing Or MfBildKlasse Is Nothing Or MfWelcheWieOft0 Is Nothing Then Exit Sub
             Array.Clear(MfErgebnisse, 0, MfErgebnisse.Length)
             Array.Clear(MfErgebnis_Klassen, 0, MfErgebnis_Klassen.Length)
             Array.Clear(Mfreakt, 0, Mfreakt.Length)
@@ -722,6 +733,7 @@ Partial Module ModLANLETRA
             MfKlasse0 = MfimgNoYStandard
             MfKlasse1 = Math.Min(MfImgY, MfKlasse0 + startclassDiff)
             MfLaeuft = True
+            MfForm = frm
             frm.btnStart.Text = St(260)
             SetChangeControls(frm, False)
             frm.btnStart.Enabled = True
@@ -787,7 +799,7 @@ Partial Module ModLANLETRA
             If Not MfLaeuft Or MfCardcounter < 0 Then Exit Sub
             If MfErgebnisse(MfCardcounter) <> 0 Then Exit Sub
             Dim idx As Integer = CInt(CType(sender, Button).Tag)
-            Dim frm As Form1 = CType(CType(sender, Button).FindForm(), Form1)
+            Dim frm As Form1 = MfForm
             Mfreakt(MfCardcounter) = GetTickCount() - MfProBarTicks
             MacuFixCalcReactMiddle()
             If MfCard_Klassen(MfCardcounter, idx) = MfErgebnis_Klassen(MfCardcounter) And MfKlasse0 <> MfErgebnis_Klassen(MfCardcounter) Then

@@ -596,6 +596,8 @@ ErrorHandler:
 110:    BezierP(3).X = P(3).X
 120:    BezierP(3).Y = P(3).Y
 130:    mygr.SmoothingMode = SmoothMode
+        ' A curve of four equal points (a grid not yet laid out) draws nothing, and Mono's cairo aborts on it.
+        If BezierP(0) = BezierP(1) AndAlso BezierP(1) = BezierP(2) AndAlso BezierP(2) = BezierP(3) Then Exit Sub
 
 140:    If thickness = normThickness Then
 150:        mygr.DrawBezier(myBezPen, BezierP(0), BezierP(1), BezierP(2), BezierP(3))

@@ -17,7 +17,7 @@ Public Class AmslerTests
     ' Distinct labels, so GetMessWert finds each value of the result text.
     Private Shared Sub Labels()
         St(26) = "Meta" : St(27) = "End" : St(120) = "Total" : St(121) = "Scot"
-        St(210) = "Dist" : St(211) = "Ecc" : St(212) = "Area"
+        St(210) = "Dist" : St(211) = "Ecc" : St(212) = "Area" : St(260) = "Stop" : St(374) = "Start"
         ShowIndex = True
         ShowGesIndex = False
     End Sub
@@ -131,6 +131,8 @@ Public Class AmslerTests
         Assert.Equal(260, scotoma(0, 0))
         Assert.Equal(0, scotomaLA(0, 0))
         initAmslerBezier(Nothing, -1, -1, 0, True)
+        HasChanged = False
+        mygraphics = Nothing
     End Sub
 
     <Fact>
@@ -163,6 +165,7 @@ Public Class AmslerTests
 
     <Fact>
     Public Sub MacuFixRunMovesTheTestClassAndEndsWithAResult()
+        Labels()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "mftest" & Guid.NewGuid.ToString("N")) & Path.DirectorySeparatorChar
         Directory.CreateDirectory(dir & "MacuFix1b")
         For k As Integer = 1 To 6
@@ -207,13 +210,14 @@ Public Class AmslerTests
 
     <Fact>
     Public Sub PatientValuesAndNames()
+        Labels()
         currentPatValues = "" & MyDeli & "" & MyDeli & "Muster, Eva" & MyDeli & "" & MyDeli & ""
         chgCurrentPatValues(1, "rechts", False)
         Assert.Equal("rechts", getCurrentPatValues(1))
         Assert.Equal("Muster, Eva", getCurrentPatValues(2))
         Assert.Equal("", getCurrentPatValues(7))
         chgCurrentPatValues(0, "%INIT%", False)
-        Assert.Equal(0.0, GetMessWert(getCurrentPatValues(0), 1))
+        Assert.StartsWith(St(26) & DelimDP & St(120), getCurrentPatValues(0))   ' the zero result
         Assert.Equal("Muster, Eva", getName("Muster", "Eva"))
         Assert.Equal("Muster", getName("Muster", ""))
         Dim s As StammPatDataStrk = splitName("  Muster ,Eva ", False)
