@@ -343,9 +343,12 @@ Partial Public Module BasicFunc
     ''' <summary>
     ''' The OS version as one number: major, minor and build written one after the other, e.g.
     ''' 6.3.9600 gives 639600 and 10.0.19045 gives 10019045. OSName gets the version text.
+    ''' Off Windows (Mono) the version is the kernel's, which the Windows thresholds (lWinOSThres,
+    ''' 10000000) would take for an old Windows: there it counts as the first Windows 10, 10.0.10240.
     ''' </summary>
     Public Function GetOSVersion(ByRef OSName As Object) As Long
         Dim v As Version = Environment.OSVersion.Version
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then v = New Version(10, 0, 10240)
         OSName = Environment.OSVersion.VersionString
         Return CLng(v.Major & v.Minor & Math.Max(v.Build, 0))
     End Function

@@ -7,7 +7,7 @@ Partial Public Module BasicFunc
         Try
             Dim uri As String = "mailto:" & mailTo & "?subject=" & System.Uri.EscapeDataString(subject) & "&body=" & System.Uri.EscapeDataString(body)
             If attachment.Length > 0 Then uri &= "&attachment=" & System.Uri.EscapeDataString(attachment)
-            Process.Start(uri)
+            clsUpdate.Execute(uri)
             Return True
         Catch ex As Exception
             WriteLog("BasicFunc.CreateEmail: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)

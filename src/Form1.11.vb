@@ -245,7 +245,7 @@ err_:
             GetAsyncKeyState_(VK_ESCAPE)
             GetAsyncKeyState_(VK_ESCAPE)
             ScreenMousePointer(Me, MousePointer.hourglass)
-            Dim f As New Grafik3D
+            Dim f As Object = NewGrafik3D()
             Dim I As Integer = 0
             If Not IsNothing(TreeView1.SelectedNode) Then
                 arrTmp = Split(TreeView1.SelectedNode.FullPath.ToString, "\")
@@ -269,6 +269,11 @@ err_:
         End Try
 
     End Sub
+
+    ' Grafik3D needs WPF: built in its own method, a missing WPF fails this call inside the callers' Try.
+    Private Function NewGrafik3D() As Object
+        Return New Grafik3D
+    End Function
 
     Private Sub StartGrafik3dThread()
         Dim Grafik3D1 As New Grafik3D

@@ -59,11 +59,11 @@ Partial Public Class Form1
     End Sub
 
     Private Sub TicketSysToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles TicketSysToolStripMenuItem.Click
-        System.Diagnostics.Process.Start(TicketsystemURL)
+        clsUpdate.Execute(TicketsystemURL)
     End Sub
 
     Private Sub FAQToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FAQToolStripMenuItem.Click
-        System.Diagnostics.Process.Start(FAQsystemURL)
+        clsUpdate.Execute(FAQsystemURL)
     End Sub
 
 
@@ -538,7 +538,7 @@ Partial Public Class Form1
 
     Private Sub PBLogoMellano_Click(sender As System.Object, e As System.EventArgs) Handles PBLogoMellano.Click
         Dim vURL As String = mellanoURL
-        System.Diagnostics.Process.Start(vURL)
+        clsUpdate.Execute(vURL)
     End Sub
 
     Private Sub cbHori_Keyup(sender As Object, e As KeyEventArgs) Handles cbHori.KeyUp

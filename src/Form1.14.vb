@@ -69,7 +69,7 @@ Partial Public Class Form1
                         ' text is empty and no mail goes out.
                         RtfTxt = rtf2h.plain
                         If RtfTxt.Length > 0 Then ' Mail-Text OK
-                            sResult = clsNetwork.SendMailext(MyMailAddress, mData.EMail, "", "", "Subject", RtfTxt, Nothing, _
+                            sResult = clsNetwork.SendMailext(Replace(MyMailAddress, "_at_", "@"), mData.EMail, "", "", "Subject", RtfTxt, Nothing, _
                                                           MyMailHost, MyMailPort, MyMailUser, _
                                                           MyMailPwd, MyMailSSL, 30000)
                             ' An empty result string from SendMailext means the mail was sent.
@@ -274,18 +274,9 @@ Err_:
 
         frm2.ay = startPage
         Try
-            Dim thread2 As _
-                System.Threading.Thread = New _
-                System.Threading.Thread(AddressOf frm2.az)
-
-            ' The setup form is a Windows Forms dialog, so its thread must be STA.
-            thread2.SetApartmentState(System.Threading.ApartmentState.STA)
-            thread2.Start()
-            ' The caller waits here, polling once a second, until the setup dialog on the other
-            ' thread has closed.
-            While thread2.IsAlive
-                Pause2(1000)
-            End While
+            ' Windows Forms on a second thread race under Mono: the modal setup dialog runs on the
+            ' caller's (UI) thread, and the caller waits until it has closed.
+            frm2.az()
         Catch ex As Exception
             WriteLog("Form1.sendfrmSetup2Thread: " & ex.StackTrace & ControlChars.CrLf & ex.Message, logmode, 0, 0, True)
         End Try
@@ -432,7 +423,7 @@ Err_:
     Private Sub HelpVideosToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HelpVideosToolStripMenuItem.Click
         ' The page is only opened when a connection is available. Otherwise a message is shown.
         If clsNetwork.IsConnectionAvailable(True) Then
-            System.Diagnostics.Process.Start(VideosURL)
+            clsUpdate.Execute(VideosURL)
         Else ' Kein Internet verfügbar
             MsgBox_(mellanoFontMSG, St(290), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Asterisk, 0)
         End If
@@ -440,7 +431,7 @@ Err_:
 
     Private Sub HelpDSGVOToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HelpDSGVOToolStripMenuItem.Click
         If clsNetwork.IsConnectionAvailable(True) Then
-            System.Diagnostics.Process.Start(FormsURL)
+            clsUpdate.Execute(FormsURL)
         Else ' Kein Internet verfügbar
             MsgBox_(mellanoFontMSG, St(290), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Asterisk, 0)
         End If

@@ -28,7 +28,7 @@ Partial Public Class Form1
     ''' 
     ''' Beschreibung: Macufix-Selection - Buttons
     ''' </summary>
-    Private Sub cmbFormat_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs)
+    Private Sub cmbFormat_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) Handles cmbFormat.DrawItem
 
         Dim itText As String
         Dim itKey As String
@@ -62,7 +62,7 @@ Partial Public Class Form1
     ''' 
     ''' Beschreibung: MacuFix-Format wählen
     ''' </summary>
-    Private Sub cmbFormat_SelectedIndexChanged(sender As Object, e As System.EventArgs)
+    Private Sub cmbFormat_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
 
         Dim itKey As String
         Dim itText As String

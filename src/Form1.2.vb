@@ -476,7 +476,7 @@ Partial Public Class Form1
                   End If
 
 2680:             If MsgRet = MsgBoxResult.Yes Then
-2690:                If ChangePwd() Then
+2690:                If ChangePwd() = 0 Then
                         MsgBox_(mellanoFontMSG, St(426), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
                      End If
                   ElseIf MsgRet = MsgBoxResult.No Then
@@ -513,7 +513,7 @@ Partial Public Class Form1
 
          logmode = dLogMode
          WriteLog("Login done", 0, 0, 0, True)
-         If AvailFunct(0) Or AvailFunct(2) Then  ' Prof-Lizenz bzw. Hostname bereits registriert
+         If AvailFunct(0) Then  ' Prof-Lizenz (AvailFunct(2) is set for every start above, it would always lock the menu)
 2850:       PutSerialToolStripMenuItem.Enabled = False
          Else    ' Testlizenz oder Prof-Lizenz aber noch nicht in die Datenbank eingetragen
 2860:       PutSerialToolStripMenuItem.Enabled = True
@@ -524,6 +524,11 @@ Partial Public Class Form1
          End If
 
 2880:    ReadIniValues()
+         ' Screen resolution: ppix/ppiy are pixels per cm (dpi / cm1Zoll), for calcDistance.
+         Using bm As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bm)
+            iXdpi = CInt(g.DpiX) : iYdpi = CInt(g.DpiY)
+         End Using
+         ppix = CSng(iXdpi / cm1Zoll) : ppiy = CSng(iYdpi / cm1Zoll)
 
 2890:    PatientenMailHolenToolStripMenuItem.Enabled = Not autoMailImport
 

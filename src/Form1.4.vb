@@ -175,7 +175,7 @@ ende:
 #End Region
 
 #Region "Form Geometry"
-    Private Sub Form1_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
+    Private Sub Form1_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp, PicB1.KeyUp
         Form1__KeyUp(Me, sender, e, MousePosition, MsgBoxO)
     End Sub
 

@@ -197,7 +197,7 @@ ErrorHandler:
 50:         NewGraphics.DrawImageUnscaled(image, Point.Empty)
 60:         NewGraphics.Dispose()
 
-70:         NewBitmap.Save(filename, ImageFormat.Jpeg)
+70:         NewBitmap.Save(filename.Replace("\"c, Path.DirectorySeparatorChar), ImageFormat.Jpeg)
 80:         NewBitmap.Dispose()
         End If
         ' Placed before the label so the normal path does not run into the handler.

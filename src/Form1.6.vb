@@ -509,7 +509,7 @@ ErrorHandler:
 
         Try
             Dim strKey As String
-            Dim f As Grafik3D
+            Dim f As Object
             Dim strTemp() As String
 
 10:         ScreenMousePointer(Me, MousePointer.hourglass)
@@ -559,7 +559,7 @@ ErrorHandler:
                     LA.Checked = True
                 End If
 
-180:            f = New Grafik3D
+180:            f = NewGrafik3D()
 190:            strTemp = Split(TreeView1.SelectedNode.FullPath.ToString, "\")
 
 200:            f.Text = ""

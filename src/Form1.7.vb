@@ -156,7 +156,8 @@ Err_:
         End If
 
 60:
-        ' With nothing selected, the actions that need a node are disabled.
+        ' With nothing selected, the actions that need a node are disabled; a selected node enables them again.
+        FeldLadenToolStripMenuItem.Enabled = True : PatientenAuswertenToolStripMenuItem.Enabled = True
         If TreeView1.SelectedNode Is Nothing Then
 70:
             FeldLadenToolStripMenuItem.Enabled = False

@@ -21,7 +21,7 @@ Partial Public Class Form1
 
     Private Sub chgPasswordToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles chgPasswordToolStripMenuItem.Click
         If kontextHilfe Then Exit Sub
-        If ChangePwd() Then
+        If ChangePwd() = 0 Then
             MsgBox_(mellanoFontMSG, St(426), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
         End If
     End Sub

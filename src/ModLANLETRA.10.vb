@@ -508,17 +508,21 @@ Partial Module ModLANLETRA
             WriteLog("error in Amsler.SaveFile: " & ex.StackTrace & vbCrLf & ex.Message, logmode, Err.Number, 0, True)
         Finally
 
-            ' On failure the save is repeated under FiNaNoDialog plus a serial number. When that
-            ' succeeds, the new file is locked, the file under the original name is deleted and
-            ' dropped from the network ini, and LastLoadFiNa points at the new name.
-            If Not SaveSuccessful Then
+            ' On a failed write the save is repeated once under FiNaNoDialog plus a serial number
+            ' (never for a save the licence refused). When that succeeds, the new file is locked,
+            ' the file under the original name is deleted and dropped from the network ini, and
+            ' LastLoadFiNa points at the new name.
+            Static saveRetry As Boolean
+            If Not SaveSuccessful AndAlso AvailFunct(0) AndAlso Not saveRetry Then
                 ' alternative pathes
                 strFinal = AddLfdNr2Filename(FiNaNoDialog, 3, 1, "_", "")
                 ' The nested SaveFile would return at once through the saveActive guard at the
                 ' top, so the flag is cleared before retrying under the numbered name.
                 saveActive = False
                 If FolderEx(MyDocFolder) Then
+                    saveRetry = True
                     SaveSuccessful = SaveFile(frm, cmbPatText, strFinal, KillExistFile, bUpdateTreeView, PatientenName, ArrayCopy, FileDate, otherkeyword)
+                    saveRetry = False
                     If Not SaveSuccessful Then
                         ' The message is shown only when overwriting was requested.
                         If KillExistFile Then
@@ -533,7 +537,7 @@ Partial Module ModLANLETRA
                 Else
                     MsgBox_(mellanoFontMSG, St(224), frm, MessageBoxButtons.OK, " ", MessageBoxIcon.Error, 0)
                 End If
-            Else
+            ElseIf SaveSuccessful Then
                 ' Only a successful save writes the protocol record.
                 writeReportRecord(ProtocolFile, currentPatValues, ByteArray2TextString(aesKey, 1, CodePages.UTF8), 0)
             End If

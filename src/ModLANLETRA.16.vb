@@ -77,6 +77,7 @@ Partial Module ModLANLETRA
 
 		If e.Button = Windows.Forms.MouseButtons.Left Then
 			iXMPmax = iX
+			iXmax = iX
 			iYmax = iY
 			Dim ptm As System.Drawing.Point
 			ptm.X = iX

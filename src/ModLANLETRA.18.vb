@@ -310,8 +310,8 @@ Module ModLANLETRA
         Dim tsl As String
         tsl = frm.ToolStripStatusLabel1.Text
         frm.ToolStripStatusLabel1.Text = "Get MacuFix graphics ..."
-        ' At least five images are required; otherwise the run is flagged with Abbruch and the
-        ' counters are not resized.
+        ' At least five images are required; otherwise nothing is loaded and the counters are not
+        ' resized (no Abbruch here: left set, it stopped the grid drawing and the tree update).
         If FilesImgY.Length > 4 Then
             Dim tmpAr() As String
             Dim act As String
@@ -356,7 +356,6 @@ Module ModLANLETRA
                 Next
             End If
             MsgBox_(mellanoFontMSG, "No file found (*.jpg) in " & vbLf & MyDocFolder & MfusedFolder, frm, MessageBoxButtons.OK, St(39), MessageBoxIcon.Hand, 0)
-            Abbruch = True
             Exit Sub
         End If
         ' ReDim to MfImgY gives MfImgY + 1 slots, indices 0 to MfImgY, so the highest row number

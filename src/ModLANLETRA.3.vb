@@ -43,7 +43,7 @@ Partial Module ModLANLETRA
         MyMailUser = cvtNothingStr(CStr(ReadFromIniFile(localinifile, "System", "MyMailUser", "", IniRetVal.Text)))
         ' aesKey must be filled before this call, because its text form is passed to the reader
         ' for this key only.
-        MyMailPwd = cvtNothingStr(CStr(ReadFromIniFile(localinifile, "System", "MyMailPwd", "", IniRetVal.Text, ByteArray2TextString(aesKey))))
+        MyMailPwd = cvtNothingStr(CStr(ReadFromIniFile(localinifile, "System", "MyMailPwd", "", IniRetVal.Text, ByteArray2TextString(aesKey, 1, CodePages.UTF8))))
 
         MyMailSSL = CBool(ReadFromIniFile(localinifile, "System", "MyMailSSL", "True", IniRetVal.Logisch))
         MyIMAPSSL = CBool(ReadFromIniFile(localinifile, "System", "MyIMAPSSL", "True", IniRetVal.Logisch))
@@ -77,7 +77,8 @@ Partial Module ModLANLETRA
         Else
             ClickSensitivity = 0.1
         End If
-        bWatchDistance = CBool(ReadFromIniFile(localinifile, "Spacing", "Watch", "False", IniRetVal.Logisch))
+        ' The settings' "use the distance sensor" (Properties: [Spacing] Automatic) lets cbWatchDistance start the watch.
+        bWatchDistance = CBool(ReadFromIniFile(localinifile, "Spacing", "Automatic", "False", IniRetVal.Logisch))
         bAutoSpacing = CBool(ReadFromIniFile(localinifile, "Spacing", "Automatic", "False", IniRetVal.Logisch))
         SpacingTolYellow = CInt(ReadFromIniFile(localinifile, "Spacing", "SpacingYellow", "30", IniRetVal.ZahlInt))
         SpacingTolRed = CInt(ReadFromIniFile(localinifile, "Spacing", "SpacingRed", "50", IniRetVal.ZahlInt))

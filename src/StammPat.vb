@@ -497,9 +497,9 @@ Public Class StammPat
                 sDt.KdNr = cvtNothingStr(sDt.KdNr)
             End If
 
-            ' Without a tree node that names a number there is nothing to save. Exit Sub still
-            ' passes through Finally, so the pointer is reset.
-            If sDt.KdNr.Length = 0 Then Exit Sub
+            ' Without a tree node that names a number and without a name there is nothing to save.
+            ' Exit Sub still passes through Finally, so the pointer is reset.
+            If sDt.KdNr.Length = 0 And Trim(tbNachname.Text & tbVorname.Text).Length = 0 Then Exit Sub
 
             sDt.Vorname = Trim(tbVorname.Text)
             sDt.NachName = Trim(tbNachname.Text)
@@ -517,6 +517,8 @@ Public Class StammPat
             sDt.Mobile = Trim(tbMobile.Text)
             sDt.Tel = Trim(tbTel.Text)
             sDt.deleted = cbDeleted.Checked
+            ' A new record (no node selected) gets its number here, so its history is stored under it.
+            If sDt.KdNr.Length = 0 Then SaveMasterData(sDt, False)
 
             If oldSDt.KdNr <> sDt.KdNr Then newrecord = True
             ' Dots are ignored on both sides, so "01.02.2000" and "01022000" count as the same
@@ -815,6 +817,8 @@ L0:
         End Try
     End Sub
     Private Sub makeNewRecord()
+        TreeView1.SelectedNode = Nothing
+        oldSDt = initStammPatData()
         lblKdNr.Text = ""
         tbVorname.Text = ""
         tbNachname.Text = ""

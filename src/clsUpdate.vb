@@ -105,6 +105,11 @@ Public Class clsUpdate
 
             pr.StartInfo.FileName = FiNa
             pr.StartInfo.Arguments = ""
+            If Environment.OSVersion.Platform = PlatformID.Unix Then ' Mono opens no files or URLs through the shell: xdg-open does
+                pr.StartInfo.FileName = "xdg-open"
+                pr.StartInfo.Arguments = """" & FiNa & """"
+                pr.StartInfo.UseShellExecute = False
+            End If
             pr.Start()
 
         Catch ex As Exception

@@ -224,7 +224,7 @@ ErrorHandler:        WriteLog("frmSetup.LoadSetupHelpPages: " & Err.Description,
                 If FileEx(MyAESTresor, False) Then
                     Dim r As MsgBoxResult = MsgBox_(mellanoFontMSG, St(408), Me, MessageBoxButtons.OKCancel, " ", MessageBoxIcon.Information, 0)
                     If r = MsgBoxResult.Ok Then
-                        If ChangePwd() Then MsgBox_(mellanoFontMSG, St(426), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
+                        If ChangePwd() = 0 Then MsgBox_(mellanoFontMSG, St(426), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
                     Else
                         stopProgram = True
                     End If

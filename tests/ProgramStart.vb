@@ -1,13 +1,18 @@
 Imports System.Threading
+Imports Xunit.Abstractions
+
+<Assembly: TestCollectionOrderer("LanletraTests.ProgramLast", "LanletraTests")>
 
 ' Starts the program once for the whole test run as its users start it: Form1.New and Application.Run on a
 ' UI thread of its own (.ci/run gives the test run a fresh HOME, so the data folder is new). The unlicensed start
 ' opens the licence dialog modally; the closer answers each modal window that a test did not ask for.
-' Tests run code on the program's thread through OnUi.
+' Tests run code on the program's thread through OnUi. Classes that use it belong to the collection "Program",
+' which runs after all others: the tests on module level then never race the running program's drawing.
 Public Module ProgramStart
     Private mainWindow As Form1
     Private ReadOnly ready As New ManualResetEvent(False)
     Private startError As Exception
+    Private programThread As Thread
     Private ReadOnly startLock As New Object
     ''' <summary>Titles of the modal windows the closer answered, in order.</summary>
     Public ReadOnly ClosedDialogs As New List(Of String)
@@ -16,14 +21,14 @@ Public Module ProgramStart
 
     Public Function Window() As Form1
         SyncLock startLock
-            If mainWindow Is Nothing AndAlso startError Is Nothing Then
-                Dim t As New Thread(AddressOf RunProgram)
-                t.SetApartmentState(ApartmentState.STA)
-                t.IsBackground = True
-                t.Start()
-                ready.WaitOne(TimeSpan.FromMinutes(3))
+            If programThread Is Nothing Then
+                programThread = New Thread(AddressOf RunProgram)
+                programThread.SetApartmentState(ApartmentState.STA)
+                programThread.IsBackground = True
+                programThread.Start()
             End If
         End SyncLock
+        ready.WaitOne(TimeSpan.FromMinutes(3))
         If startError IsNot Nothing Then Throw New Exception("program start failed", startError)
         Return mainWindow
     End Function
@@ -33,16 +38,22 @@ Public Module ProgramStart
         AddHandler closer.Tick, AddressOf CloseDialogs
         closer.Start()
         Try
-            Dim f As New Form1()
-            AddHandler f.Shown, Sub()
-                                    mainWindow = f
-                                    ready.Set()
-                                End Sub
+            ' The default instance, as the program's own start makes it (MainForm = Form1): code that says Form1 reaches this window.
+            Dim f As Form1 = WindowsApplication1.My.MyProject.Forms.Form1
+            ' Form1.New shows the window itself (its Shown comes before the constructor returns), so the first
+            ' idle moment of the message loop says it is up.
+            mainWindow = f
+            AddHandler Application.Idle, AddressOf Started
             Application.Run(f)
         Catch ex As Exception
             startError = ex
             ready.Set()
         End Try
+    End Sub
+
+    Private Sub Started(sender As Object, e As EventArgs)
+        RemoveHandler Application.Idle, AddressOf Started
+        ready.Set()
     End Sub
 
     Private Sub CloseDialogs(sender As Object, e As EventArgs)
@@ -67,3 +78,11 @@ Public Module ProgramStart
         Window().Invoke(work)
     End Sub
 End Module
+
+Public Class ProgramLast
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(testCollections As IEnumerable(Of ITestCollection)) As IEnumerable(Of ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return testCollections.OrderBy(Function(c) If(c.DisplayName = "Program", 1, 0)).ToList()
+    End Function
+End Class

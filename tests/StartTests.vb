@@ -1,3 +1,4 @@
+<Collection("Program")>
 Public Class StartTests
     ' J1: the program starts unlicensed: the licence dialog is shown, the key server refuses, and the main
     ' window comes up with its texts, the three program-mode tabs and a new data folder with its ini file.

@@ -1,0 +1,181 @@
+' Needs the stand-ins of stubs/start.sh (vendor web server, practice mail server).
+<Collection("Program")>
+Public Class CommsJobTests
+    Private Const MailHost As String = "mail.praxis.example"
+    Private Const Practice As String = "praxis@praxis.example"
+
+    ' Runs start on the program's thread while a timer of the test answers the modal windows: drive gets each
+    ' new modal window once and returns True when it handled it; any other is cancelled. The timer keeps
+    ' answering until done holds (checked on the program's thread) or a minute has passed.
+    Private Shared Sub WithDialogs(start As Action, drive As Func(Of Form, Boolean), Optional done As Func(Of Boolean) = Nothing)
+        Dim seen As New HashSet(Of Form)
+        Dim t As Timer = Nothing
+        ProgramStart.KeepDialogs = True
+        Try
+            OnUi(Sub()
+                     t = New Timer With {.Interval = 300}
+                     AddHandler t.Tick, Sub()
+                                            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                                If f.Modal AndAlso f.Visible AndAlso seen.Add(f) Then
+                                                    ' Posted, so the tick ends and still answers the windows that drive opens.
+                                                    f.BeginInvoke(Sub()
+                                                                      If Not drive(f) Then
+                                                                          f.DialogResult = DialogResult.Cancel
+                                                                          f.Close()
+                                                                      End If
+                                                                  End Sub)
+                                                End If
+                                            Next
+                                        End Sub
+                     t.Start()
+                 End Sub)
+            OnUi(start)
+            Dim until As Date = Now.AddMinutes(1)
+            While done IsNot Nothing AndAlso Not OnUi(done) AndAlso Now < until
+                Threading.Thread.Sleep(300)
+            End While
+        Finally
+            OnUi(Sub() t.Stop())
+            ProgramStart.KeepDialogs = False
+        End Try
+    End Sub
+
+    ' J20: Einstellungen opens the settings dialog; the mail tab filled in as a user does, its two test buttons
+    ' reach the stand-in mail server, and OK writes the ini keys that ReadIniValues reads back.
+    <Fact>
+    Public Sub SettingsDialogTestsTheMailServerAndWritesTheKeysReadIniValuesReads()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim messages As New List(Of String)
+        WithDialogs(Sub() frm.EinstellungenToolStripMenuItem.PerformClick(),
+                    Function(f)
+                        Dim p As Properties = TryCast(f, Properties)
+                        If p Is Nothing Then
+                            messages.Add(f.Text)
+                            Return False
+                        End If
+                        p.TabControl1.SelectedIndex = 5
+                        p.EMail1.Text = Practice
+                        p.ValidateChildren()
+                        p.txtIMAPHost.Text = MailHost
+                        p.txtIMAPPort.Text = "993"
+                        p.txtMailUser.Text = Practice
+                        p.txtMailPwd.Text = "praxis-pw"
+                        p.cbIMAPSSL.Checked = True
+                        p.cmbTlsSSLVers.SelectedIndex = 2
+                        p.txtMailHost.Text = MailHost
+                        p.txtMailPort.Text = "25"
+                        p.cbMailSSL.Checked = True
+                        p.btnIMAPTest.PerformClick()
+                        p.btnMailTest.PerformClick()
+                        p.btnOK.PerformClick()
+                        Return True
+                    End Function)
+        Assert.Contains(St(275), messages)
+        Assert.Contains(St(276), messages)
+        OnUi(Sub()
+                 Assert.True(CBool(ReadFromIniFile(localinifile, "System", "MyIMAPHostChecked", "False", IniRetVal.Logisch)))
+                 Assert.True(CBool(ReadFromIniFile(localinifile, "System", "MyMailHostChecked", "False", IniRetVal.Logisch)))
+                 MyMailHost = "" : MyIMAPHost = "" : MyMailUser = "" : MyMailPwd = "" : MyIMAPTlsSSLVers = 0 : MyMailAddress = ""
+                 ReadIniValues()
+                 Assert.Equal(MailHost, MyMailHost)
+                 Assert.Equal(MailHost, MyIMAPHost)
+                 Assert.Equal(993, MyIMAPPort)
+                 Assert.Equal(Practice, MyMailUser)
+                 Assert.Equal("praxis-pw", MyMailPwd)
+                 Assert.Equal(2, MyIMAPTlsSSLVers)
+                 Assert.Equal(Practice, Replace(MyMailAddress, "_at_", "@"))
+             End Sub)
+        ' The address entered publishes the practice's public key on the vendor server.
+        Assert.Contains("RSAKeyValue", OnUi(Function() GetPubKey(Practice)))
+    End Sub
+
+    ' J17 and J18: an exam sent to a professional (MailTo, the address typed into frmMailAddr, the receiver's
+    ' public key from the vendor server, SMTP) arrives in the receiver's mailbox; Fetch mail stores it, and
+    ' ImportMess decrypts it with the receiver's private key and files it under the patient. The practice sends
+    ' to itself, so one program is both sides.
+    <Fact>
+    Public Sub ExamSentToAProfessionalArrivesAndIsImported()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim patient As String = "Kuhn" & Guid.NewGuid().ToString("N").Substring(0, 6) & ", Eva"
+        Dim rsa As String = Nothing
+        ' Saving an exam (SaveFile) is behind the licence.
+        ModLANLETRA.AvailFunct(0) = True
+        Try
+            OnUi(Sub()
+                     MyMailHost = MailHost : MyMailPort = 25 : MyMailSSL = True
+                     MyIMAPHost = MailHost : MyIMAPPort = 993 : MyIMAPSSL = True : MyIMAPTlsSSLVers = 2
+                     MyMailUser = Practice : MyMailPwd = "praxis-pw"
+                     WriteToIniFile(localinifile, "System", "MyMailHostChecked", "True")
+                     ' As the settings dialog does for a new address: key pair, public key to the vendor server.
+                     MyMailAddress = Practice
+                     PublicPrivateKeyHandling()
+                     MyMailAddress = Replace(Practice, "@", "_at_")
+                     DrMailAddress = ""
+                     redimAmslerField(AnzFelder)
+                     scotomaLA(0, 0) = 100 : scotomaLA(0, 2) = 30 : scotomaLA(0, 4) = 15
+                     frm.cmbPatient.Text = patient
+                 End Sub)
+            Dim messages As New List(Of String)
+            WithDialogs(Sub()
+                            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {EventArgs.Empty})
+                            Assert.True(frm.MailToToolStripMenuItem.Enabled)
+                            frm.MailToToolStripMenuItem.PerformClick()
+                        End Sub,
+                        Function(f)
+                            Dim m As frmMailAddr = TryCast(f, frmMailAddr)
+                            If m Is Nothing Then
+                                messages.Add(f.Text & ": " & frmDialog.Message)
+                                Return False
+                            End If
+                            m.cmbAddr.Text = Practice
+                            m.btnOk.PerformClick()
+                            Return True
+                        End Function)
+            Assert.Contains(messages, Function(s) s.StartsWith(St(65) & ": " & St(176)))
+
+            For i As Integer = 1 To 20
+                OnUi(Sub() frm.PatientenMailHolenToolStripMenuItem.PerformClick())
+                rsa = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).FirstOrDefault(Function(f) f IsNot Nothing AndAlso GetPatNameFromMeasurement(f) = patient))
+                If rsa IsNot Nothing Then Exit For
+                Threading.Thread.Sleep(500)
+            Next
+            Assert.True(rsa IsNot Nothing, OnUi(Function() String.Join(" | ", GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).Where(Function(f) f IsNot Nothing).Select(Function(f) f & "=" & GetPatNameFromMeasurement(f)))))
+            Assert.Contains("_praxis_at_praxis.example.akf.RSA", rsa)
+            OnUi(Sub() redimAmslerField(AnzFelder))
+            Assert.True(OnUi(Function() frm.ImportMess(rsa, patient, Practice)))
+            Assert.False(File.Exists(rsa))
+            OnUi(Sub()
+                     Assert.Equal(100, scotomaLA(0, 0))
+                     Assert.Equal(30, scotomaLA(0, 2))
+                     Assert.True(File.Exists(LastLoadFiNa))
+                     Assert.StartsWith(MyDocFolder, LastLoadFiNa)
+                 End Sub)
+        Finally
+            ModLANLETRA.AvailFunct(0) = False
+        End Try
+    End Sub
+
+    ' J23: Update (menu) finds the newer version.txt on the vendor server; after Yes, frmDownloadFile loads the
+    ' setup file, which carries no signature: it is refused with a message and deleted.
+    <Fact>
+    Public Sub UnsignedUpdateIsRefusedAndDeleted()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim setup As String = Path.Combine(GetSpecialFolder(CSIDLS.CSIDL_DOWNLOADS, False, False), "LANLETRA-Setup.exe")
+        Dim messages As New List(Of String)
+        Dim asked As Boolean = False
+        WithDialogs(Sub() frm.UpdateToolStripMenuItem.PerformClick(),
+                    Function(f)
+                        If TypeOf f Is frmDialog Then
+                            messages.Add(frmDialog.Message)
+                            Return False
+                        End If
+                        asked = True
+                        f.DialogResult = DialogResult.Yes
+                        Return True
+                    End Function,
+                    Function() messages.Count > 0 AndAlso Not Application.OpenForms.OfType(Of frmDownloadFile)().Any())
+        Assert.True(asked)
+        Assert.Equal({St(319)}, messages)
+        Assert.False(File.Exists(setup))
+    End Sub
+End Class

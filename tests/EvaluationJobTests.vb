@@ -1,0 +1,191 @@
+Imports System.Reflection
+
+' J13-J16 through the started program: the trend graph, the 3D view, the reports. The exams they read are
+' saved by the program's own SaveFile (behind the licence: AvailFunct(0) is set by the test and put back).
+<Collection("Program")>
+Public Class EvaluationJobTests
+
+    Private Shared ReadOnly Spool As String = "/var/spool/cups-pdf"
+    Private Shared ReadOnly Dump As New System.Text.StringBuilder
+
+    Private Shared Sub Handler(frm As Form1, name As String, ParamArray args() As Object)
+        GetType(Form1).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, args)
+    End Sub
+
+    ' Saves one exam per date for the patient, with a line of the right eye's grid bent further from exam to
+    ' exam, and returns the patient's tree node.
+    Private Shared Function SaveExams(frm As Form1, patient As String, ParamArray daysAgo() As Integer) As TreeNode
+        Dim oldPat As String = frm.cmbPatient.Text, oldRemark As String = frm.RTB1.Text
+        Dim oldGrid As Array = CType(AmslerBezierFeldHrA.Clone(), Array)
+        Try
+            ModLANLETRA.AvailFunct(0) = True
+            For k As Integer = 0 To daysAgo.Length - 1
+                chgCmbPatname(frm, patient)
+                frm.RA.Checked = True
+                For j As Integer = 1 To 2
+                    AmslerBezierFeldHrA(5, 9, j) = New Point(AmslerBezierFeldHrA(5, 9, j).X, CType(oldGrid, Point(,,))(5, 9, j).Y + 3 * (k + 1))
+                Next
+                Dim d As Date = Date.Today.AddDays(-daysAgo(k)).AddHours(10)
+                Dim fiNa As String = GetProfSaveFileName(frm, True, patient, d)
+                Assert.True(SaveFile(frm, patient, fiNa, True, True, "", True, d.ToString(), False))
+            Next
+        Finally
+            Array.Copy(oldGrid, AmslerBezierFeldHrA, oldGrid.Length)
+            ModLANLETRA.AvailFunct(0) = False
+            HasChanged = False
+            saveActive = False
+            chgCmbPatname(frm, oldPat)
+            frm.RTB1.Text = oldRemark
+        End Try
+        For Each n As TreeNode In frm.TreeView1.Nodes
+            Dump.AppendLine(n.Text & " | " & CStr(n.Tag))
+            For Each c As TreeNode In n.Nodes
+                Dump.AppendLine("  " & c.Text & " | " & CStr(c.Tag))
+                For Each c2 As TreeNode In c.Nodes
+                    Dump.AppendLine("    " & c2.Text)
+                Next
+            Next
+        Next
+        File.WriteAllText("/tmp/evaluate_scratch/dump.txt", Dump.ToString)
+        Return frm.TreeView1.Nodes.Cast(Of TreeNode).First(Function(n) n.Nodes.Cast(Of TreeNode).Any(Function(c) CStr(c.Tag).StartsWith(patient & "_")))
+    End Function
+
+    ' Selects the node as a click on it does (the tree's MouseUp sets the context menu's items).
+    Private Shared Sub SelectNode(frm As Form1, node As TreeNode)
+        frm.TreeView1.SelectedNode = node
+        Handler(frm, "TreeView1_MouseUp", frm.TreeView1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+    End Sub
+
+    ' Answers the next modal dialog of the given type through the given action, on the UI thread.
+    Private Shared Function AnswerDialog(typeName As String, answer As Action(Of Form)) As Windows.Forms.Timer
+        Dim t As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                   If f.Modal AndAlso f.GetType().Name.Contains(typeName) Then
+                                       t.Stop()
+                                       answer(f)
+                                       Return
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    Private Shared Function NewPdf(before As HashSet(Of String)) As String
+        For i As Integer = 1 To 120
+            Dim pdf As String = Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories).FirstOrDefault(Function(f) Not before.Contains(f))
+            If pdf IsNot Nothing Then Threading.Thread.Sleep(1500) : Return pdf
+            Threading.Thread.Sleep(500)
+        Next
+        Return Nothing
+    End Function
+
+    ' J13: the patient's context menu "evaluate" gathers the exams of the tree, fits the trends and opens the
+    ' graph, which prints through the print dialog to the PDF printer.
+    <Fact>
+    Public Sub TrendGraphOpensWithRisingDistortionAndPrints()
+        Dim frm = ProgramStart.Window()
+        Dim before As New HashSet(Of String)(Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories))
+        Dim g As Grafik = Nothing
+        Try
+            g = OnUi(Function()
+                         Dim pat As TreeNode = SaveExams(frm, "Trend, Tina", 90, 60, 30)
+                         SelectNode(frm, pat)
+                         Dim tooFew As Windows.Forms.Timer = AnswerDialog("frmDialog", Sub(f) f.Close())
+                         frm.PatientenAuswertenToolStripMenuItem.PerformClick()
+                         tooFew.Stop()
+                         Return Application.OpenForms.OfType(Of Grafik)().FirstOrDefault()
+                     End Function)
+            Assert.NotNull(g)
+            OnUi(Sub()
+                     Dump.AppendLine("Grafik: " & g.Text & " x=" & String.Join(";", g.xDatum) & " RAM=" & String.Join(";", g.RAMeta) & " trend=" & String.Join(";", g.TrendMRA))
+                     File.WriteAllText("/tmp/evaluate_scratch/dump.txt", Dump.ToString)
+                 End Sub)
+            Assert.Equal(3, g.xDatum.Length)
+            Assert.True(g.TrendMRA(0) > 0, "the right eye's distortion trend rises")
+
+            ProgramStart.KeepDialogs = True
+            OnUi(Sub()
+                     AnswerDialog("", Sub(f)
+                                          f.DialogResult = DialogResult.OK
+                                          f.Close()
+                                      End Sub)
+                     g.PrintToolStripMenuItem.PerformClick()
+                 End Sub)
+            ProgramStart.KeepDialogs = False
+            Assert.NotNull(NewPdf(before))
+        Finally
+            ProgramStart.KeepDialogs = False
+            If g IsNot Nothing Then OnUi(Sub() g.Close())
+        End Try
+    End Sub
+
+    ' J14: the 3D view needs WPF, which Mono lacks. The menu item and the tree's "open" end in the program's
+    ' own error handling instead of an exception out of the click; "open" still loads the exam first.
+    <Fact>
+    Public Sub View3DFailsIntoTheProgramsErrorHandling()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim answered As Boolean = False
+                 frm.Grafik3DToolStripMenuItem.PerformClick()
+                 Assert.DoesNotContain("Grafik3D", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType().Name))
+
+                 Dim pat As TreeNode = SaveExams(frm, "Raum, Rolf", 20)
+                 Dim entry As TreeNode = pat.Nodes(0).Nodes(0)
+                 SelectNode(frm, entry)
+                 LastLoadFiNa = ""
+                 ProgramStart.KeepDialogs = True
+                 AnswerDialog("frmDialog", Sub(f)
+                                               answered = True
+                                               f.Close()
+                                           End Sub)
+                 frm.FeldLadenToolStripMenuItem.PerformClick()
+                 ProgramStart.KeepDialogs = False
+                 Assert.True(answered, "the program's own error message")
+                 Assert.EndsWith(CStr(pat.Nodes(0).Tag), LastLoadFiNa)
+                 Assert.DoesNotContain("Grafik3D", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType().Name))
+             End Sub)
+        ProgramStart.KeepDialogs = False
+    End Sub
+
+    ' J16: the reports list the patients from the tree; the list prints through frmPrintStart to the PDF
+    ' printer. Not seen since the cutoff (a month back): the patient last seen 60 days ago, not today's.
+    <Fact>
+    Public Sub ReportsListPatientsAndPrint()
+        Dim frm = ProgramStart.Window()
+        Dim before As New HashSet(Of String)(Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories))
+        Dim rep As frmReports = Nothing
+        Try
+            rep = OnUi(Function()
+                           SaveExams(frm, "Alt, Anna", 70, 60)
+                           SaveExams(frm, "Neu, Nora", 0)
+                           frm.NotseenToolStripMenuItem.PerformClick()
+                           Dim r As frmReports = Application.OpenForms.OfType(Of frmReports)().First()
+                           Application.DoEvents()
+                           r.btnExec.PerformClick()
+                           Return r
+                       End Function)
+            Dim names As List(Of String) = OnUi(Function() rep.LView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList())
+            Dump.AppendLine("report1: " & String.Join(" / ", names))
+            File.WriteAllText("/tmp/evaluate_scratch/dump.txt", Dump.ToString)
+            Assert.Contains(names, Function(n) n.Contains("Anna"))
+            Assert.DoesNotContain(names, Function(n) n.Contains("Nora"))
+
+            ProgramStart.KeepDialogs = True
+            OnUi(Sub()
+                     AnswerDialog("frmPrintStart", Sub(f)
+                                                      Dim ps As frmPrintStart = CType(f, frmPrintStart)
+                                                      ps.cboPrinters.SelectedItem = "PDF"
+                                                      ps.btnPrint.PerformClick()
+                                                  End Sub)
+                     rep.btnPrint.PerformClick()
+                 End Sub)
+            ProgramStart.KeepDialogs = False
+            Assert.NotNull(NewPdf(before))
+        Finally
+            ProgramStart.KeepDialogs = False
+            If rep IsNot Nothing Then OnUi(Sub() rep.Close())
+        End Try
+    End Sub
+End Class

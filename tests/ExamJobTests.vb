@@ -1,0 +1,145 @@
+Imports System.Reflection
+
+' J5-J8 through the started program: save (cmdSave), open (cmdOpen on a tree node), print (cmdPrint to the
+' CUPS PDF printer) and the JPEG export (saveAKFjpg). Jobs behind the licence set AvailFunct(0) themselves.
+<Collection("Program")>
+Public Class ExamJobTests
+
+    Private Shared Sub Handler(frm As Form1, name As String, ParamArray args() As Object)
+        GetType(Form1).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, args)
+    End Sub
+
+    ' The exam the program holds is put back after each test: patient, remark, flags.
+    Private Shared Sub Restore(frm As Form1, oldPat As String, oldRemark As String)
+        ModLANLETRA.AvailFunct(0) = False
+        HasChanged = False
+        saveActive = False
+        LastSaveFiNa = ""
+        chgCmbPatname(frm, oldPat)
+        frm.RTB1.Text = oldRemark
+    End Sub
+
+    <Fact>
+    Public Sub SaveButtonWritesExamAccountingAndHistory()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim oldPat As String = frm.cmbPatient.Text, oldRemark As String = frm.RTB1.Text
+                 Try
+                     ModLANLETRA.AvailFunct(0) = True
+                     LastSaveFiNa = ""
+                     chgCmbPatname(frm, "Sichter, Jana")
+                     frm.RTB1.Text = "Bemerkung J5"
+                     HasChanged = True
+                     Dim fiNa As String = GetProfSaveFileName(frm, True, "Sichter, Jana", Date.MinValue)
+                     Dim count0 As Integer = CInt(ReadFromIniFile(iniFile, "Accounting", "SaveCount", "0", IniRetVal.ZahlLong, "", 0))
+
+                     Handler(frm, "cmdSave_Click", frm.cmdSave, EventArgs.Empty)
+
+                     Assert.True(FileEx(fiNa, False), fiNa)
+                     Assert.Equal(fiNa, LastSaveFiNa)
+                     Assert.False(HasChanged)
+                     Assert.Equal(count0 + 1, CInt(ReadFromIniFile(iniFile, "Accounting", "SaveCount", "0", IniRetVal.ZahlLong, "", 0)))
+                     frm.RTB2.Rtf = loadRTBHistory(getMasterDataKdNr("Sichter", "Jana", True))
+                     Assert.Contains("Bemerkung J5", frm.RTB2.Text)
+                 Finally
+                     Restore(frm, oldPat, oldRemark)
+                 End Try
+             End Sub)
+    End Sub
+
+    ' Without the licence a changed exam is not saved, and the save does not retry itself without end
+    ' (it did, into a stack overflow, when the program closed with HasChanged set).
+    <Fact>
+    Public Sub SaveWithoutLicenceWritesNothingAndReturns()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim oldPat As String = frm.cmbPatient.Text, oldRemark As String = frm.RTB1.Text
+                 Try
+                     chgCmbPatname(frm, "Ohnelizenz, Olaf")
+                     HasChanged = True
+                     Dim fiNa As String = GetProfSaveFileName(frm, True, "Ohnelizenz, Olaf", Date.MinValue)
+
+                     Assert.False(Check2SaveFile("", True, True, ""))
+                     Assert.False(FileEx(fiNa, False))
+                 Finally
+                     Restore(frm, oldPat, oldRemark)
+                 End Try
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OpenButtonLoadsTheSelectedTreeExam()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim oldPat As String = frm.cmbPatient.Text, oldRemark As String = frm.RTB1.Text
+                 Try
+                     ModLANLETRA.AvailFunct(0) = True
+                     chgCmbPatname(frm, "Oeffner, Otto")
+                     frm.RTB1.Text = "Bemerkung J6"
+                     Dim fiNa As String = GetProfSaveFileName(frm, True, "Oeffner, Otto", Date.MinValue)
+                     Assert.True(SaveFile(frm, "Oeffner, Otto", fiNa, True, True, "", True, "", False))
+                     chgCmbPatname(frm, "")
+                     frm.RTB1.Text = ""
+                     Dim node As TreeNode = frm.TreeView1.Nodes.Cast(Of TreeNode).SelectMany(Function(p) p.Nodes.Cast(Of TreeNode)).
+                         First(Function(n) n.Tag IsNot Nothing AndAlso fiNa.EndsWith(n.Tag.ToString))
+                     frm.TreeView1.SelectedNode = node
+                     LastLoadFiNa = ""
+
+                     Handler(frm, "cmdOpen_Click", frm.cmdOpen, EventArgs.Empty)
+
+                     Assert.Equal(fiNa, LastLoadFiNa)
+                     Assert.Equal("Oeffner, Otto", frm.cmbPatient.Text)
+                     Assert.Equal("Bemerkung J6", frm.RTB1.Text.Trim)
+                 Finally
+                     Restore(frm, oldPat, oldRemark)
+                 End Try
+             End Sub)
+    End Sub
+
+    ' Reads the PDF that cups-pdf leaves in /var/spool/cups-pdf for the job cmdPrint sends to the printer "PDF".
+    <Fact>
+    Public Sub PrintButtonPrintsFourPagesToThePdfPrinter()
+        Dim frm = ProgramStart.Window()
+        Dim spool As String = "/var/spool/cups-pdf"
+        Dim before As New HashSet(Of String)(Directory.GetFiles(spool, "*.pdf", SearchOption.AllDirectories))
+        Dim oldPrinter As String = SelPrinter
+        OnUi(Sub()
+                 Try
+                     ModLANLETRA.AvailFunct(0) = True
+                     HasChanged = False
+                     SelPrinter = "PDF"
+                     Handler(frm, "cmdPrint_Click", frm.cmdPrint, EventArgs.Empty)
+                 Finally
+                     ModLANLETRA.AvailFunct(0) = False
+                     SelPrinter = oldPrinter
+                 End Try
+             End Sub)
+        Dim pdf As String = Nothing
+        For i As Integer = 1 To 120
+            pdf = Directory.GetFiles(spool, "*.pdf", SearchOption.AllDirectories).FirstOrDefault(Function(f) Not before.Contains(f))
+            If pdf IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(500)
+        Next
+        Assert.NotNull(pdf)
+        Threading.Thread.Sleep(2000)
+        Dim content As String = System.Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(pdf))
+        Assert.Equal(4, System.Text.RegularExpressions.Regex.Matches(content, "/Type\s*/Page\b").Count)
+    End Sub
+
+    <Fact>
+    Public Sub ExamExportWritesOneJpegPerEye()
+        Dim frm = ProgramStart.Window()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "examjpg_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim ok As Boolean = OnUi(Function() CBool(GetType(Form1).GetMethod("saveAKFjpg", BindingFlags.Instance Or BindingFlags.NonPublic).
+                                                  Invoke(frm, New Object() {Path.Combine(dir, "Muster.jpg"), 0})))
+        Assert.True(ok)
+        Dim jpgs() As String = Directory.GetFiles(dir)
+        Assert.Equal(2, jpgs.Length)
+        For Each j As String In jpgs
+            Dim b() As Byte = File.ReadAllBytes(j)
+            Assert.True(b.Length > 1000 AndAlso b(0) = &HFF AndAlso b(1) = &HD8, j)
+        Next
+    End Sub
+
+End Class

@@ -1,0 +1,127 @@
+Imports System.Reflection
+
+' J3 and J4 through the started program: the mouse on PicB1 (its handlers run as Windows Forms raises the
+' events), cmdNull, the eye buttons, the EyeSwap and CopyValues menus, and the result line lblValues.
+Public Class GridJobTests
+
+    ' Raises a mouse event of PicB1 through the control's own On... method, so Form1's handlers run.
+    Private Shared Sub Maus(frm As Form1, was As String, x As Integer, y As Integer, Optional delta As Integer = 0)
+        Dim knopf As MouseButtons = If(was = "MouseWheel", MouseButtons.None, MouseButtons.Left)
+        GetType(Control).GetMethod("On" & was, BindingFlags.Instance Or BindingFlags.NonPublic) _
+            .Invoke(frm.PicB1, {New MouseEventArgs(knopf, 1, x, y, delta)})
+    End Sub
+
+    ' A click as the user makes it: press, release, click.
+    Private Shared Sub Klick(frm As Form1, x As Integer, y As Integer)
+        Maus(frm, "MouseDown", x, y)
+        Maus(frm, "MouseUp", x, y)
+        Maus(frm, "MouseClick", x, y)
+    End Sub
+
+    ' A new exam in the metamorphopsia mode (tab 1) with only the horizontal lines; the lock the start
+    ' leaves (notChangeable) is put back by Done.
+    Private Shared Function NewExam(frm As Form1) As Boolean
+        Dim wasLocked As Boolean = notChangeable
+        frm.myTabButton(0).PerformClick()
+        frm.initPatient(False, "")
+        frm.cbVert.Checked = False
+        Return wasLocked
+    End Function
+
+    Private Shared Sub Done(frm As Form1, wasLocked As Boolean)
+        ModLANLETRA.AvailFunct(0) = False
+        frm.RA.Checked = True
+        frm.cbVert.Checked = True
+        frm.initPatient(False, "")
+        HasChanged = False
+        setnotChangeable(wasLocked, frm)
+    End Sub
+
+    ' J3: the wheel and a click bend the line segment under the pointer (the wheel reaches PicB1 itself,
+    ' as on a current system); cmdNull straightens it; a freehand loop becomes a metamorphopsia ellipse.
+    <Fact>
+    Public Sub MouseMarksAndBendsTheGridAndResetStraightensIt()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim wasLocked As Boolean = NewExam(frm)
+                 Try
+                     Dim b As Double = AFeldBreite
+                     ' Wheel over segment 6 of line 4, then a click just below segment 11 of line 4.
+                     Dim y4 As Integer = AmslerBezierFeldH(10, 3, 1).Y
+                     Maus(frm, "MouseWheel", CInt(5.3 * b), y4, -120)
+                     Assert.NotEqual(y4, AmslerBezierFeldH(5, 3, 1).Y)
+                     Klick(frm, CInt(10.3 * b), y4 + CInt(b / 3))
+                     Assert.True(AmslerBezierFeldH(10, 3, 1).Y > y4)
+                     Assert.Equal(y4, AmslerBezierFeldH(1, 3, 1).Y)
+
+                     frm.cmdNull.PerformClick()
+                     Assert.Equal(y4, AmslerBezierFeldH(10, 3, 1).Y)
+                     Assert.Equal(y4, AmslerBezierFeldH(5, 3, 1).Y)
+
+                     ' On the straight grid a freehand loop becomes a metamorphopsia ellipse.
+                     Maus(frm, "MouseDown", 140, 100)
+                     For w As Integer = 0 To 360 Step 20
+                         Maus(frm, "MouseMove", CInt(100 + 40 * Math.Cos(w * Math.PI / 180)), CInt(100 + 25 * Math.Sin(w * Math.PI / 180)))
+                     Next
+                     Maus(frm, "MouseUp", 140, 100)
+                     Assert.InRange(scotoma_Meta(scotomaCur_Meta, 0), 95, 105)
+                     Assert.InRange(scotoma_Meta(scotomaCur_Meta, 2), 70, 90)
+                     Assert.InRange(scotoma_Meta(scotomaCur_Meta, 3), 40, 60)
+                 Finally
+                     Done(frm, wasLocked)
+                 End Try
+             End Sub)
+    End Sub
+
+    ' J4: the result line follows [System] CalcMethod (values behind the licence); the
+    ' eye buttons keep each eye's grid, EyeSwap exchanges them, CopyValues puts a tree entry's values on
+    ' the clipboard.
+    <Fact>
+    Public Sub ResultsPerMethodEyesSwapAndClipboard()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim wasLocked As Boolean = NewExam(frm)
+                 Dim oldMethod As Integer = CalcMethod, oldSuch As String = frm.cmbSuchtext.Text
+                 Dim pat As TreeNode = Nothing
+                 Try
+                     Dim b As Double = AFeldBreite
+                     Dim y10 As Integer = AmslerBezierFeldH(10, 9, 1).Y
+                     For i As Integer = 1 To 5
+                         Klick(frm, CInt(10.3 * b), y10 + CInt(b / 3))
+                     Next
+                     CalcMethod = 0
+                     ModLANLETRA.AvailFunct(0) = True
+                     CalculateAmsler(frm, AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotoma_Meta, frm.TreeView1)
+                     Dim wert1 As Double = GetMessWert(frm.lblValues.Text, 0)
+                     Assert.True(wert1 > 0, frm.lblValues.Text)
+                     CalcMethod = 2
+                     CalculateAmsler(frm, AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotoma_Meta, frm.TreeView1)
+                     Assert.NotEqual(wert1, GetMessWert(frm.lblValues.Text, 0))
+
+                     ' Right eye bent; the left eye starts straight and the right comes back bent.
+                     Dim bent As Integer = AmslerBezierFeldH(10, 9, 1).Y
+                     frm.LA.Checked = True
+                     Assert.Equal(y10, AmslerBezierFeldH(10, 9, 1).Y)
+                     frm.RA.Checked = True
+                     Assert.Equal(bent, AmslerBezierFeldH(10, 9, 1).Y)
+                     frm.EyeSwapToolStripMenuItem.PerformClick()
+                     Assert.Equal(y10, AmslerBezierFeldH(10, 9, 1).Y)
+                     Assert.Equal(bent, AmslerBezierFeldHlA(10, 9, 1).Y)
+
+                     pat = frm.TreeView1.Nodes.Add("Kopierer, Karl")
+                     Dim eye As TreeNode = pat.Nodes.Add("15.12.2026").Nodes.Add(St(46) & dDelim & St(26) & DelimDP & St(97) & DelimDP & "0.123")
+                     frm.cmbSuchtext.Text = "Kopierer, Karl"
+                     frm.TreeView1.SelectedNode = eye
+                     Clipboard.Clear()
+                     frm.CopyValuesToolStripMenuItem.PerformClick()
+                     Assert.Equal("Kopierer, Karl" & vbTab & "15.12.2026" & vbTab & St(46) & vbTab & "0.123", Clipboard.GetText())
+                 Finally
+                     If pat IsNot Nothing Then pat.Remove()
+                     frm.cmbSuchtext.Text = oldSuch
+                     CalcMethod = oldMethod
+                     Done(frm, wasLocked)
+                 End Try
+             End Sub)
+    End Sub
+
+End Class

@@ -1,0 +1,176 @@
+Imports System.Reflection
+Imports System.Threading
+
+' J9-J11 and J22 through the started program: patient master data (StammPat from the menu), finding a
+' patient (the encrypted name cache and the search box), the patient tree (rebuild and hiding an exam)
+' and the backup. Jobs behind the licence set AvailFunct(0) themselves and put it back.
+<Collection("Program")>
+Public Class PatientsJobTests
+
+    Private Shared Sub Handler(frm As Object, name As String, ParamArray args() As Object)
+        frm.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, args)
+    End Sub
+
+    ' Saves one exam of the patient as the program does (it joins the tree and the record store).
+    Private Shared Function SaveExam(frm As Form1, patName As String) As String
+        Dim fiNa As String = GetProfSaveFileName(frm, True, patName, Date.MinValue)
+        chgCmbPatname(frm, patName)
+        LastSaveFiNa = ""
+        Assert.True(SaveFile(frm, patName, fiNa, True, True, "", True, "", False))
+        Return fiNa
+    End Function
+
+    Private Shared Sub Reset(frm As Form1)
+        ModLANLETRA.AvailFunct(0) = False
+        HasChanged = False
+        saveActive = False
+        LastSaveFiNa = ""
+        chgCmbPatname(frm, "")
+    End Sub
+
+    ' Starts a handler that opens a modal window on the program's thread, waits for a window of type T,
+    ' lets drive() work on it and waits until the handler has returned (later windows get the closer).
+    Private Shared Sub WithModal(Of T As Form)(start As Action, drive As Action(Of T))
+        Dim frm = ProgramStart.Window()
+        Dim done As New ManualResetEvent(False)
+        ProgramStart.KeepDialogs = True
+        Try
+            frm.BeginInvoke(Sub()
+                                Try
+                                    start()
+                                Finally
+                                    done.Set()
+                                End Try
+                            End Sub)
+            Dim dlg As T = Nothing
+            For i As Integer = 1 To 100
+                dlg = OnUi(Function() Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal))
+                If dlg IsNot Nothing Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.NotNull(dlg)
+            Thread.Sleep(1500)
+            OnUi(Sub() drive(dlg))
+            ProgramStart.KeepDialogs = False
+            Assert.True(done.WaitOne(60000))
+        Finally
+            ProgramStart.KeepDialogs = False
+        End Try
+    End Sub
+
+    ' J9: File > New patient opens the patient file; a new record typed in after "New" is saved with a
+    ' number when the window closes, and opening the file again shows it.
+    <Fact>
+    Public Sub NewPatientFromTheMenuIsSavedWithANumber()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub() frm.TreeView1.SelectedNode = Nothing)
+        WithModal(Of StammPat)(Sub() frm.NeuerPatientToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   sp.btnNew.PerformClick()
+                                   sp.tbNachname.Text = "Neumann"
+                                   sp.tbVorname.Text = "Nora"
+                                   sp.tbEMail.Text = "nora@patient.example"
+                                   sp.btnOk.PerformClick()
+                                   sp.Close()
+                               End Sub)
+        Dim m As StammPatDataStrk = GetMasterData("", "Neumann", "Nora")
+        Assert.NotEqual("", m.KdNr)
+        Assert.Equal("nora@patient.example", m.EMail)
+        Assert.DoesNotContain("Neumann", File.ReadAllText(StammDatenFile))
+        WithModal(Of StammPat)(Sub() frm.NeuerPatientToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Neumann, Nora"))
+                                   Assert.Equal(m.KdNr, sp.lblKdNr.Text)
+                                   Assert.Equal("Nora", sp.tbVorname.Text)
+                                   sp.Close()
+                               End Sub)
+    End Sub
+
+    ' J10: the name cache written by GetAllPatientenNamen (on its thread) is encrypted, fills the
+    ' search list, and Enter in the search box selects the patient in the tree.
+    <Fact>
+    Public Sub NameCacheIsEncryptedAndTheSearchBoxFindsThePatient()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Try
+                     ModLANLETRA.AvailFunct(0) = True
+                     SaveExam(frm, "Sucher, Anna")
+                     SaveExam(frm, "Sucher, Bernd")
+                     SaveExam(frm, "Zeisig, Carla")
+                 Finally
+                     Reset(frm)
+                 End Try
+             End Sub)
+        OnUi(Sub() Kill_(PatNamesFile, 3, True))
+        OnUi(Sub() frm.GetAllPatientenNamen2Thread())
+        For i As Integer = 1 To 50
+            If File.Exists(PatNamesFile) Then Exit For
+            Thread.Sleep(200)
+        Next
+        Thread.Sleep(500)
+        Assert.DoesNotContain("Zeisig", File.ReadAllText(PatNamesFile))
+        OnUi(Sub()
+                 Patienten = Nothing
+                 frm.fillcmbSuchtext("")
+                 Assert.Contains("Zeisig, Carla", Patienten)
+                 Assert.Contains("Zeisig, Carla", PatientenStringCol.Cast(Of String))
+                 frm.cmbSuchtext.Text = "Zeisig"
+                 Handler(frm, "cmbSuchtext_KeyUp", frm.cmbSuchtext, New KeyEventArgs(Keys.Enter))
+                 Assert.Equal("Zeisig, Carla", frm.TreeView1.SelectedNode.Text)
+                 frm.cmbSuchtext.Text = ""
+             End Sub)
+    End Sub
+
+    ' J11: View > Refresh rebuilds the tree from the exam files; an exam hidden from the context menu
+    ' leaves the tree and stays out after the next rebuild.
+    <Fact>
+    Public Sub TreeRebuildsFromFilesAndAHiddenExamStaysHidden()
+        Dim frm = ProgramStart.Window()
+        Dim fiNa As String = ""
+        OnUi(Sub()
+                 ModLANLETRA.AvailFunct(0) = True
+                 fiNa = SaveExam(frm, "Baumann, Berta")
+                 frm.TreeView1.Nodes.Clear()
+                 frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
+             End Sub)
+        Try
+            Dim exam As TreeNode = OnUi(Function() frm.TreeView1.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Baumann, Berta").
+                                                   Nodes.Cast(Of TreeNode).First(Function(n) fiNa.EndsWith(CStr(n.Tag))))
+            OnUi(Sub() frm.TreeView1.SelectedNode = exam)
+            WithModal(Of Form)(Sub() frm.HideMessToolStripMenuItem.PerformClick(),
+                               Sub(dlg)
+                                   dlg.DialogResult = DialogResult.OK
+                                   dlg.Close()
+                               End Sub)
+            OnUi(Sub()
+                     Assert.DoesNotContain(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Berta")
+                     frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
+                     Assert.DoesNotContain(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Berta")
+                     Assert.True(FileEx(fiNa, False))
+                 End Sub)
+        Finally
+            OnUi(Sub() Reset(frm))
+        End Try
+    End Sub
+
+    ' J22: File > Backup writes the data archive into the folder chosen in the dialog and notes the
+    ' folder and the date for the next automatic backup and the reminder.
+    <Fact>
+    Public Sub BackupMenuWritesTheDataArchiveIntoTheChosenFolder()
+        Dim frm = ProgramStart.Window()
+        Dim bak As String = Path.Combine(Path.GetTempPath(), "bak_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(bak)
+        OnUi(Sub() WriteToIniFile(iniFile, "System", "BackupPath", bak, 3, False, "", 0))
+        WithModal(Of Form)(Sub() frm.DatensicherungToolStripMenuItem.PerformClick(),
+                           Sub(dlg)
+                               ' the folder dialog comes up at the stored folder; OK takes it
+                               dlg.DialogResult = DialogResult.OK
+                               dlg.Close()
+                           End Sub)
+        Dim zips() As String = Directory.GetFiles(bak, "LANLETRA-Backup_DATA_*.zip")
+        Assert.Single(zips)
+        Assert.Contains("LANLETRA.ini", System.Text.Encoding.UTF8.GetString(File.ReadAllBytes(zips(0))))
+        Assert.Equal(Now.Date, CDate(ReadFromIniFile(iniFile, "System", "BackupLastDate", "", IniRetVal.Text)).Date)
+    End Sub
+
+End Class

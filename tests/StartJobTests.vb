@@ -1,0 +1,205 @@
+Imports System.Reflection
+Imports System.Threading
+
+Public Class StartJobTests
+
+    ' Starts a handler that opens a modal window on the program's thread, waits for a window of type T,
+    ' lets drive() work on it and waits until the handler has returned (later windows get the closer).
+    Private Shared Sub WithModal(Of T As Form)(start As Action, drive As Action(Of T))
+        Dim frm = ProgramStart.Window()
+        Dim done As New ManualResetEvent(False)
+        ProgramStart.KeepDialogs = True
+        Try
+            frm.BeginInvoke(Sub()
+                                Try
+                                    start()
+                                Finally
+                                    done.Set()
+                                End Try
+                            End Sub)
+            Dim dlg As T = Nothing
+            For i As Integer = 1 To 100
+                dlg = OnUi(Function() Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal))
+                If dlg IsNot Nothing Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.NotNull(dlg)
+            Thread.Sleep(1000)
+            OnUi(Sub() drive(dlg))
+            ProgramStart.KeepDialogs = False
+            Assert.True(done.WaitOne(60000))
+        Finally
+            ProgramStart.KeepDialogs = False
+        End Try
+    End Sub
+
+    ' Runs work with BROWSER set to a script that records what xdg-open hands to the browser; returns it.
+    Private Shared Function OpenedInBrowser(work As Action) As String
+        Dim rec As String = Path.Combine(Path.GetTempPath(), "browser_" & Guid.NewGuid.ToString("N"))
+        File.WriteAllText(rec & ".sh", "#!/bin/sh" & vbLf & "printf '%s' ""$1"" > """ & rec & ".tmp"" && mv """ & rec & ".tmp"" """ & rec & """" & vbLf)
+        Process.Start(New ProcessStartInfo("chmod", "+x """ & rec & ".sh""") With {.UseShellExecute = False}).WaitForExit()
+        Dim oldBrowser As String = Environment.GetEnvironmentVariable("BROWSER")
+        Environment.SetEnvironmentVariable("BROWSER", rec & ".sh")
+        Try
+            work()
+            For i As Integer = 1 To 75
+                If File.Exists(rec) Then Return File.ReadAllText(rec)
+                Thread.Sleep(200)
+            Next
+            Return ""
+        Finally
+            Environment.SetEnvironmentVariable("BROWSER", oldBrowser)
+            File.Delete(rec & ".sh") : File.Delete(rec)
+        End Try
+    End Function
+
+    Private Shared Function DialogsSince(n As Integer) As List(Of String)
+        SyncLock ProgramStart.ClosedDialogs
+            Return ProgramStart.ClosedDialogs.Skip(n).ToList()
+        End SyncLock
+    End Function
+
+    Private Shared Function DialogCount() As Integer
+        SyncLock ProgramStart.ClosedDialogs
+            Return ProgramStart.ClosedDialogs.Count
+        End SyncLock
+    End Function
+
+    ' J2: Tools > PutSerial (open while unlicensed) shows the licence dialog with the machine code; a
+    ' voucher typed in goes to the licence server, which refuses it: the refusal is shown and the
+    ' program stays unlicensed.
+    <Fact>
+    Public Sub PutSerialShowsMachineCodeAndTheServerRefusesTheVoucher()
+        Dim frm = ProgramStart.Window()
+        Assert.True(OnUi(Function() frm.PutSerialToolStripMenuItem.Enabled))
+        Dim n As Integer = DialogCount()
+        WithModal(Of Serials)(Sub() frm.PutSerialToolStripMenuItem.PerformClick(),
+                              Sub(dlg)
+                                  Assert.Equal(SerialHash, Serials_Text)
+                                  Assert.Equal(SerialHash, dlg.TextBox1.Text)
+                                  dlg.TextBox1.Text = "QWERT-ZUIOP-ASDFG-HJKLY-XCVBN"
+                                  dlg.BeginInvoke(Sub() dlg.Button2.PerformClick())
+                              End Sub)
+        Assert.False(AvailFunct(0))
+        Assert.Contains(DialogsSince(n), Function(d) d.EndsWith(": " & St(39)))
+    End Sub
+
+    ' J2: with the machine code in the dialog, its button orders a key by mail: the mail program gets
+    ' a mail to the vendor whose text (the vendor's invoice template) carries the machine code.
+    <Fact>
+    Public Sub LicenceDialogOrdersAKeyByMailWithTheMachineCode()
+        Dim frm = ProgramStart.Window()
+        Dim opened As String = OpenedInBrowser(Sub() WithModal(Of Serials)(Sub() frm.PutSerialToolStripMenuItem.PerformClick(),
+                                                                            Sub(dlg)
+                                                                                dlg.TextBox1.Text = SerialHash
+                                                                                dlg.Button2.PerformClick()
+                                                                            End Sub))
+        Assert.StartsWith("mailto:postmaster@vendor.example?subject=Freischaltcode&body=", opened)
+        Assert.Contains(Uri.EscapeDataString(SerialHash), opened)
+        Assert.False(AvailFunct(0))
+    End Sub
+
+    ' J21: Tools > Setup wizard opens the wizard on its second page, which brings up the settings
+    ' dialog on its tab for that page.
+    <Fact>
+    Public Sub SetupWizardMenuOpensTheWizardWithItsSettingsPage()
+        Dim frm = ProgramStart.Window()
+        Dim wizardPage As Integer = -1
+        WithModal(Of Properties)(Sub() frm.SetupWizardToolStripMenuItem.PerformClick(),
+                                 Sub(props)
+                                     wizardPage = frmSetup.curPageNo
+                                     Assert.Contains(Application.OpenForms.OfType(Of frmSetup)(), Function(f) f.Visible)
+                                     props.Close()
+                                 End Sub)
+        Assert.Equal(1, wizardPage)
+        Assert.Equal(1, Properties.propertyTab)
+        Assert.False(OnUi(Function() Application.OpenForms.OfType(Of frmSetup)().Any()))
+    End Sub
+
+    ' J24: Help > Help on the Internet > FAQ opens the vendor's FAQ page in the browser.
+    <Fact>
+    Public Sub FaqMenuOpensTheFaqPageInTheBrowser()
+        Dim frm = ProgramStart.Window()
+        Dim opened As String = OpenedInBrowser(Sub() OnUi(Sub() frm.FAQToolStripMenuItem.PerformClick()))
+        Assert.Equal(FAQsystemURL, opened)
+    End Sub
+
+    ' J24: Help > About shows the splash window with its version and an OK button that closes it;
+    ' the context help of the eye label shows its help text in the help window.
+    <Fact>
+    Public Sub AboutShowsTheSplashWithOkAndHelpTextsOpenTheHelpWindow()
+        Dim frm = ProgramStart.Window()
+        Dim shownOk As Boolean = False
+        WithModal(Of SplashScreen1)(Sub() frm.ÜberUnsToolStripMenuItem.PerformClick(),
+                                    Sub(splash)
+                                        shownOk = splash.btnOk.Visible
+                                        splash.btnOk.PerformClick()
+                                    End Sub)
+        Assert.True(shownOk)
+        Dim n As Integer = DialogCount()
+        OnUi(Sub() showHelp("lblInfo1"))
+        Assert.Contains(DialogsSince(n), Function(d) d.StartsWith("frmWebHelp"))
+        Assert.Contains(Sh(199), frmWebHelp.WebHtmlCode)
+    End Sub
+
+    ' J27: File > Exit asks first, and cancelling keeps the program open. Unlicensed nothing can be
+    ' saved, so the exam's changes are dropped without a save prompt; licensed, the save prompt
+    ' comes and its Cancel neither saves nor closes.
+    <Fact>
+    Public Sub ExitAsksFirstAndCancelKeepsTheProgramOpen()
+        Dim frm = ProgramStart.Window()
+        ' With any of these set the close would go through and end the test run.
+        Assert.False(stopProgram Or forcePrgEnd Or DontAskForPrgEnd Or AutoSave)
+        Dim n As Integer = DialogCount()
+        Try
+            HasChanged = True
+            OnUi(Sub() frm.ProgrammBeendenToolStripMenuItem.PerformClick())
+            Assert.False(HasChanged)
+            Assert.True(OnUi(Function() frm.Visible AndAlso frm.Timer5min.Enabled))
+            Assert.Equal(1, DialogsSince(n).Count)
+
+            AvailFunct(0) = True
+            HasChanged = True
+            OnUi(Sub() frm.ProgrammBeendenToolStripMenuItem.PerformClick())
+            Assert.True(HasChanged)
+            Assert.True(OnUi(Function() frm.Visible))
+            Assert.Equal(2, DialogsSince(n).Count)
+            Assert.NotEqual("", ReadFromIniFile(localinifile, "MainWin", "WinSize", "", IniRetVal.Text, "", 0))
+        Finally
+            AvailFunct(0) = False
+            HasChanged = False
+        End Try
+    End Sub
+
+    ' J27: the clean-up at close stops the timers, marks this station offline in the chat list,
+    ' takes it out of the network hosts and stores the program mode; afterwards the test puts the
+    ' running program back as it was.
+    <Fact>
+    Public Sub ClosingCleanUpTakesTheStationOffline()
+        Dim frm = ProgramStart.Window()
+        Dim host As String = cvtBase642Hex(SerialHash)
+        Dim cleanUp As MethodInfo = GetType(Form1).GetMethod("ClosingGarbageCollection", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim timer10 As Boolean = OnUi(Function() frm.Timer10sec.Enabled)
+        Try
+            OnUi(Sub()
+                     WriteToIniFile(NETini, "Hosts", host, CStr(Now()), 3, False, "", 0)
+                     cleanUp.Invoke(frm, Nothing)
+                 End Sub)
+            Assert.Equal("offline", ReadFromIniFile(ChatFileIni, "Members", CurrentUserAndHost, "", IniRetVal.Text, "", 0))
+            Assert.Equal("", ReadFromIniFile(NETini, "Hosts", host, "", IniRetVal.Text, "", 0))
+            Assert.Equal(CStr(PrgMode), ReadFromIniFile(localinifile, "System", "PrgMode", "", IniRetVal.Text, "", 0))
+            Assert.False(OnUi(Function() frm.Timer5min.Enabled Or frm.Timer10sec.Enabled))
+        Finally
+            OnUi(Sub()
+                     Abbruch = False : escKey = False
+                     frm.Timer5min.Enabled = True : frm.Timer10sec.Enabled = timer10
+                     WriteToIniFile(ChatFileIni, "Members", CurrentUserAndHost, "online", 3, False, "", 0)
+                     WriteToIniFile(NETini, "Hosts", host, CStr(Now()), 3, False, "", 0)
+                     AddHandler watchfolder.Changed, AddressOf frm.watchlog
+                     AddHandler watchfolder.Created, AddressOf frm.watchlog
+                     AddHandler watchfolder.Deleted, AddressOf frm.watchlog
+                     AddHandler watchfolder.Renamed, AddressOf frm.logrename
+                 End Sub)
+        End Try
+    End Sub
+End Class
