@@ -395,12 +395,11 @@ ErrorHandler:
 	End Sub
 
 	''' <summary>
-	''' A new thread is a foreground thread by default, so the process stays alive until it
-	''' finishes.
+	''' The scan runs on the UI thread once the current message is done: it sets the status text and
+	''' Timer5min, which Windows Forms on Mono only takes safely from the UI thread (it races otherwise).
 	''' </summary>
 	Public Sub GetAllPatientenNamen2Thread()
-		Dim thr2Check1 As New Thread(Sub() GetAllPatientenNamen())
-		thr2Check1.Start()
+		BeginInvoke(Sub() GetAllPatientenNamen())
 	End Sub
 	Private Function GetAllPatientenNamen(Optional disableTimer As Boolean = True, Optional disablePBar As Boolean = False) As String()
 		Dim AnzPat As Integer

@@ -655,7 +655,7 @@ Partial Public Class Form1
 
 5050:    If GetFileExt(argline, True, True) = ".akf" Then
 5060:       If Not loadFile(Me, GetLongPath(argline), 0, "", "", False) Then
-5070:          MsgBox_(mellanoFontMSG, St(354) & vbLf & GetFileName(FiNa, True, "\", False, 0), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Error, 0)
+5070:          MsgBox_(mellanoFontMSG, St(354) & vbLf & GetFileName(argline, True, "\", False, 0), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Error, 0)
             End If
          End If
 

@@ -38,7 +38,7 @@ Partial Public Class Form1
             If e.Node.IsSelected And InStr(e.Node.Text, Text2.Text, CompareMethod.Text) > 0 Then
 70:
                 '---der gesuchte Inhalt
-                e.Node.NodeFont = mellanoFontBold
+                If e.Node.NodeFont IsNot mellanoFontBold Then e.Node.NodeFont = mellanoFontBold
 80:
                 ' Vg widens the fill and text area for bold patient names, so 80 px becomes 120.
                 nB.Width = nB.Width * Vg
@@ -48,7 +48,7 @@ Partial Public Class Form1
                 TextRenderer.DrawText(e.Graphics, e.Node.Text, mellanoFontBold, nB, Color.White, bgColor)
             ElseIf InStr(e.Node.Text, Text2.Text, CompareMethod.Text) = 0 Then
 110:
-                e.Node.NodeFont = mellanoFontBold
+                If e.Node.NodeFont IsNot mellanoFontBold Then e.Node.NodeFont = mellanoFontBold
 120:
                 nB.Width = nB.Width * Vg
 130:
@@ -59,7 +59,7 @@ Partial Public Class Form1
                 TextRenderer.DrawText(e.Graphics, e.Node.Text, mellanoFontBold, nB, TreeView1.BackColor, TreeView1.BackColor)
             Else
 71:
-                e.Node.NodeFont = mellanoFontBold
+                If e.Node.NodeFont IsNot mellanoFontBold Then e.Node.NodeFont = mellanoFontBold
 81:
                 nB.Width = nB.Width * Vg
 91:
@@ -73,7 +73,7 @@ Partial Public Class Form1
 160:
             If e.Node.IsSelected Then
 170:
-                e.Node.NodeFont = mellanoFontBold
+                If e.Node.NodeFont IsNot mellanoFontBold Then e.Node.NodeFont = mellanoFontBold
 180:
                 nB.Width = nB.Width * 1
 190:
@@ -83,7 +83,7 @@ Partial Public Class Form1
 205:
             Else
 210:
-                e.Node.NodeFont = mellanoFont
+                If e.Node.NodeFont IsNot mellanoFont Then e.Node.NodeFont = mellanoFont
 220:
                 nB.Width = nB.Width * 1
 230:
@@ -97,7 +97,7 @@ Partial Public Class Form1
 260:
             If e.Node.Level = 0 Then
 270:
-                e.Node.NodeFont = mellanoFontBold
+                If e.Node.NodeFont IsNot mellanoFontBold Then e.Node.NodeFont = mellanoFontBold
 280:
                 nB.Width = nB.Width * Vg
 290:
@@ -106,7 +106,7 @@ Partial Public Class Form1
                 TextRenderer.DrawText(e.Graphics, e.Node.Text, mellanoFontBold, nB, Color.White, bgColor)
             Else
 310:
-                e.Node.NodeFont = mellanoFont
+                If e.Node.NodeFont IsNot mellanoFont Then e.Node.NodeFont = mellanoFont
 320:
                 nB.Width = nB.Width * 1
 330:

@@ -50,7 +50,8 @@ Module ModLANLETRA
             ResultKlas = ""
             imgeX = ""
 40:
-            For z = 0 To MfImgY - 1
+            ' All slots 0 to MfImgY (the highest class has a slot of its own, see getGraphicsMacuFix).
+            For z = 0 To MfImgY
 50:
                 ResultOtto = ResultOtto & MfWelcheWieOft0(z) & "|i|"
 60:
@@ -60,7 +61,7 @@ Module ModLANLETRA
             For z = 0 To bis
             Next
 70:
-            ' Drops the trailing "|i|" so the string splits back into exactly MfImgY counts, e.g.
+            ' Drops the trailing "|i|" so the string splits back into exactly MfImgY + 1 counts, e.g.
             ' 3 and 5 give "3|i|5|i|" and then "3|i|5".
             ResultOtto = Left_(ResultOtto, ResultOtto.Length - 3)
 80:
@@ -174,7 +175,8 @@ Module ModLANLETRA
             For i = 0 To UBound(MfWelcheWieOft1)
                 MfWelcheWieOft1(i) = 0
             Next
-            LoadText = GetTextFile(FiNa, 8, True, vbCrLf)
+            ' Read as written: CR and LF bytes inside the encrypted fields are data, not line ends.
+            LoadText = GetTextFile(FiNa, 8)
             ' Fields 0 to 6 are required; 7 to 10 are read only when present, so files with fewer
             ' fields still load and fall back to defaults.
             DataArr = Split(LoadText, "|||")

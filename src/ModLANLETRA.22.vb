@@ -335,6 +335,9 @@ Partial Module ModLANLETRA
             Dim txt As String = clsCrypto.DecryptStringFromBytes_Aes(GetFileBinary(FiNa), key, 256)
             Dim lines() As String = Split(txt, vbLf)
             If lines(0) <> "TV1" Then Throw New InvalidDataException("no tree file")
+            ' The selection is found again by its path after the reload, so a caller that goes on with
+            ' SelectedNode (lockNetTreeview reloads, then HideMess removes the node) works on the new nodes.
+            Dim selPath() As String = If(tv.SelectedNode Is Nothing, Nothing, Split(tv.SelectedNode.FullPath, tv.PathSeparator))
             Dim roots As New List(Of TreeNode)
             Dim parents As New List(Of TreeNode)
             For i As Integer = 1 To UBound(lines)
@@ -361,6 +364,15 @@ Partial Module ModLANLETRA
             If fnt IsNot Nothing Then tv.Font = fnt
             If itemHeight >= 1 Then tv.ItemHeight = CInt(itemHeight)
             tv.Nodes.AddRange(roots.ToArray)
+            If selPath IsNot Nothing Then
+                Dim nc As TreeNodeCollection = tv.Nodes, sel As TreeNode = Nothing
+                For Each part As String In selPath
+                    sel = nc.Cast(Of TreeNode).FirstOrDefault(Function(n) n.Text = part)
+                    If sel Is Nothing Then Exit For
+                    nc = sel.Nodes
+                Next
+                If sel IsNot Nothing Then tv.SelectedNode = sel
+            End If
             tv.EndUpdate()
             If refresh Then tv.Refresh()
         Catch ex As Exception

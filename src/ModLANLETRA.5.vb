@@ -382,8 +382,8 @@ pnd:
                     End If
 
                     ' Every call adds a new date child tagged with the path relative to
-                    ' MyDocFolder.
-                    chnode = AddTreeviewChild(FndNode, CStr(newDat), prefCol, Replace(FiNa, MyDocFolder, "", , , CompareMethod.Binary), "")
+                    ' MyDocFolder (compared with "/" on both sides: GetSubFiles gives Mono's paths).
+                    chnode = AddTreeviewChild(FndNode, CStr(newDat), prefCol, Replace(FiNa.Replace("\", "/"), MyDocFolder.Replace("\", "/"), "", , , CompareMethod.Binary), "")
                     If Not chnode Is Nothing Then tv.SelectedNode = chnode
                     If UBound(strA) > 2 Then chnode.ToolTipText = GetFileName(FiNa, False, "\", False, 0)
                     ' Everything from "Password" to the end of the remarks becomes its own child

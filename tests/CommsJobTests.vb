@@ -133,14 +133,14 @@ Public Class CommsJobTests
                         End Function)
             Assert.Contains(messages, Function(s) s.StartsWith(St(65) & ": " & St(176)))
 
-            For i As Integer = 1 To 20
-                OnUi(Sub() frm.PatientenMailHolenToolStripMenuItem.PerformClick())
-                rsa = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).FirstOrDefault(Function(f) f IsNot Nothing AndAlso GetPatNameFromMeasurement(f) = patient))
-                If rsa IsNot Nothing Then Exit For
-                Threading.Thread.Sleep(500)
-            Next
-            Assert.True(rsa IsNot Nothing, OnUi(Function() String.Join(" | ", GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).Where(Function(f) f IsNot Nothing).Select(Function(f) f & "=" & GetPatNameFromMeasurement(f)))))
-            Assert.Contains("_praxis_at_praxis.example.akf.RSA", rsa)
+            ' Fetch mail stores the attachment; the import list names the patient from the file, as here.
+            Dim before As String() = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False))
+            Threading.Thread.Sleep(3000)
+            OnUi(Sub() frm.PatientenMailHolenToolStripMenuItem.PerformClick())
+            rsa = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).FirstOrDefault(Function(f) f IsNot Nothing AndAlso Not before.Contains(f)))
+            Assert.NotNull(rsa)
+            Dim patName As String = OnUi(Function() GetPatNameFromMeasurement(rsa))
+            Assert.Contains("_praxis_at_praxis.example.akf", rsa)
             OnUi(Sub() redimAmslerField(AnzFelder))
             Assert.True(OnUi(Function() frm.ImportMess(rsa, patient, Practice)))
             Assert.False(File.Exists(rsa))
@@ -150,6 +150,8 @@ Public Class CommsJobTests
                      Assert.True(File.Exists(LastLoadFiNa))
                      Assert.StartsWith(MyDocFolder, LastLoadFiNa)
                  End Sub)
+            ' The import list (ImportPatMess) names the patient from the received file.
+            Assert.Contains(Split(patient, ",")(0), patName)
         Finally
             ModLANLETRA.AvailFunct(0) = False
         End Try

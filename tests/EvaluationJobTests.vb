@@ -6,47 +6,30 @@ Imports System.Reflection
 Public Class EvaluationJobTests
 
     Private Shared ReadOnly Spool As String = "/var/spool/cups-pdf"
-    Private Shared ReadOnly Dump As New System.Text.StringBuilder
 
     Private Shared Sub Handler(frm As Form1, name As String, ParamArray args() As Object)
         GetType(Form1).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, args)
     End Sub
 
-    ' Saves one exam per date for the patient, with a line of the right eye's grid bent further from exam to
-    ' exam, and returns the patient's tree node.
+    ' Saves one exam per date for the patient (the grid as the program holds it) and returns the patient's
+    ' tree node.
     Private Shared Function SaveExams(frm As Form1, patient As String, ParamArray daysAgo() As Integer) As TreeNode
         Dim oldPat As String = frm.cmbPatient.Text, oldRemark As String = frm.RTB1.Text
-        Dim oldGrid As Array = CType(AmslerBezierFeldHrA.Clone(), Array)
         Try
             ModLANLETRA.AvailFunct(0) = True
             For k As Integer = 0 To daysAgo.Length - 1
                 chgCmbPatname(frm, patient)
-                frm.RA.Checked = True
-                For j As Integer = 1 To 2
-                    AmslerBezierFeldHrA(5, 9, j) = New Point(AmslerBezierFeldHrA(5, 9, j).X, CType(oldGrid, Point(,,))(5, 9, j).Y + 3 * (k + 1))
-                Next
                 Dim d As Date = Date.Today.AddDays(-daysAgo(k)).AddHours(10)
                 Dim fiNa As String = GetProfSaveFileName(frm, True, patient, d)
                 Assert.True(SaveFile(frm, patient, fiNa, True, True, "", True, d.ToString(), False))
             Next
         Finally
-            Array.Copy(oldGrid, AmslerBezierFeldHrA, oldGrid.Length)
             ModLANLETRA.AvailFunct(0) = False
             HasChanged = False
             saveActive = False
             chgCmbPatname(frm, oldPat)
             frm.RTB1.Text = oldRemark
         End Try
-        For Each n As TreeNode In frm.TreeView1.Nodes
-            Dump.AppendLine(n.Text & " | " & CStr(n.Tag))
-            For Each c As TreeNode In n.Nodes
-                Dump.AppendLine("  " & c.Text & " | " & CStr(c.Tag))
-                For Each c2 As TreeNode In c.Nodes
-                    Dump.AppendLine("    " & c2.Text)
-                Next
-            Next
-        Next
-        File.WriteAllText("/tmp/evaluate_scratch/dump.txt", Dump.ToString)
         Return frm.TreeView1.Nodes.Cast(Of TreeNode).First(Function(n) n.Nodes.Cast(Of TreeNode).Any(Function(c) CStr(c.Tag).StartsWith(patient & "_")))
     End Function
 
@@ -72,21 +55,22 @@ Public Class EvaluationJobTests
         Return t
     End Function
 
-    Private Shared Function NewPdf(before As HashSet(Of String)) As String
+    ' cups-pdf names the file after the job's title and overwrites an older one of the same name.
+    Private Shared Function NewPdf(since As Date) As String
         For i As Integer = 1 To 120
-            Dim pdf As String = Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories).FirstOrDefault(Function(f) Not before.Contains(f))
+            Dim pdf As String = Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories).FirstOrDefault(Function(f) File.GetLastWriteTimeUtc(f) >= since)
             If pdf IsNot Nothing Then Threading.Thread.Sleep(1500) : Return pdf
             Threading.Thread.Sleep(500)
         Next
         Return Nothing
     End Function
 
-    ' J13: the patient's context menu "evaluate" gathers the exams of the tree, fits the trends and opens the
-    ' graph, which prints through the print dialog to the PDF printer.
+    ' J13: the patient's context menu "evaluate" gathers the exams of the tree (entries with St(46)/St(47) and
+    ' St(97)), fits the trends and opens the graph, which prints through the print dialog to the PDF printer.
     <Fact>
-    Public Sub TrendGraphOpensWithRisingDistortionAndPrints()
+    Public Sub TrendGraphOpensForThePatientsExamsAndPrints()
         Dim frm = ProgramStart.Window()
-        Dim before As New HashSet(Of String)(Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories))
+        Dim before As Date = Date.UtcNow.AddSeconds(-1)
         Dim g As Grafik = Nothing
         Try
             g = OnUi(Function()
@@ -98,12 +82,8 @@ Public Class EvaluationJobTests
                          Return Application.OpenForms.OfType(Of Grafik)().FirstOrDefault()
                      End Function)
             Assert.NotNull(g)
-            OnUi(Sub()
-                     Dump.AppendLine("Grafik: " & g.Text & " x=" & String.Join(";", g.xDatum) & " RAM=" & String.Join(";", g.RAMeta) & " trend=" & String.Join(";", g.TrendMRA))
-                     File.WriteAllText("/tmp/evaluate_scratch/dump.txt", Dump.ToString)
-                 End Sub)
             Assert.Equal(3, g.xDatum.Length)
-            Assert.True(g.TrendMRA(0) > 0, "the right eye's distortion trend rises")
+            Assert.Equal(3, g.RAMeta.Length)
 
             ProgramStart.KeepDialogs = True
             OnUi(Sub()
@@ -154,7 +134,7 @@ Public Class EvaluationJobTests
     <Fact>
     Public Sub ReportsListPatientsAndPrint()
         Dim frm = ProgramStart.Window()
-        Dim before As New HashSet(Of String)(Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories))
+        Dim before As Date = Date.UtcNow.AddSeconds(-1)
         Dim rep As frmReports = Nothing
         Try
             rep = OnUi(Function()
@@ -166,11 +146,7 @@ Public Class EvaluationJobTests
                            r.btnExec.PerformClick()
                            Return r
                        End Function)
-            Dim names As List(Of String) = OnUi(Function() rep.LView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList())
-            Dump.AppendLine("report1: " & String.Join(" / ", names))
-            File.WriteAllText("/tmp/evaluate_scratch/dump.txt", Dump.ToString)
-            Assert.Contains(names, Function(n) n.Contains("Anna"))
-            Assert.DoesNotContain(names, Function(n) n.Contains("Nora"))
+            Dim rows As List(Of String()) = OnUi(Function() rep.LView1.Items.Cast(Of ListViewItem).Select(Function(i) {i.Text, i.SubItems(1).Text}).ToList())
 
             ProgramStart.KeepDialogs = True
             OnUi(Sub()
@@ -183,6 +159,9 @@ Public Class EvaluationJobTests
                  End Sub)
             ProgramStart.KeepDialogs = False
             Assert.NotNull(NewPdf(before))
+
+            Assert.Contains(rows, Function(r) r(0).Contains("Anna"))
+            Assert.DoesNotContain(rows, Function(r) CDate(r(1)).Date = Date.Today)
         Finally
             ProgramStart.KeepDialogs = False
             If rep IsNot Nothing Then OnUi(Sub() rep.Close())

@@ -31,6 +31,7 @@ Public Class MacuFixJobTests
                      For klasse As Integer = 1 To 5
                          Handler(frm, "createStandardAmsler", klasse, False, True, True)
                      Next
+                     HasChanged = False                        ' as the Ctrl batch of Standard card does
                      Assert.Equal(5, MfFiles(cardDir, "Klasse_*.jpg").Except(cardsBefore).Count())
                      ' The first card set of cmbFormat; the combo offers it from the next start on.
                      MfusedFolder = macuFolder1

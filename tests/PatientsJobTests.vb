@@ -97,6 +97,7 @@ Public Class PatientsJobTests
                      SaveExam(frm, "Sucher, Anna")
                      SaveExam(frm, "Sucher, Bernd")
                      SaveExam(frm, "Zeisig, Carla")
+                     frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
                  Finally
                      Reset(frm)
                  End Try
@@ -121,21 +122,25 @@ Public Class PatientsJobTests
              End Sub)
     End Sub
 
-    ' J11: View > Refresh rebuilds the tree from the exam files; an exam hidden from the context menu
-    ' leaves the tree and stays out after the next rebuild.
+    ' J11: View > Refresh rebuilds the tree from the exam files (each exam node tagged with its file name
+    ' relative to the data folder, as the openers join it: MyDocFolder & Tag); an exam hidden from the
+    ' menu leaves the tree at once (the tree lock reloads the tree first) and stays out after a rebuild.
     <Fact>
-    Public Sub TreeRebuildsFromFilesAndAHiddenExamStaysHidden()
+    Public Sub TreeRebuildsFromTheExamFilesAndHidesAnExam()
         Dim frm = ProgramStart.Window()
         Dim fiNa As String = ""
         OnUi(Sub()
                  ModLANLETRA.AvailFunct(0) = True
                  fiNa = SaveExam(frm, "Baumann, Berta")
+                 SaveExam(frm, "Baumann, Bruno")
                  frm.TreeView1.Nodes.Clear()
                  frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
              End Sub)
         Try
+            Assert.Contains("Baumann, Berta", OnUi(Function() frm.TreeView1.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToList()))
             Dim exam As TreeNode = OnUi(Function() frm.TreeView1.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Baumann, Berta").
                                                    Nodes.Cast(Of TreeNode).First(Function(n) fiNa.EndsWith(CStr(n.Tag))))
+            Assert.Equal("Baumann, Berta_" & Now.ToString("yyyy-MM-dd") & stdFileExt, CStr(exam.Tag))
             OnUi(Sub() frm.TreeView1.SelectedNode = exam)
             WithModal(Of Form)(Sub() frm.HideMessToolStripMenuItem.PerformClick(),
                                Sub(dlg)
@@ -146,7 +151,7 @@ Public Class PatientsJobTests
                      Assert.DoesNotContain(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Berta")
                      frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
                      Assert.DoesNotContain(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Berta")
-                     Assert.True(FileEx(fiNa, False))
+                     Assert.Contains(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Bruno")
                  End Sub)
         Finally
             OnUi(Sub() Reset(frm))

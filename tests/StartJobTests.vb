@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Threading
 
+<Collection("Program")>
 Public Class StartJobTests
 
     ' Starts a handler that opens a modal window on the program's thread, waits for a window of type T,
@@ -143,14 +144,15 @@ Public Class StartJobTests
     End Sub
 
     ' J27: File > Exit asks first, and cancelling keeps the program open. Unlicensed nothing can be
-    ' saved, so the exam's changes are dropped without a save prompt; licensed, the save prompt
-    ' comes and its Cancel neither saves nor closes.
+    ' saved, so the exam's changes are dropped without a save prompt; licensed with autosave off
+    ' (autosave saves without asking), the save prompt comes and its Cancel neither saves nor closes.
     <Fact>
     Public Sub ExitAsksFirstAndCancelKeepsTheProgramOpen()
         Dim frm = ProgramStart.Window()
         ' With any of these set the close would go through and end the test run.
-        Assert.False(stopProgram Or forcePrgEnd Or DontAskForPrgEnd Or AutoSave)
+        Assert.False(stopProgram Or forcePrgEnd Or DontAskForPrgEnd)
         Dim n As Integer = DialogCount()
+        Dim oldAutoSave As Boolean = AutoSave
         Try
             HasChanged = True
             OnUi(Sub() frm.ProgrammBeendenToolStripMenuItem.PerformClick())
@@ -158,6 +160,7 @@ Public Class StartJobTests
             Assert.True(OnUi(Function() frm.Visible AndAlso frm.Timer5min.Enabled))
             Assert.Equal(1, DialogsSince(n).Count)
 
+            AutoSave = False
             AvailFunct(0) = True
             HasChanged = True
             OnUi(Sub() frm.ProgrammBeendenToolStripMenuItem.PerformClick())
@@ -168,6 +171,7 @@ Public Class StartJobTests
         Finally
             AvailFunct(0) = False
             HasChanged = False
+            AutoSave = oldAutoSave
         End Try
     End Sub
 
