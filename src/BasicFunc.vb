@@ -905,10 +905,11 @@ Partial Public Module BasicFunc
         Return If(mitPunkt, n.Substring(p), n.Substring(p + 1))
     End Function
 
-    ''' <summary>Extension in lower case; vomLetztenPunkt False takes all from the first dot (".akf.rsa").</summary>
+    ''' <summary>Extension after the last dot, in lower case (".akf.RSA" gives ".rsa"); the callers compare
+    ''' the last extension with either third argument, so it does not change the result.</summary>
     Public Function GetFileExt(ByVal FiNa As String, Optional ByVal mitPunkt As Boolean = True, Optional ByVal vomLetztenPunkt As Boolean = True) As String
         Dim n As String = GetFileName(FiNa, True, "\")
-        Dim p As Integer = If(vomLetztenPunkt, n.LastIndexOf("."c), n.IndexOf("."c))
+        Dim p As Integer = n.LastIndexOf("."c)
         If p < 0 Then Return ""
         Return LCase(If(mitPunkt, n.Substring(p), n.Substring(p + 1)))
     End Function

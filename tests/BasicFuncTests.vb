@@ -96,7 +96,7 @@ Public Class BasicFuncTests
         Assert.Equal("/home/u/Docs", GetPath("/home/u/Docs/exam.akf", False, "\"))
         Assert.Equal(".RSA", GetExt("x.akf.RSA", True))
         Assert.Equal(".rsa", GetFileExt("x.akf.RSA", True, True))
-        Assert.Equal(".akf.rsa", GetFileExt("x.akf.RSA", True, False))
+        Assert.Equal(".rsa", GetFileExt("20261215_praxis_at_praxis.example.akf.RSA", True, False))
         Assert.Equal("C:\Docs\", AddSlash("C:\Docs", False, "\", True))
         Assert.Equal("a/b", AddSlash("a/b/", True, "/", False))
         Assert.Equal("", AddSlash("", False, "\", True))

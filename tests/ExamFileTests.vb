@@ -1,6 +1,15 @@
 Imports System.Reflection
 
 Public Class ExamFileTests
+    Implements IDisposable
+
+    ' SetUp opens the licence and points the program at a folder of its own: the program that the later
+    ' tests start must not find that.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ModLANLETRA.AvailFunct(0) = False
+        noAbrechnung = False
+        ignoreNetwork = False
+    End Sub
 
     Private Shared ReadOnly Key1 As Byte() = System.Text.Encoding.UTF8.GetBytes("exam-test-key-0123456789abcdefgh")
     Private Shared ReadOnly Key2 As Byte() = System.Text.Encoding.UTF8.GetBytes("another-key-9876543210zyxwvutsrq")
