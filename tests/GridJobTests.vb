@@ -2,6 +2,7 @@ Imports System.Reflection
 
 ' J3 and J4 through the started program: the mouse on PicB1 (its handlers run as Windows Forms raises the
 ' events), cmdNull, the eye buttons, the EyeSwap and CopyValues menus, and the result line lblValues.
+<Collection("Program")>
 Public Class GridJobTests
 
     ' Raises a mouse event of PicB1 through the control's own On... method, so Form1's handlers run.

@@ -3,6 +3,7 @@ Imports System.Reflection
 ' J25, J26 and J28 through the started program: the MacuFix tab with its standard cards, the test run
 ' (btnStart, its timers, the answer buttons), the .ak1 saved and loaded back; the viewing distance shown
 ' while cbWatchDistance watches the sensor stand-in; the webcam menu item the code keeps disabled.
+<Collection("Program")>
 Public Class MacuFixJobTests
     Private Const DistFile As String = "/var/lib/lanletra-stubs/devices/distance_mm"
 
