@@ -26,10 +26,10 @@ Partial Module ModLANLETRA
 
         tmpFiDat = FileDate
 
-        If InStr(tmpFiDat, Now.Date) > 0 Then
-            lockNetTreeview(frm.TreeView1, frm.ImageList1, 20)
-            isAllreadyLocked = True
-        End If
+        ' Every entry goes in under the tree lock: the lock reloads the stored tree, so an exam dated
+        ' on an earlier day, entered outside it (and not stored), was dropped by the next lock.
+        lockNetTreeview(frm.TreeView1, frm.ImageList1, 20)
+        isAllreadyLocked = True
         bInsideDat = False
         bSeekingtheInside = False
         bMarker = False

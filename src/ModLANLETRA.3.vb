@@ -312,6 +312,9 @@ StartErr:
                 cmbPatAdd(frm, toStr)
             End If
             frm.cmbPatient.SelectedItem = toStr
+            ' Mono's sorted combo keeps its selected index when the new name is inserted at it, so the
+            ' assignment above found the index unchanged and left the old name shown: select afresh.
+            If frm.cmbPatient.Text <> toStr AndAlso Equals(frm.cmbPatient.SelectedItem, toStr) Then frm.cmbPatient.SelectedIndex = -1 : frm.cmbPatient.SelectedItem = toStr
         End If
         WriteLog("Done ModLANLETRA.chgCmbPatname", 1100)
 

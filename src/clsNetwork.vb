@@ -94,9 +94,14 @@ Partial Public Class clsNetwork
     Public Shared Function DownloadFile(ByVal url As String, ByVal target As String) As String
         BasicFunc.WriteLog("Do clsNetwork.DownloadFile: " & url, 1100, 0, 0, True)
         Try
-            Using wc As New WebClient()
-                wc.DownloadFile(url, target)
-            End Using
+            ' On a worker thread, given up after the usual 100 s: under Mono a request from the window's timer
+            ' was seen to wait for ever, and with it the window.
+            Dim wc As New WebClient()
+            If Not Task.Run(Sub() wc.DownloadFile(url, target)).Wait(100000) Then
+                wc.CancelAsync()
+                Throw New WebException("timeout", WebExceptionStatus.Timeout)
+            End If
+            wc.Dispose()
             Return target
         Catch ex As Exception
             BasicFunc.WriteLog("clsNetwork.DownloadFile: " & url & vbNewLine & ex.Message, 900, 0, 0, True)
