@@ -26,6 +26,7 @@ Public Module ProgramStart
                 programThread.SetApartmentState(ApartmentState.STA)
                 programThread.IsBackground = True
                 programThread.Start()
+                AddHandler AppDomain.CurrentDomain.DomainUnload, AddressOf StopProgram
             End If
         End SyncLock
         ready.WaitOne(TimeSpan.FromMinutes(3))
@@ -49,6 +50,14 @@ Public Module ProgramStart
             startError = ex
             ready.Set()
         End Try
+    End Sub
+
+    ' At the end of the run the program's message loop is ended: Mono can't unload the test domain while a
+    ' thread waits in X's poll.
+    Private Sub StopProgram(sender As Object, e As EventArgs)
+        KeepDialogs = False
+        If mainWindow IsNot Nothing AndAlso mainWindow.IsHandleCreated Then mainWindow.BeginInvoke(Sub() Application.ExitThread())
+        programThread.Join(10000)
     End Sub
 
     Private Sub Started(sender As Object, e As EventArgs)
