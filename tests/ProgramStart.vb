@@ -78,6 +78,36 @@ Public Module ProgramStart
         Next
     End Sub
 
+    ' Starts a handler that opens a modal window on the program's thread, waits for a window of type T,
+    ' lets drive() work on it and waits until the handler has returned (later windows get the closer).
+    Public Sub WithModal(Of T As Form)(start As Action, drive As Action(Of T))
+        Dim frm = ProgramStart.Window()
+        Dim done As New ManualResetEvent(False)
+        ProgramStart.KeepDialogs = True
+        Try
+            frm.BeginInvoke(Sub()
+                                Try
+                                    start()
+                                Finally
+                                    done.Set()
+                                End Try
+                            End Sub)
+            Dim dlg As T = Nothing
+            For i As Integer = 1 To 100
+                dlg = OnUi(Function() Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal))
+                If dlg IsNot Nothing Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.NotNull(dlg)
+            Thread.Sleep(1500)
+            OnUi(Sub() drive(dlg))
+            ProgramStart.KeepDialogs = False
+            Assert.True(done.WaitOne(60000))
+        Finally
+            ProgramStart.KeepDialogs = False
+        End Try
+    End Sub
+
     ''' <summary>Runs work on the program's UI thread and returns its result.</summary>
     Public Function OnUi(Of T)(work As Func(Of T)) As T
         Return CType(Window().Invoke(work), T)

@@ -4,36 +4,6 @@ Imports System.Threading
 <Collection("Program")>
 Public Class StartJobTests
 
-    ' Starts a handler that opens a modal window on the program's thread, waits for a window of type T,
-    ' lets drive() work on it and waits until the handler has returned (later windows get the closer).
-    Private Shared Sub WithModal(Of T As Form)(start As Action, drive As Action(Of T))
-        Dim frm = ProgramStart.Window()
-        Dim done As New ManualResetEvent(False)
-        ProgramStart.KeepDialogs = True
-        Try
-            frm.BeginInvoke(Sub()
-                                Try
-                                    start()
-                                Finally
-                                    done.Set()
-                                End Try
-                            End Sub)
-            Dim dlg As T = Nothing
-            For i As Integer = 1 To 100
-                dlg = OnUi(Function() Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal))
-                If dlg IsNot Nothing Then Exit For
-                Thread.Sleep(200)
-            Next
-            Assert.NotNull(dlg)
-            Thread.Sleep(1000)
-            OnUi(Sub() drive(dlg))
-            ProgramStart.KeepDialogs = False
-            Assert.True(done.WaitOne(60000))
-        Finally
-            ProgramStart.KeepDialogs = False
-        End Try
-    End Sub
-
     ' Runs work with BROWSER set to a script that records what xdg-open hands to the browser; returns it.
     Private Shared Function OpenedInBrowser(work As Action) As String
         Dim rec As String = Path.Combine(Path.GetTempPath(), "browser_" & Guid.NewGuid.ToString("N"))
