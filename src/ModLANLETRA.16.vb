@@ -55,7 +55,7 @@ Partial Module ModLANLETRA
 		WriteLog("MouseClick bDrawScotom: " & bDrawScotom, 999, 0, 0, True)
 		WriteLog("MouseClick CheckBox1.Checked, cbHori.Checked, cbVert.Checked: " &
 						 frm.CheckBox1.Checked & DelimNames & frm.cbHori.Checked & DelimNames & frm.cbVert.Checked, 999, 0, 0, True)
-		If CalibrationMode Or allowDoubleMode Then Exit Sub
+		If allowDoubleMode Then Exit Sub
 		' Below lWinOSThres with vertical lines shown, the click X is shifted by half a field
 		' width. For example, AFeldBreite 30 adds 15.
 		If lWinOs < lWinOSThres And frm.cbVert.Checked = True Then iX = CInt(e.X + AFeldBreite / 2) Else iX = e.X
@@ -242,7 +242,7 @@ L0:
 			StartMouseX = e.X : StartMouseY = e.Y
 
 
-			If Not frm.CheckBox1.Checked Then
+			If frm.CheckBox1.Checked Then
 				scotomaOld = scotomaCur
 				scot = GetCurScotoma(frm, scotoma, StartMouseX, StartMouseY)
 				If scot > -1 Then scotomaCur = scot
@@ -321,7 +321,7 @@ L0:
 				DrawPath(frm)
 
 			ElseIf bMoveScotom Then
-				If frm.CheckBox1.Checked = False Then
+				If frm.CheckBox1.Checked Then
 					scotoma(scotomaCur, 0) = x
 					scotoma(scotomaCur, 1) = y
 				Else
@@ -404,7 +404,7 @@ L0:
 								calcEllipse(scotoma_Meta, scotomaCur_Meta)
 							End If
 						Else
-							If frm.CheckBox1.Checked Then
+							If Not frm.CheckBox1.Checked Then
 								scotoma_Meta(scotomaCur_Meta, 0) = scotmanuell(0).X
 								scotoma_Meta(scotomaCur_Meta, 1) = scotmanuell(0).Y
 							Else

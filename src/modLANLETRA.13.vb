@@ -521,6 +521,7 @@ ErrorHandler:
             WriteLog("ModLANLETRA.calcMainFormSize.New AFeldDim: " & AFeldDim, 900)
 
         End If
+        MyAFeldDim = AFeldDim
         Exit Sub
 ErrorHandler:
         WriteLog("ModLANLETRA.calcMainFormSize: " & Err.Description, logmode, Err.Number)

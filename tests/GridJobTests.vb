@@ -59,6 +59,15 @@ Public Class GridJobTests
                      Assert.Equal(y4, AmslerBezierFeldH(10, 3, 1).Y)
                      Assert.Equal(y4, AmslerBezierFeldH(5, 3, 1).Y)
 
+                     ' Calibration: with the menu on, a click on the grid sets the mouse offsets; the second
+                     ' menu click ends it and stores them.
+                     frm.CalibrationToolStripMenuItem.PerformClick()
+                     Klick(frm, 300, 310)
+                     Assert.Equal(CInt(frm.PicB1.Height / 2) - 300, MouseCalibX)
+                     frm.CalibrationToolStripMenuItem.PerformClick()
+                     Assert.False(CalibrationMode)
+                     Assert.Equal(MouseCalibX & "," & MouseCalibY, ReadFromIniFile(localinifile, "System", "MouseCalibration", "", IniRetVal.Text))
+
                      ' On the straight grid a freehand loop becomes a metamorphopsia ellipse.
                      Maus(frm, "MouseDown", 140, 100)
                      For w As Integer = 0 To 360 Step 20
@@ -68,7 +77,16 @@ Public Class GridJobTests
                      Assert.InRange(scotoma_Meta(scotomaCur_Meta, 0), 95, 105)
                      Assert.InRange(scotoma_Meta(scotomaCur_Meta, 2), 70, 90)
                      Assert.InRange(scotoma_Meta(scotomaCur_Meta, 3), 40, 60)
+
+                     ' Dragging the ellipse moves it; no second one is drawn.
+                     Dim cur As Integer = scotomaCur_Meta
+                     Maus(frm, "MouseDown", 100, 100)
+                     Maus(frm, "MouseMove", 130, 110)
+                     Maus(frm, "MouseUp", 130, 110)
+                     Assert.Equal(CInt(130 / ZoomFaktorAmsler), scotoma_Meta(cur, 0))
+                     Assert.Equal(cur + 1, GetScotoma1stFree(scotoma_Meta))
                  Finally
+                     MouseCalibX = 0 : MouseCalibY = 0
                      Done(frm, wasLocked)
                  End Try
              End Sub)
