@@ -103,9 +103,8 @@ Partial Module ModLANLETRA
             frm.ToolStripStatusLabel1.Text = "restore ..."
             tFiles = GetSubFiles(PutPath, "*.*", 1, True, False)
 
-            ' Needs at least two entries, because the first file is skipped. With fewer, res stays
-            ' 0.
-            If UBound(tFiles) > 0 Then
+            ' With no file at all, res stays 0.
+            If UBound(tFiles) >= 0 Then
                 tdtumFile = Now()
                 iCount = 0
                 ' Slot 0 is the newest user-host archive and slot 1 the newest DATA archive. A
@@ -116,7 +115,7 @@ Partial Module ModLANLETRA
                 dtumFile = CDate("01.01.1990")
                 tdtumFile = dtumFile
                 backupFiles(0) = "" : backupFiles(1) = ""
-                For iCount = 1 To UBound(tFiles) ' erstes File will ich nicht
+                For iCount = 0 To UBound(tFiles)
                     ' This matches the "DATA_" archive name from backItUp. Of several matches, the
                     ' newest by last write time wins.
                     If InStr(tFiles(iCount), "_DATA_", CompareMethod.Text) > 0 Then
@@ -140,6 +139,9 @@ Partial Module ModLANLETRA
                         End If
                     End If
                 Next
+                ' A single data folder gets only the DATA archive from backItUp, which then holds
+                ' the local folder too.
+                If backupFiles(0) = "" Then backupFiles(0) = backupFiles(1)
                 ' The user-host archive is extracted first because the ini read at 175 is only
                 ' looked up after it. The res codes are: 1 no user-host archive, 4 its extraction
                 ' failed, 2 no DATA archive or DocFolder empty, 3 DATA extraction failed.
@@ -149,7 +151,7 @@ Partial Module ModLANLETRA
                         strIniFile = AddSlash(strIniFile, False, "\", True)
                         If UserVersion = "S" Then strIniFile = strIniFile & "LANLETRA-User.ini"
                         If UserVersion = "P" Then strIniFile = strIniFile & "LANLETRA.ini"
-                        UserDocFolder = AddSlash(CStr(ReadFromIniFile(strIniFile, "System", "DocFolder", "", IniRetVal.Text, "", 0)), False, "\", True)
+                        UserDocFolder = AddSlash(CStr(ReadFromIniFile(strIniFile, "System", "DocFolder", MyDocFolderLocal, IniRetVal.Text, "", 0)), False, "\", True)
                         If LCase(GetExt(backupFiles(1), True)) = ".zip" And UserDocFolder.Length > 0 Then
                             If getFilesFromArchiv(backupFiles(1), UserDocFolder, frm.ToolStripProgressBar1, frm, True) = False Then
                                 res = 3

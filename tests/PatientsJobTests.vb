@@ -129,12 +129,15 @@ Public Class PatientsJobTests
     End Sub
 
     ' J22: File > Backup writes the data archive into the folder chosen in the dialog and notes the
-    ' folder and the date for the next automatic backup and the reminder.
+    ' folder and the date for the next automatic backup and the reminder; File > Restore brings back from it
+    ' a file deleted since.
     <Fact>
-    Public Sub BackupMenuWritesTheDataArchiveIntoTheChosenFolder()
+    Public Sub BackupMenuWritesTheDataArchiveAndRestoreBringsItBack()
         Dim frm = ProgramStart.Window()
         Dim bak As String = Path.Combine(Path.GetTempPath(), "bak_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(bak)
+        Dim marker As String = Path.Combine(OnUi(Function() MyDocFolder).Replace("\", "/"), "restore-check.txt")
+        File.WriteAllText(marker, "x")
         OnUi(Sub() WriteToIniFile(iniFile, "System", "BackupPath", bak, 3, False, "", 0))
         WithModal(Of Form)(Sub() frm.DatensicherungToolStripMenuItem.PerformClick(),
                            Sub(dlg)
@@ -146,6 +149,32 @@ Public Class PatientsJobTests
         Assert.Single(zips)
         Assert.Contains("LANLETRA.ini", System.Text.Encoding.UTF8.GetString(File.ReadAllBytes(zips(0))))
         Assert.Equal(Now.Date, CDate(ReadFromIniFile(iniFile, "System", "BackupLastDate", "", IniRetVal.Text)).Date)
+
+        ' Restore: Yes to the question, the backup folder in the folder dialog, OK to the message. The restart
+        ' that follows can't be done in the test runner's domain (it has no entry assembly) and is logged.
+        File.Delete(marker)
+        ProgramStart.KeepDialogs = True
+        Try
+            OnUi(Sub()
+                     Dim t As New Windows.Forms.Timer With {.Interval = 300}
+                     AddHandler t.Tick, Sub()
+                                            Dim dlg As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso f.Visible)
+                                            If TypeOf dlg Is frmDialog OrElse dlg?.GetType().Name = "MessageBoxForm" Then
+                                                dlg.DialogResult = DialogResult.Yes
+                                            ElseIf dlg IsNot Nothing Then
+                                                CType(dlg.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(dlg), FolderBrowserDialog).SelectedPath = bak
+                                                dlg.DialogResult = DialogResult.OK
+                                            End If
+                                        End Sub
+                     t.Start()
+                     frm.RestoreToolStripMenuItem.PerformClick()
+                     t.Stop()
+                 End Sub)
+        Finally
+            ProgramStart.KeepDialogs = False
+            forcePrgEnd = False
+        End Try
+        Assert.True(File.Exists(marker))
     End Sub
 
 End Class
