@@ -97,7 +97,9 @@ Partial Public Class Form1
         checkLastBackup(Me, MsgBoxO, 14)
 
         ' End ends the process right after Application.Exit, so nothing queued after this point
-        ' runs.
+        ' runs. The window is closed already: no second question when Exit raises FormClosing again
+        ' (Mono does so after the reminder's dialogs).
+        DontAskForPrgEnd = True
         Application.Exit()
         End
     End Sub
