@@ -329,7 +329,7 @@ Catch_:
         getImage2Pic = True
         Me.WebBrowser1.Visible = False
         Me.GroupBox1.Visible = True
-        Me.PB1.Image = Image.FromFile(FiNa)
+        Me.PB1.Image = Image.FromFile(GetLongPath(FiNa))
         ' Height is 90% of the form, width keeps the image ratio.
         PB1.Height = CInt(Me.Height * 0.9)
         PB1.Width = CInt((PB1.Height * PB1.Image.Width) / PB1.Image.Height)
@@ -425,7 +425,7 @@ Ende:
             Dim _image As Image
             ' RealFileOnDisk is assigned only in Viewer_Load; the image is drawn at its own pixel
             ' size at the page's top-left.
-            _image = Global.System.Drawing.Image.FromFile(RealFileOnDisk)
+            _image = Global.System.Drawing.Image.FromFile(GetLongPath(RealFileOnDisk))
             e.Graphics.DrawImage(_image, 0, 0)
         Catch ex As Exception
             WriteLog("Viewer.PrintImage: " & ex.StackTrace & Chr(13) & Chr(10) & ex.Message, logmode, 0, 0, True)

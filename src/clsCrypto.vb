@@ -450,7 +450,8 @@ Public Class clsCrypto
                     ReDim dat(read - 1)
                     txt = Space(read)
                     Array.Copy(bigbin, cnt, dat, 0, read) ' 
-                    txt = System.Text.Encoding.Default.GetString(dat)
+                    ' the ANSI code page, as Encoding.Default is on Windows: Mono's default, UTF-8, can't carry every byte
+                    txt = System.Text.Encoding.GetEncoding(1252).GetString(dat)
                     If cnt = bytes Then
                         txt = BasicFunc.Left_(txt, bytes Mod read)
                         read = txt.Length

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' J13-J16 through the started program: the trend graph, the 3D view, the reports. The exams they read are
+' J13-J16 through the started program: the trend graph, the 3D view, the OCT viewer, the reports. The exams they read are
 ' saved by the program's own SaveFile (behind the licence: AvailFunct(0) is set by the test and put back).
 <Collection("Program")>
 Public Class EvaluationJobTests
@@ -166,5 +166,45 @@ Public Class EvaluationJobTests
             ProgramStart.KeepDialogs = False
             If rep IsNot Nothing Then OnUi(Sub() rep.Close())
         End Try
+    End Sub
+    ' J15: a level-2 tree entry opens the OCT viewer; with nothing stored for it the viewer asks for a file at
+    ' once, keeps an encrypted copy beside the data and shows it; opened again it shows the stored copy and
+    ' prints it.
+    <Fact>
+    Public Sub OctViewerAddsShowsAndPrintsAnImage()
+        Dim frm = ProgramStart.Window()
+        Dim png As String = Path.Combine(Path.GetTempPath(), "oct_" & Guid.NewGuid.ToString("N") & ".png")
+        Using b As New Bitmap(60, 40)
+            b.Save(png, Imaging.ImageFormat.Png)
+        End Using
+        Dim before As Date = Date.UtcNow.AddSeconds(-1)
+        Try
+            OnUi(Sub()
+                     SelectNode(frm, SaveExams(frm, "Optik, Otto", 5).Nodes(0).Nodes(0))
+                     ' A first open, its file dialog cancelled: the redraw after it writes the evaluated values
+                     ' into the entry's text, of which the image's key is made.
+                     frm.OCTAnzeigenToolStripMenuItem.PerformClick()
+                     ProgramStart.KeepDialogs = True
+                     ' the file dialog: its name typed in, Open clicked
+                     AnswerDialog("DialogForm", Sub(f)
+                                                    Dim fd As Object = f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
+                                                    CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), ComboBox).Text = png
+                                                    CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), Button).PerformClick()
+                                                End Sub)
+                     frm.OCTAnzeigenToolStripMenuItem.PerformClick()
+                     ProgramStart.KeepDialogs = False
+                     Dim v As Viewer = Application.OpenForms.OfType(Of Viewer)().Last()
+                     Assert.NotNull(v.PB1.Image)
+                     v.Close()
+                     frm.OCTAnzeigenToolStripMenuItem.PerformClick()
+                     v = Application.OpenForms.OfType(Of Viewer)().Last()
+                     Assert.Equal(60, v.PB1.Image.Width)
+                     v.DruckenToolStripMenuItem.PerformClick()
+                     v.Close()
+                 End Sub)
+        Finally
+            ProgramStart.KeepDialogs = False
+        End Try
+        Assert.NotNull(NewPdf(before))
     End Sub
 End Class
