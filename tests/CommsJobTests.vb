@@ -23,6 +23,8 @@ Public Class CommsJobTests
                                                                           f.DialogResult = DialogResult.Cancel
                                                                           f.Close()
                                                                       End If
+                                                                      ' A window shown again (the same instance) is answered again.
+                                                                      If Not f.Visible Then seen.Remove(f)
                                                                   End Sub)
                                                 End If
                                             Next
@@ -179,5 +181,89 @@ Public Class CommsJobTests
         Assert.True(asked)
         Assert.Equal({St(319)}, messages)
         Assert.False(File.Exists(setup))
+    End Sub
+
+    ' The first unread mail of a mailbox on the stand-in server whose text (base64 parts decoded) holds needle:
+    ' the mail followed by that decoded part; waited for up to 30 seconds.
+    Private Shared Function MailWith(user As String, pwd As String, needle As String) As String
+        For i As Integer = 1 To 30
+            For Each m As String In clsNetwork.GetMailextIMAP(MailHost, 993, user, pwd, True, 2, 20000, Nothing, Nothing)
+                For Each part As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(m, "\r\n\r\n([A-Za-z0-9+/=\r\n]{4,})")
+                    Try
+                        Dim decoded As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(part.Groups(1).Value))
+                        If decoded.Contains(needle) Then Return m & decoded
+                    Catch ex As FormatException
+                    End Try
+                Next
+            Next
+            Threading.Thread.Sleep(1000)
+        Next
+        Return Nothing
+    End Function
+
+    ' Sets the program's mail settings to the practice account, as the settings dialog stores them.
+    Private Shared Sub PracticeMailSettings()
+        MyMailHost = MailHost : MyMailPort = 25 : MyMailSSL = True
+        MyMailUser = Practice : MyMailPwd = "praxis-pw"
+        MyMailAddress = Replace(Practice, "@", "_at_")
+        WriteToIniFile(localinifile, "System", "MyMailHostChecked", "True")
+    End Sub
+
+    ' J19: EMail with a patient selected whose master data holds an address: with no template yet, the notepad
+    ' makes one (TemplateMailCom); the template filled with the patient's values is shown again, and OK sends it
+    ' over SMTP into the patient's mailbox.
+    <Fact>
+    Public Sub MailToThePatientArrivesWithTheTemplateFilledIn()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim token As String = Guid.NewGuid().ToString("N")
+        Dim node As TreeNode = Nothing
+        Dim messages As New List(Of String)
+        Try
+            OnUi(Sub()
+                     PracticeMailSettings()
+                     WriteToIniFile(iniFile, "System", "TemplateMailCom", "")
+                     Dim m As StammPatDataStrk = initStammPatData()
+                     m.NachName = "Post" : m.Vorname = "Paula" : m.EMail = "patient@patient.example"
+                     SaveMasterData(m, True)
+                     node = frm.TreeView1.Nodes.Add("Post, Paula")
+                     node.Tag = getMasterDataKdNr("Post", "Paula", True)
+                     frm.TreeView1.SelectedNode = node
+                 End Sub)
+            WithDialogs(Sub() frm.EMailToolStripMenuItem.PerformClick(),
+                        Function(f)
+                            Dim np As frmNotepad = TryCast(f, frmNotepad)
+                            If np Is Nothing Then
+                                messages.Add(frmDialog.Message)
+                                Return False
+                            End If
+                            If np.NotepadUse = 4 Then np.RTB1.Text = "Guten Tag %name%, " & token
+                            np.btnOK.PerformClick()
+                            Return True
+                        End Function)
+            Assert.Contains(St(4), messages)
+            Assert.Contains("Guten Tag Paula Post", MailWith("patient@patient.example", "patient-pw", token))
+        Finally
+            OnUi(Sub() If node IsNot Nothing Then node.Remove())
+        End Try
+    End Sub
+
+    ' J12: Fehlermeldung with the mail server checked: the text written in the notepad goes over SMTP to the
+    ' support ticket address, with the program's log file attached.
+    <Fact>
+    Public Sub BugReportArrivesAtTheTicketAddressWithTheLog()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim token As String = Guid.NewGuid().ToString("N")
+        OnUi(Sub() PracticeMailSettings())
+        WithDialogs(Sub() frm.FehlermeldungToolStripMenuItem.PerformClick(),
+                    Function(f)
+                        Dim np As frmNotepad = TryCast(f, frmNotepad)
+                        If np Is Nothing Then Return False
+                        np.RTB1.Text = token
+                        np.btnOK.PerformClick()
+                        Return True
+                    End Function)
+        Dim mail As String = MailWith("ticket@support.example", "ticket-pw", token)
+        Assert.Contains("Subject: Ticket", mail)
+        Assert.Contains(Path.GetFileName(OnUi(Function() LogFileName)), mail)
     End Sub
 End Class
