@@ -99,8 +99,9 @@ ErrorHandler:
 70:     MaskPatName = ReadFromIniFile(iniFile, "View", "MaskPatName", "False", IniRetVal.Logisch, "", 0)
 80:     UseKdNrInTree = ReadFromIniFile(iniFile, "View", "KdNrInTree", "False", IniRetVal.Logisch, "", 0)
 90:     TreeviewIsUpdating = True
-        ' ReDim TView((anz - 1) * 2) sizes from the upper bound. For example, 11 files give anz =
-        ' 10 and TView(0 To 18). The progress bar maximum is anz + 1, while j runs 0 To anz.
+        ' ReDim TView sizes from the upper bound. For example, 11 files give anz = 10 and
+        ' TView(0 To 18); a single file gives anz = 0 and TView(0 To 0). The progress bar maximum
+        ' is anz + 1, while j runs 0 To anz.
         If AvailFunct(0) Then
 100:        ScreenMousePointer(Me, MousePointer.hourglass)
             ToolStripStatusLabel1.Text = "Update treeview ..."
@@ -121,8 +122,8 @@ ErrorHandler:
 230:        ToolStripProgressBar1.Minimum = 0
 240:        ToolStripProgressBar1.Maximum = anz + 1
 250:        redrawControls()
-260:        If anz > 0 Then
-270:            ReDim TView((anz - 1) * 2)
+260:        If anz >= 0 Then
+270:            ReDim TView(Math.Max(anz - 1, 0) * 2)
 280:            TViewLastrec = 0
 290:            TView(0) = initTViewData("", "01.01.1900", 0, 0, 0, 0, 0, 0, 0, 0, 0, "", "", "", "")
 300:            If existingWinkey <> "CTRL" Then
@@ -189,7 +190,7 @@ ErrorHandler:
             ' node.
             Dim pat1 As String = ""
             Dim ergStr As String = "", MelderName As String = "", resString As String = ""
-            If UBound(UpdateFinas) > 0 Then
+            If UBound(UpdateFinas) >= 0 Then
 638:            TreeView1.BeginUpdate()
                 For j = 0 To anz
 640:                ToolStripProgressBar1.Value = j
