@@ -228,6 +228,8 @@ L0:
         Dim ActLine As String = ""
 20:     Dim TmpAESKey As Byte() = aesKey
 30:     For cnt = 0 To UBound(newFiList)
+            ' GetSubFiles gives the normalized path; in the program's form it matches fromFolder and the file names below.
+            newFiList(cnt) = Replace(newFiList(cnt), BasicFunc.GetLongPath(fromFolder), fromFolder)
 40:         curExt = BasicFunc.GetExt(newFiList(cnt), True)
 50:         newfina = BasicFunc.AddSlash(toFolder, False, "\", True) & Replace(newFiList(cnt), fromFolder, "")
 60:         If BasicFunc.FileEx(newfina, False) Then

@@ -16,7 +16,7 @@ Partial Public Class Properties
 
 30:     thisLanguage = ReadFromIniFile(localinifile, "View", "Language", "automatic",,, 0)
 40:     versLanguage = thisLanguage & dataDelim & ddLanguage.SelectedItem.ToString
-50:     If thisLanguage = "automatic" Then
+50:     If thisLanguage = "automatic" And ddLanguage.SelectedIndex = 0 Then
             versLanguage = thisLanguage
         End If
 

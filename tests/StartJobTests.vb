@@ -87,6 +87,57 @@ Public Class StartJobTests
         Assert.False(OnUi(Function() Application.OpenForms.OfType(Of frmSetup)().Any()))
     End Sub
 
+    ' J20: File > Settings with a new data folder typed in and English chosen instead of the automatic
+    ' language; OK and Yes to the language question: the data files move there (the local ini stays
+    ' and keeps DocFolder for the next start), the program works from it, English is stored and the
+    ' main window's captions are set anew.
+    <Fact>
+    Public Sub SettingsMoveTheDataFolderAndSetTheLanguage()
+        Dim frm = ProgramStart.Window()
+        Dim oldFolder As String = MyDocFolder, oldIni As String = iniFile
+        Dim oldDocKey As String = ReadFromIniFile(localinifile, "System", "DocFolder", "", IniRetVal.Text, "", 0)
+        Dim oldLang As String = ReadFromIniFile(localinifile, "View", "Language", "", IniRetVal.Text, "", 0)
+        Dim newFolder As String = Path.Combine(Path.GetTempPath(), "data_" & Guid.NewGuid.ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(newFolder)
+        Dim asked As Boolean = False
+        Try
+            WithModal(Of Properties)(Sub() frm.EinstellungenToolStripMenuItem.PerformClick(),
+                                     Sub(dlg)
+                                         dlg.TextBox2.Text = newFolder
+                                         dlg.ddLanguage.SelectedIndex = 1
+                                         frm.EinstellungenToolStripMenuItem.Text = ""
+                                         Dim answer As New Windows.Forms.Timer With {.Interval = 300}
+                                         AddHandler answer.Tick, Sub()
+                                                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x IsNot dlg).ToList()
+                                                                         asked = asked Or f.GetType().Name = "MessageBoxForm"
+                                                                         f.DialogResult = If(f.GetType().Name = "MessageBoxForm", DialogResult.Yes, DialogResult.Cancel)
+                                                                     Next
+                                                                 End Sub
+                                         answer.Start()
+                                         dlg.btnOK.PerformClick()
+                                         answer.Stop()
+                                     End Sub)
+            Assert.True(asked)
+            Assert.Equal("english", ReadFromIniFile(localinifile, "View", "Language", "", IniRetVal.Text, "", 0))
+            Assert.Equal(St(160), OnUi(Function() frm.EinstellungenToolStripMenuItem.Text))
+            Assert.Equal(newFolder, ReadFromIniFile(localinifile, "System", "DocFolder", "", IniRetVal.Text, "", 0))
+            Assert.Equal(newFolder, MyDocFolder)
+            Assert.Equal(newFolder & "LANLETRA.ini", iniFile)
+            Assert.Equal(newFolder & "Net.ini", NETini)
+            Assert.True(File.Exists(newFolder & "Public.key") And Not FileEx(oldFolder & "Public.key"))
+            Assert.True(FileEx(localinifile))
+        Finally
+            OnUi(Sub()
+                     If MyDocFolder <> oldFolder Then MoveLANLETRADataFolder(frm, MyDocFolder, oldFolder, aesKey, Nothing)
+                     MyDocFolder = oldFolder : iniFile = oldIni
+                     setFilesNFolder()
+                     WriteToIniFile(localinifile, "System", "DocFolder", oldDocKey, 3, oldDocKey = "", "", 0)
+                     WriteToIniFile(localinifile, "View", "Language", oldLang, 3, oldLang = "", "", 0)
+                 End Sub)
+            Directory.Delete(newFolder, True)
+        End Try
+    End Sub
+
     ' J24: Help > Help on the Internet > FAQ opens the vendor's FAQ page in the browser.
     <Fact>
     Public Sub FaqMenuOpensTheFaqPageInTheBrowser()
