@@ -289,7 +289,7 @@ Partial Public Class Form1
                         End If
                     End If
                     Amess = Nothing
-                    If autoreplyOnImport Then autoreply(GetMasterData(cmbPatient.Text, "", ""))
+                    If autoreplyOnImport Then autoreply(GetMasterData(splitName(cmbPatient.Text, True).KdNr, "", ""))
                 Else
                     ImportMess = False
                 End If

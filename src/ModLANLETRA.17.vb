@@ -342,7 +342,7 @@ Partial Module ModLANLETRA
         Try
             Subj = ""
             [mE] = ""
-            emailTxt = ReadFromIniFile(iniFile, "System", "TemplateRepMailCom", "")
+            emailTxt = New RTF2HTML With {.rtf = GetTextFile(ReadFromIniFile(iniFile, "System", "TemplateRepMailCom", ""))}.plain
 10:         If IsEmail(PatientenName.EMail) And emailTxt.Length > 0 Then
 20:             emailTxt = replTemplateValues(emailTxt, PatientenName)
 30:             If ReadFromIniFile(localinifile, "System", "MyMailHostChecked", "0", IniRetVal.Logisch) Then

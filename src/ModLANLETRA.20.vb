@@ -48,6 +48,7 @@ Partial Module ModLANLETRA
             TreeViewBackupFile = MyDocFolder & "TreeView.db"
             TreeViewStammBackupFile = MyDocFolder & "TreeViewStamm.db"
             TreeViewLockFile = MyDocFolder & "TreeView.lck"
+            AutoMailImportActive = MyDocFolder & "AutoMailImport.lck"
             ProtocolFile = MyDocFolder & "Protocol.txt"
             PublicKeyFile = MyDocFolder & "Public.key"
             PrivateKeyFile = MyDocFolder & "Private.key"

@@ -266,4 +266,71 @@ Public Class CommsJobTests
         Assert.Contains("Subject: Ticket", mail)
         Assert.Contains(Path.GetFileName(OnUi(Function() LogFileName)), mail)
     End Sub
+
+    ' J18 automatic import: with autoMailImport and autoreplyOnImport on (as ReadIniValues reads them), the
+    ' window's Timer5min tick fetches the exam a patient mailed to the practice and opens the import list; the
+    ' exam imported there is filed, and the patient (master data address) gets the reply template (Templates
+    ' menu) filled in.
+    <Fact>
+    Public Sub TimerImportsTheMailedExamAndRepliesToTheSender()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim token As String = Guid.NewGuid().ToString("N")
+        Dim sender As String = "patient@patient.example"
+        Dim surname As String = "Roth" & token.Substring(0, 6)
+        Dim imported As Boolean = False
+        ModLANLETRA.AvailFunct(0) = True
+        Try
+            WithDialogs(Sub() frm.PatReplyMailToolStripMenuItem.PerformClick(),
+                        Function(f)
+                            Dim np As frmNotepad = TryCast(f, frmNotepad)
+                            If np IsNot Nothing Then np.RTB1.Text = "Erhalten, %name%: " & token : np.btnOK.PerformClick()
+                            Return np IsNot Nothing
+                        End Function)
+            ' The patient's program sends the exam (encrypted with the practice's public key) from the patient's account.
+            WithDialogs(Sub()
+                            WriteToIniFile(localinifile, "System", "autoMailImport", "True")
+                            WriteToIniFile(localinifile, "System", "autoreplyOnImport", "True")
+                            ReadIniValues()
+                            PracticeMailSettings()
+                            MyIMAPHost = MailHost : MyIMAPPort = 993 : MyIMAPSSL = True : MyIMAPTlsSSLVers = 2
+                            MyMailAddress = Practice
+                            PublicPrivateKeyHandling()
+                            Dim m As StammPatDataStrk = initStammPatData()
+                            m.NachName = surname : m.Vorname = "Rita" : m.EMail = sender
+                            SaveMasterData(m, True)
+                            redimAmslerField(AnzFelder)
+                            frm.cmbPatient.Text = surname & ", Rita"
+                            MyMailAddress = Replace(sender, "@", "_at_") : MyMailUser = sender : MyMailPwd = "patient-pw"
+                            DrMailAddress = Practice
+                            sendMail2Professional(frm, frm)
+                            PracticeMailSettings()
+                        End Sub, Function(f) False)
+            Threading.Thread.Sleep(3000)
+            WithDialogs(Sub()
+                            Timer5 = 0
+                            GetType(Form1).GetMethod("Timer5min_Tick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {frm.Timer5min, EventArgs.Empty})
+                        End Sub,
+                        Function(f)
+                            Dim imp As ImportPatMess = TryCast(f, ImportPatMess)
+                            If imp Is Nothing Then Return False
+                            For Each it As ListViewItem In imp.LView1.Items
+                                it.Checked = it.SubItems(1).Text.Contains(surname)
+                            Next
+                            imp.btnImport.PerformClick()
+                            imported = imp.LView1.Items.Cast(Of ListViewItem)().Any(Function(it) it.SubItems(1).Text.Contains(surname) AndAlso it.BackColor = OKBackCol)
+                            imp.Close()
+                            Return True
+                        End Function,
+                        Function() imported)
+            Assert.True(imported)
+            Assert.Contains("Erhalten, Rita " & surname & ": " & token, MailWith(sender, "patient-pw", token))
+        Finally
+            OnUi(Sub()
+                     WriteToIniFile(localinifile, "System", "autoMailImport", "False")
+                     WriteToIniFile(localinifile, "System", "autoreplyOnImport", "False")
+                     autoMailImport = False : autoreplyOnImport = False : DrMailAddress = ""
+                 End Sub)
+            ModLANLETRA.AvailFunct(0) = False
+        End Try
+    End Sub
 End Class
