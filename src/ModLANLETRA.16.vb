@@ -524,9 +524,9 @@ L0:
 
 		If e.KeyCode = Keys.Delete Then
 			If frm.CheckBox1.Checked Then
-				InitScotomaField(frm, scotoma_Meta, scotomaCur)
-			Else
 				InitScotomaField(frm, scotoma, scotomaCur)
+			Else
+				InitScotomaField(frm, scotoma_Meta, scotomaCur_Meta)
 			End If
 		End If
 
@@ -555,7 +555,7 @@ L0:
 			End If
 
 			If e.KeyCode = Keys.A Then
-				If frm.CheckBox1.Checked Then
+				If Not frm.CheckBox1.Checked Then
 					' Makes the current mark cover the whole field. AFeldDim 20 gives centre
 					' (10,10) and size 20 x 20. CInt rounds halves to even, so 21 gives a centre
 					' of 10 and 23 gives 12.

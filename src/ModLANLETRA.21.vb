@@ -635,6 +635,8 @@ Partial Module ModLANLETRA
             myMacuFixButtons(i) = New Button
             myMacuFixButtons(i).Tag = i
             myMacuFixButtons(i).BackgroundImageLayout = ImageLayout.Stretch
+            ' A blank card until MacufixZeigeKarte puts a picture on it: CheckBox2 inverts every card's picture.
+            myMacuFixButtons(i).BackgroundImage = New Bitmap(1, 1)
             myMacuFixButtons(i).Visible = False
             AddHandler myMacuFixButtons(i).Click, AddressOf MacufixButtonClick
         Next

@@ -143,4 +143,76 @@ Public Class GridJobTests
              End Sub)
     End Sub
 
+    ' Raises a key of the main window as Windows Forms does, so Form1_KeyUp runs.
+    Private Shared Sub Taste(frm As Form1, k As Keys)
+        GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, {New KeyEventArgs(k)})
+    End Sub
+
+    ' J3: Ctrl+A marks the whole field, the trackbar (shown on touch screens) turns that ellipse, Delete
+    ' removes it, PageDown bends the line under the pointer; inverted colours follow the eye; the click
+    ' sensitivity set in frmQuickProp (Tools menu) is the value the click code reads and the key the start reads.
+    <Fact>
+    Public Sub KeysTrackBarInvertedColoursAndClickSensitivity()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 Dim wasLocked As Boolean = NewExam(frm)
+                 Dim oldSens As Single = ClickSensitivity, oldSpeed As Double = getMouseSpeed(), oldPos As Point = Cursor.Position
+                 Dim oldIni As String = ReadFromIniFile(localinifile, "System", "ClickSensitivity", "", IniRetVal.Text)
+                 Dim back As Color = bkcol
+                 Dim tb As frmTrackBar = Nothing
+                 Try
+                     Dim cur As Integer = scotomaCur_Meta
+                     Taste(frm, Keys.Control Or Keys.A)
+                     Assert.Equal(AFeldDim, scotoma_Meta(cur, 2))
+                     scotoma_Meta(cur, 4) = 170
+                     frm.ShowTrackBarWin()
+                     tb = Application.OpenForms.OfType(Of frmTrackBar)().Single()
+                     ' The window sits right of the grid's middle, where the slider turns the other way:
+                     ' 170 + 30 wraps to -160.
+                     Dim tbMaus = Sub(was As String) GetType(frmTrackBar).GetMethod("TrackBar1_" & was, BindingFlags.Instance Or BindingFlags.NonPublic) _
+                                     .Invoke(tb, {tb.TrackBar1, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                     tbMaus("MouseDown")
+                     tb.TrackBar1.Value = -30
+                     GetType(TrackBar).GetMethod("OnScroll", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tb.TrackBar1, {EventArgs.Empty})
+                     tbMaus("MouseUp")
+                     Assert.Equal(-160, scotoma_Meta(cur, 4))
+                     Taste(frm, Keys.Delete)
+                     Assert.Equal(0, scotoma_Meta(cur, 2))
+
+                     Dim before As Point() = AmslerBezierFeldH.Cast(Of Point)().ToArray()
+                     Cursor.Position = frm.PicB1.PointToScreen(New Point(frm.PicB1.Width \ 2, frm.PicB1.Height \ 2))
+                     Taste(frm, Keys.PageDown)
+                     Assert.False(before.SequenceEqual(AmslerBezierFeldH.Cast(Of Point)()))
+
+                     frm.CheckBox2.Checked = True
+                     Assert.True(CurrentInversStateRA)
+                     frm.LA.Checked = True
+                     Assert.False(frm.CheckBox2.Checked)
+                     Assert.Equal(back, frm.PicB1.BackColor)
+                     frm.RA.Checked = True
+                     Assert.True(frm.CheckBox2.Checked)
+                     Assert.NotEqual(back, frm.PicB1.BackColor)
+
+                     frm.MnuClickSensitivityToolStripMenuItem.PerformClick()
+                     Dim q As frmQuickProp = Application.OpenForms.OfType(Of frmQuickProp)().Single()
+                     q.TrackBar1.Value = 40
+                     q.btnOK.PerformClick()
+                     Assert.Equal(0.4F, ClickSensitivity)
+                     Assert.Equal("40", ReadFromIniFile(localinifile, "System", "ClickSensitivity", "", IniRetVal.Text))
+                     Assert.Empty(Application.OpenForms.OfType(Of frmQuickProp)())
+                 Finally
+                     If tb IsNot Nothing Then tb.Dispose()
+                     For Each q As frmQuickProp In Application.OpenForms.OfType(Of frmQuickProp)().ToList()
+                         q.Close()
+                     Next
+                     ClickSensitivity = oldSens
+                     setMouseSpeed(oldSpeed)
+                     WriteToIniFile(localinifile, "System", "ClickSensitivity", oldIni, 3, oldIni.Length = 0, "", 0)
+                     Cursor.Position = oldPos
+                     InitScotomaField(frm, scotoma_Meta, -1)
+                     Done(frm, wasLocked)
+                 End Try
+             End Sub)
+    End Sub
+
 End Class
