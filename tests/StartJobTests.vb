@@ -87,6 +87,37 @@ Public Class StartJobTests
         Assert.False(OnUi(Function() Application.OpenForms.OfType(Of frmSetup)().Any()))
     End Sub
 
+    ' J21: Tools > Change password with the old password and the new one typed twice: the vault is
+    ' encrypted anew with the new password and still holds the data key, and the registry keeps the
+    ' new password's hash.
+    <Fact>
+    Public Sub ChangePasswordEncryptsTheVaultWithTheNewPassword()
+        Dim frm = ProgramStart.Window()
+        Dim subKey As String = "SOFTWARE\mellano\" & MyShortTitle
+        Dim oldTresor As String = MyAESTresor, oldKey As Byte() = aesKey
+        Dim oldHash As String = wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Lesen, "")
+        Dim hashOf = Function(p As String) ByteArray2TextString(CreateSHA256Hash(TextString2ByteArray(p, codepg)), 1, codepg)
+        Try
+            MyAESTresor = Path.Combine(Path.GetTempPath(), "vault_" & Guid.NewGuid.ToString("N") & ".aes")
+            PutFileBinary(MyAESTresor, clsCrypto.EncryptAES(TextString2ByteArray("datenschluessel", CodePages.UTF8), TextString2ByteArray("alt", CodePages.UTF8), 256), True)
+            aesKey = TextString2ByteArray("datenschluessel", CodePages.UTF8)
+            wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Schreiben, hashOf("alt"))
+            WithModal(Of frmLogin)(Sub() frm.chgPasswordToolStripMenuItem.PerformClick(),
+                                   Sub(dlg)
+                                       dlg.PasswordTextBox.Text = "alt"
+                                       dlg.PasswordTextBox2.Text = "neu"
+                                       dlg.PasswordTextBox3.Text = "neu"
+                                       dlg.OK.PerformClick()
+                                   End Sub)
+            Assert.Equal("datenschluessel", clsCrypto.DecryptAES(GetFileBinary(MyAESTresor), TextString2ByteArray("neu", CodePages.UTF8), 256))
+            Assert.Equal(hashOf("neu"), wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Lesen, ""))
+        Finally
+            File.Delete(MyAESTresor)
+            MyAESTresor = oldTresor : aesKey = oldKey
+            wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Schreiben, oldHash)
+        End Try
+    End Sub
+
     ' J20: File > Settings with a new data folder typed in and English chosen instead of the automatic
     ' language; OK and Yes to the language question: the data files move there (the local ini stays
     ' and keeps DocFolder for the next start), the program works from it, English is stored and the
