@@ -957,7 +957,9 @@ Partial Public Module BasicFunc
         Select Case csidl
             Case CSIDLS.CSIDL_DOWNLOADS
                 If Path.DirectorySeparatorChar <> "/"c Then home = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
-                p = Path.Combine(home, "Downloads")
+                ' Its callers append a file name, so it comes with its separator; it is there, as on Windows.
+                p = Path.Combine(home, "Downloads") & Path.DirectorySeparatorChar
+                anlegen = True
             Case Else
                 p = home
         End Select

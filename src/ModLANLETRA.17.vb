@@ -287,6 +287,7 @@ Partial Module ModLANLETRA
 
             frmDownloadFile.TopMost = True
             frmDownloadFile.ShowDialog()
+            frmDownloadFile = Nothing
         Else
             FiNa = GetSpecialFolder(CSIDLS.CSIDL_DOWNLOADS) & "LANLETRA-Professional" & help_ext & ".pdf"
             If Not FileEx(FiNa) Then MsgBox_(mellanoFontMSG, St(217), frm, MessageBoxButtons.OK, St(39), MessageBoxIcon.Warning)

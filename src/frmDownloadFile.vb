@@ -77,7 +77,7 @@ Public Class frmDownloadFile
                 WriteToIniFile(iniFile, "System", "UpdateSearch", CStr(Date.Now), 3, False, "", 0)
                 Call clsUpdate.ExecuteAndEnd(FiNa)
             Else
-                Dim sx As Process = Process.Start(FiNa)
+                Call clsUpdate.Execute(FiNa) ' opens it with xdg-open under Mono
             End If
         Else
             If Abbruch Then

@@ -209,7 +209,7 @@ ErrorHandler:        WriteLog("frmSetup.LoadSetupHelpPages: " & Err.Description,
             ' the Downloads folder by then. If it is not, the check below fails and nothing opens.
             DownloadProfManual(Me)
             Dim downloadFolder As String = GetSpecialFolder(CSIDLS.CSIDL_DOWNLOADS, False, False)
-            CopyFile(downloadFolder & "LANLETRA-Professional" & help_ext & ".pdf", manualFile, True, False, False, False, Nothing)
+            CopyFile(downloadFolder & GetFileName(frmDownloadFile.DownloadFileURL, True, "/", False, 0), manualFile, True, False, False, False, Nothing)
         End If
         If FileEx(manualFile, False) Then clsUpdate.Execute(manualFile)
     End Sub

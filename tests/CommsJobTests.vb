@@ -183,6 +183,26 @@ Public Class CommsJobTests
         Assert.False(File.Exists(setup))
     End Sub
 
+    ' J23: Help > Help index with no manual in the data folder loads the manual from the vendor server
+    ' (frmDownloadFile) and puts it into the data folder, where the next click opens it.
+    <Fact>
+    Public Sub HelpIndexLoadsTheManualIntoTheDataFolder()
+        Dim frm As Form1 = ProgramStart.Window()
+        Dim manual As String = MyDocFolder & "LANLETRA-Professional" & help_ext & ".pdf"
+        Dim oldBrowser As String = Environment.GetEnvironmentVariable("BROWSER")
+        Kill_(manual, 3, True)
+        Try
+            ' xdg-open hands the opened PDF to BROWSER when no viewer is installed.
+            Environment.SetEnvironmentVariable("BROWSER", "true")
+            WithDialogs(Sub() frm.HelpIndexToolStripMenuItem.PerformClick(), Function(f) TypeOf f Is frmDownloadFile)
+            Assert.True(FileEx(manual))
+            Assert.StartsWith("%PDF", Text.Encoding.ASCII.GetString(GetFileBinary(manual)))
+        Finally
+            Environment.SetEnvironmentVariable("BROWSER", oldBrowser)
+            Kill_(manual, 3, True)
+        End Try
+    End Sub
+
     ' The first unread mail of a mailbox on the stand-in server whose text (base64 parts decoded) holds needle:
     ' the mail followed by that decoded part; waited for up to 30 seconds.
     Private Shared Function MailWith(user As String, pwd As String, needle As String) As String
