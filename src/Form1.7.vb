@@ -190,6 +190,12 @@ Err_:
             Else
 190:
                 If WinKey(True) = "CTRL" Then
+                    ' Ctrl+click on an eye's result line puts that eye of the exam into the flicker list
+                    ' (at most flickerMax): the eye, dataDelim, the exam's date; tagged with the exam file.
+                    If TreeView1.SelectedNode IsNot Nothing AndAlso TreeView1.SelectedNode.Level = 2 AndAlso TreeView2.Nodes.Count < flickerMax Then
+                        TreeView2.Nodes.Add(New TreeNode(Span(TreeView1.SelectedNode.Text, dDelim) & dataDelim & TreeView1.SelectedNode.Parent.Text) With {.Tag = TreeView1.SelectedNode.Parent.Tag})
+                        TreeView1.SelectedNode.BackColor = TreeviewSelectCol
+                    End If
                 End If
             End If
         End If

@@ -128,6 +128,66 @@ Public Class PatientsJobTests
         End Try
     End Sub
 
+    ' Holds a key down on the display (xdotool) as the user does, so the program's WinKey sees it.
+    Private Shared Sub Key(frm As Form1, upDown As String, k As String)
+        Dim w As Long = OnUi(Function() frm.Handle.ToInt64())
+        Process.Start(New ProcessStartInfo("xdotool", upDown & " --window " & w & " " & k) With {.UseShellExecute = False}).WaitForExit()
+        Thread.Sleep(500)
+    End Sub
+
+    ' J11: Ctrl+click on the right eye's line of one exam and the left eye's line of another fills the flicker
+    ' list; Flicker switches the mode on, PageDown opens each exam with its eye in turn, and Flicker again
+    ' ends the mode and takes the marks out of the tree.
+    <Fact>
+    Public Sub CtrlClickedEyesFlickerWithPageDown()
+        Dim frm = ProgramStart.Window()
+        Dim older As String = "", newer As String = ""
+        Dim lines As TreeNode() = OnUi(Function()
+                                           ModLANLETRA.AvailFunct(0) = True
+                                           chgCmbPatname(frm, "Flimmer, Flora")
+                                           older = GetProfSaveFileName(frm, True, "Flimmer, Flora", Date.Today.AddDays(-7).AddHours(9))
+                                           Assert.True(SaveFile(frm, "Flimmer, Flora", older, True, True, "", True, Date.Today.AddDays(-7).AddHours(9).ToString(), False))
+                                           newer = SaveExam(frm, "Flimmer, Flora")
+                                           Dim pat As TreeNode = frm.TreeView1.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Flimmer, Flora")
+                                           Dim exam = Function(f As String) pat.Nodes.Cast(Of TreeNode).First(Function(n) f.EndsWith(CStr(n.Tag)))
+                                           Return {exam(older).Nodes.Cast(Of TreeNode).First(Function(n) n.Text.StartsWith(St(46) & dDelim)),
+                                                   exam(newer).Nodes.Cast(Of TreeNode).First(Function(n) n.Text.StartsWith(St(47) & dDelim))}
+                                       End Function)
+        Try
+            Key(frm, "keydown", "ctrl")
+            OnUi(Sub()
+                     For Each l As TreeNode In lines
+                         frm.TreeView1.SelectedNode = l
+                         Handler(frm, "TreeView1_MouseUp", frm.TreeView1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                     Next
+                 End Sub)
+            Key(frm, "keyup", "ctrl")
+            OnUi(Sub()
+                     Assert.Equal(2, frm.TreeView2.Nodes.Count)
+                     Assert.Equal(TreeviewSelectCol, lines(0).BackColor)
+                     frm.FlickerToolStripMenuItem.PerformClick()
+                     Assert.True(FlickerMode)
+                     Handler(frm, "Form1_KeyUp", frm, New KeyEventArgs(Keys.Next))
+                     Assert.Equal(older, LastLoadFiNa)
+                     Assert.True(frm.RA.Checked)
+                     Handler(frm, "Form1_KeyUp", frm, New KeyEventArgs(Keys.Next))
+                     Assert.Equal(newer, LastLoadFiNa)
+                     Assert.True(frm.LA.Checked)
+                     frm.FlickerToolStripMenuItem.PerformClick()
+                     Assert.False(FlickerMode)
+                     Assert.Equal(0, frm.TreeView2.Nodes.Count)
+                     Assert.NotEqual(TreeviewSelectCol, lines(0).BackColor)
+                 End Sub)
+        Finally
+            Key(frm, "keyup", "ctrl")
+            OnUi(Sub()
+                     FlickerMode = False
+                     frm.TreeView2.Nodes.Clear()
+                     Reset(frm)
+                 End Sub)
+        End Try
+    End Sub
+
     ' J22: File > Backup writes the data archive into the folder chosen in the dialog and notes the
     ' folder and the date for the next automatic backup and the reminder; File > Restore brings back from it
     ' a file deleted since.
