@@ -91,6 +91,8 @@ Public Class frmDownloadFile
             End If
         End If
         Abbruch = False
+        ' Back to the declared defaults: the manual's download sets both the other way, an update relies on them.
+        CheckSignatur = True : startProcessAfterDownload = False
         normalClose = True
         Me.Close()
     End Sub

@@ -380,8 +380,6 @@ ErrorHandler:
                 versionPath = clsNetwork.DownloadFile(version, versionPath)
                 If MsgBox_(mellanoFontMSG, St(214) & vbLf & vbLf & GetTextFile(versionPath), MsgBoxO, vbYesNo, " ", MessageBoxIcon.Information) = MsgBoxResult.Yes Then
                     frmDownloadFile.DownloadFileURL = setupExe
-                    ' The manual's download leaves both set the other way; an update is checked and run.
-                    frmDownloadFile.CheckSignatur = True : frmDownloadFile.startProcessAfterDownload = False
                     frmDownloadFile.Show()
                 End If
 
