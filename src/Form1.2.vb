@@ -653,12 +653,6 @@ Partial Public Class Form1
 5020:    WriteLog("MYDocFolder done:" & MyDocFolder, 900, 0, 0, True)
          WriteLog("Timer5 enabled done", 900, 0, 0, True)
 
-5050:    If GetFileExt(argline, True, True) = ".akf" Then
-5060:       If Not loadFile(Me, GetLongPath(argline), 0, "", "", False) Then
-5070:          MsgBox_(mellanoFontMSG, St(354) & vbLf & GetFileName(argline, True, "\", False, 0), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Error, 0)
-            End If
-         End If
-
 5080:    If Not setupWizIsOn Then
             pBarAdd(5, SplashScreen1.SplashProgressBar)
          End If
@@ -856,6 +850,12 @@ Partial Public Class Form1
 8570: Me.Enabled = True
 8580: Me.Focus()
 8600: myTabButton(If(myTabButton(PrgMode - 1) Is Nothing, 0, PrgMode - 1)).PerformClick()
+      ' An exam given on the command line is loaded once the start has reset the exam and the patient.
+5050:    If GetFileExt(argline, True, True) = ".akf" Then
+5060:       If Not loadFile(Me, GetLongPath(argline), 0, "", "", False) Then
+5070:          MsgBox_(mellanoFontMSG, St(354) & vbLf & GetFileName(argline, True, "\", False, 0), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Error, 0)
+         End If
+      End If
    End Sub
 
 End Class
