@@ -44,4 +44,17 @@ Partial Public Class Form1
         End Try
     End Sub
 
+    Private Sub CsHelpToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CsHelpToolStripMenuItem.Click
+        ' Context help on and off: while it is on, the controls show their help text instead of acting.
+        kontextHilfe = Not kontextHilfe
+        CsHelpToolStripMenuItem.Checked = kontextHilfe
+    End Sub
+
+    Private Sub AusblendenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AusblendenToolStripMenuItem.Click
+        If kontextHilfe Then Exit Sub
+        ' Hides the patient tree; a double click on the window shows it again (Form1_DoubleClick).
+        TreeviewManualHide = True
+        TreeView1.Visible = False
+    End Sub
+
 End Class

@@ -189,10 +189,29 @@ Public Class StartJobTests
                                         splash.btnOk.PerformClick()
                                     End Sub)
         Assert.True(shownOk)
+        ' Help > Context help switches the mode on: a click on the eye label then shows its help text.
         Dim n As Integer = DialogCount()
-        OnUi(Sub() showHelp("lblInfo1"))
+        OnUi(Sub()
+                 frm.CsHelpToolStripMenuItem.PerformClick()
+                 Assert.True(frm.CsHelpToolStripMenuItem.Checked)
+                 GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm.lblInfo1, {EventArgs.Empty})
+                 frm.CsHelpToolStripMenuItem.PerformClick()
+             End Sub)
         Assert.Contains(DialogsSince(n), Function(d) d.StartsWith("frmWebHelp"))
         Assert.Contains(Sh(199), frmWebHelp.WebHtmlCode)
+        Assert.False(kontextHilfe)
+    End Sub
+
+    ' J11: View > Hide hides the patient tree; a double click on the window shows it again.
+    <Fact>
+    Public Sub HideMenuHidesTheTreeAndADoubleClickShowsIt()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 frm.AusblendenToolStripMenuItem.PerformClick()
+                 Assert.False(frm.TreeView1.Visible)
+                 GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {EventArgs.Empty})
+                 Assert.True(frm.TreeView1.Visible)
+             End Sub)
     End Sub
 
     ' J27: File > Exit asks first, and cancelling keeps the program open. Unlicensed nothing can be
