@@ -483,7 +483,12 @@ Err_:
 20:
             WriteLog("Do Form1_cmbSuchtext_KeyUp: from: " & sender.ToString, 1100, 0, 0, True)
 30:
-            findTagInTreeview(Me, TreeView1, cmbSuchtext.Text, 9)
+            If findTagInTreeview(Me, TreeView1, cmbSuchtext.Text, 9) Then
+                chooseFoundPatient(TreeView1.SelectedNode.Text)
+            ElseIf MasterDataEx(splitName(formatNameText(cmbSuchtext.Text, 3))) Then
+                ' A patient of the master data who has no exam yet is not in the tree.
+                chooseFoundPatient(formatNameText(cmbSuchtext.Text, 3))
+            End If
         Else
 40:
             ' Keys other than Enter go to the Form1 key handling, so menu shortcuts keep working
@@ -508,12 +513,23 @@ Err_:
 40:
             ' The tree is searched by customer number taken from the selected entry, not by the
             ' displayed name.
-            findTagInTreeview(Me, TreeView1, mData.KdNr, 0) ' Kdnr wird als Suchtext übergeben
+            If findTagInTreeview(Me, TreeView1, mData.KdNr, 0) Then chooseFoundPatient(TreeView1.SelectedNode.Text) ' Kdnr wird als Suchtext übergeben
         End If
 
         Exit Sub
 Err_:
         WriteLog("cmbSuchtext_SelectedIndexChanged: " & Err.Description, logmode, Err.Number, Erl, True)
+    End Sub
+
+    ' The patient found through the search box is the patient of the next exam: a new exam starts for
+    ' him (which frees the grid the start leaves locked), and the tree shows him as the found patient, as
+    ' the start does for the last one.
+    Private Sub chooseFoundPatient(name As String)
+        Dim node As TreeNode = TreeView1.SelectedNode
+        initPatient(True, name)
+        If node IsNot Nothing AndAlso node.Text = name Then TreeView1.SelectedNode = node
+        Text2.Text = name
+        cmbSuchtext.Text = name
     End Sub
 
     Private Sub StatusStrip1_Click(sender As Object, e As EventArgs) Handles StatusStrip1.Click

@@ -251,11 +251,12 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 10:     WriteLog("Do initPatient", 1100, 0, 0, True)
 20:     setnotChangeable(False, Me)
-30:     chgCmbPatname(Me, cmbPatientText)
 40:     cmbPatient.Enabled = False
 50:     If AutoSave And HasChanged Then
 60:         SaveFile(Me, cmbPatient.Text, GetProfSaveFileName(Me, False, cmbPatient.Text, Date.MinValue), True, True, "", True, "", False)
         End If
+        ' The exam so far is saved under its own patient before the given one takes its place.
+30:     chgCmbPatname(Me, cmbPatientText)
 70:     If LastLoadFiNa.Length > 0 Then
 80:         If FileEx(LastLoadFiNa, False) Then
 90:             unlockMeasureFile(LastLoadFiNa)
@@ -288,7 +289,7 @@ ErrorHandler:
 240:        SetChangeControls(Me, True)
 250:        initAmslerBezier(Me, -1, -1, 0, True)
 260:        Text1.Text = St(74)
-270:        cmbPatient.Text = St(74)
+270:        If cmbPatientText.Length = 0 Then cmbPatient.Text = St(74)
 280:        If rand Then
 290:            If randomLineType Then
 300:                anz = clsCrypto.GenRandomInt(1, 2)

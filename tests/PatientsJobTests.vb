@@ -87,7 +87,16 @@ Public Class PatientsJobTests
                  Assert.Contains("Zeisig, Carla", PatientenStringCol.Cast(Of String))
                  frm.cmbSuchtext.Text = "Zeisig"
                  Handler(frm, "cmbSuchtext_KeyUp", frm.cmbSuchtext, New KeyEventArgs(Keys.Enter))
-                 Assert.Equal("Zeisig, Carla", frm.TreeView1.SelectedNode.Text)
+                 Dim found As TreeNode = frm.TreeView1.SelectedNode
+                 Assert.Equal("Zeisig, Carla", found.Text)
+                 ' The found patient is the patient of the next exam, and his row is drawn with his name
+                 ' (it was drawn in the back colour on the back colour).
+                 Assert.Equal("Zeisig, Carla", frm.cmbPatient.Text)
+                 Using bmp As New Bitmap(200, 20), g As Graphics = Graphics.FromImage(bmp)
+                     g.Clear(frm.TreeView1.BackColor)
+                     Handler(frm, "TreeView1_DrawNode", frm.TreeView1, New DrawTreeNodeEventArgs(g, found, New Rectangle(0, 0, 120, 20), TreeNodeStates.Selected))
+                     Assert.NotEqual(frm.TreeView1.BackColor.ToArgb, bmp.GetPixel(5, 10).ToArgb)
+                 End Using
                  frm.cmbSuchtext.Text = ""
              End Sub)
     End Sub
@@ -235,6 +244,45 @@ Public Class PatientsJobTests
             forcePrgEnd = False
         End Try
         Assert.True(File.Exists(marker))
+    End Sub
+
+    ' J5/J9/J10: a patient of the master data chosen in the search box (name and Enter) is the patient of a
+    ' new exam, which frees the grid the start leaves locked; his exam is saved under his name when the
+    ' next patient is chosen (autosave). Two exams for two new patients land in two files under their
+    ' names, each in the tree under its patient, and no record under the combo's hint appears.
+    <Fact>
+    Public Sub ChosenPatientsGetTheirOwnExams()
+        Dim frm = ProgramStart.Window()
+        Dim pats() As String = {"Mustermann, Max", "Beispiel, Berta", "Mustermann, Max"}
+        Try
+            OnUi(Sub()
+                     GetNamesFromStamm(pats(0)) : GetNamesFromStamm(pats(1))
+                     ModLANLETRA.AvailFunct(0) = True
+                     setnotChangeable(True, frm)
+                     HasChanged = False
+                 End Sub)
+            For Each pat As String In pats
+                OnUi(Sub()
+                         frm.cmbSuchtext.Text = pat
+                         Handler(frm, "cmbSuchtext_KeyUp", frm.cmbSuchtext, New KeyEventArgs(Keys.Enter))
+                         Assert.Equal(pat, frm.cmbPatient.Text)
+                         Assert.True(frm.cmdNull.Enabled AndAlso frm.btnStart.Enabled AndAlso Not notChangeable)
+                         GetType(Control).GetMethod("OnMouseWheel", BindingFlags.Instance Or BindingFlags.NonPublic) _
+                             .Invoke(frm.PicB1, {New MouseEventArgs(MouseButtons.None, 1, CInt(5.3 * AFeldBreite), AmslerBezierFeldH(5, 3, 1).Y, -120)})
+                         Assert.True(HasChanged)
+                     End Sub)
+            Next
+            For Each pat As String In pats.Take(2)
+                Assert.True(File.Exists(OnUi(Function() GetProfSaveFileName(frm, True, pat, Date.MinValue))), pat)
+                Assert.Contains(pat, OnUi(Function() frm.TreeView1.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToList()))
+            Next
+            Assert.Equal("", OnUi(Function() getMasterDataKdNr(St(74), "", True)))
+        Finally
+            OnUi(Sub()
+                     Reset(frm)
+                     frm.cmbSuchtext.Text = ""
+                 End Sub)
+        End Try
     End Sub
 
 End Class
