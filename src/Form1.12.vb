@@ -495,7 +495,7 @@ Partial Public Class Form1
     Private Sub CurMeasureToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CurMeasureToolStripMenuItem.Click
         If kontextHilfe Then Return
         Try
-            Dim TreeDiaShot As New SaveFileDialog()
+            Dim TreeDiaShot As New Windows.Forms.SaveFileDialog()
             TreeDiaShot.Filter = "jpeg-Grafik (*.jpg)|*.jpg|All files (*.*)|*.*"
             TreeDiaShot.Title = St(226)
             TreeDiaShot.CheckPathExists = True
