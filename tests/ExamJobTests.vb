@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ' J5-J8 through the started program: save (cmdSave), open (loadnCheckPatient), print (cmdPrint to the
-' CUPS PDF printer) and the JPEG export (saveAKFjpg). Jobs behind the licence set AvailFunct(0) themselves.
+' CUPS PDF printer) and the JPEG export (its two menu items). Jobs behind the licence set AvailFunct(0) themselves.
 <Collection("Program")>
 Public Class ExamJobTests
 
@@ -124,20 +124,74 @@ Public Class ExamJobTests
         Assert.Equal(4, System.Text.RegularExpressions.Regex.Matches(content, "/Type\s*/Page\b").Count)
     End Sub
 
-    <Fact>
-    Public Sub ExamExportWritesOneJpegPerEye()
+    ' J8: the export item's Save dialog answered as a user does: the path typed into its name box, then Save.
+    ' Returns the JPEGs written into the folder, each checked to be a picture of the grid's size with lines on it (more than one colour along its diagonal).
+    Private Shared Function Export(item As ToolStripMenuItem, name As String) As String()
         Dim frm = ProgramStart.Window()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "examjpg_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(dir)
-        Dim ok As Boolean = OnUi(Function() CBool(GetType(Form1).GetMethod("saveAKFjpg", BindingFlags.Instance Or BindingFlags.NonPublic).
-                                                  Invoke(frm, New Object() {Path.Combine(dir, "Muster.jpg"), 0})))
-        Assert.True(ok)
-        Dim jpgs() As String = Directory.GetFiles(dir)
-        Assert.Equal(2, jpgs.Length)
+        WithModal(Of Form)(Sub() item.PerformClick(),
+                           Sub(dlg)
+                               Dim all As New List(Of Control) From {dlg}, i As Integer = 0
+                               Do While i < all.Count
+                                   all.AddRange(all(i).Controls.Cast(Of Control)) : i += 1
+                               Loop
+                               all.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox)).Text = Path.Combine(dir, name)
+                               dlg.AcceptButton.PerformClick()
+                           End Sub)
+        Dim jpgs() As String = Directory.GetFiles(dir, "*.jpg")
+        Dim size As Size = OnUi(Function() frm.PicB1.Size)
         For Each j As String In jpgs
-            Dim b() As Byte = File.ReadAllBytes(j)
-            Assert.True(b.Length > 1000 AndAlso b(0) = &HFF AndAlso b(1) = &HD8, j)
+            Using bmp As New Bitmap(j)
+                Assert.Equal(Imaging.ImageFormat.Jpeg.Guid, bmp.RawFormat.Guid)
+                Assert.Equal(size, bmp.Size)
+                Dim colours As New HashSet(Of Integer)
+                For x As Integer = 0 To bmp.Width - 1
+                    colours.Add(bmp.GetPixel(x, x).ToArgb() And &HF0F0F0)
+                Next
+                Assert.True(colours.Count > 1, j)
+            End Using
         Next
+        Return jpgs.OrderBy(Function(f) f).ToArray()
+    End Function
+
+    ' The Tools menu's "Current exam" writes one JPEG per eye beside the chosen name: a line bent by clicks
+    ' in the right eye's grid makes its picture differ from the left eye's.
+    <Fact>
+    Public Sub CurrentExamMenuWritesOneJpegPerEye()
+        Dim frm = ProgramStart.Window()
+        Dim wasLocked As Boolean = notChangeable
+        Try
+            OnUi(Sub()
+                     frm.myTabButton(0).PerformClick()
+                     frm.initPatient(False, "")
+                     frm.cbVert.Checked = False
+                     Dim e As New MouseEventArgs(MouseButtons.Left, 1, CInt(10.3 * AFeldBreite), AmslerBezierFeldH(10, 9, 1).Y + CInt(AFeldBreite / 3), 0)
+                     For i As Integer = 1 To 5
+                         For Each m In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                             GetType(Control).GetMethod(m, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm.PicB1, {e})
+                         Next
+                     Next
+                 End Sub)
+            Dim jpgs() As String = Export(frm.CurMeasureToolStripMenuItem, "Muster.jpg")
+            Assert.Equal({"Muster" & St(47) & ".jpg", "Muster" & St(46) & ".jpg"}, jpgs.Select(Function(f) Path.GetFileName(f)))
+            Assert.NotEqual(File.ReadAllBytes(jpgs(0)), File.ReadAllBytes(jpgs(1)))
+        Finally
+            OnUi(Sub()
+                     frm.RA.Checked = True
+                     frm.cbVert.Checked = True
+                     frm.initPatient(False, "")
+                     HasChanged = False
+                     setnotChangeable(wasLocked, frm)
+                 End Sub)
+        End Try
+    End Sub
+
+    ' The grid's context item writes the grid as the chosen file, in the chosen folder.
+    <Fact>
+    Public Sub GridContextItemWritesTheJpegWhereChosen()
+        Dim frm = ProgramStart.Window()
+        Assert.Equal({"Gitter.jpg"}, Export(frm.ToolStripMenuItem21, "Gitter.jpg").Select(Function(f) Path.GetFileName(f)))
     End Sub
 
 End Class
