@@ -7,6 +7,8 @@ Partial Public Class Form1
             ' The dialog opens on the tab it was left on (Properties.propertyTab).
             Dim props As New Properties
             props.ShowDialog(Me)
+            ' Mono raises no Activated when the dialog closes: Send exam follows a mail host checked there now.
+            Form1_Activated(Me, EventArgs.Empty)
             props = Nothing
         Catch ex As Exception
             WriteLog("Form1.EinstellungenToolStripMenuItem: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)

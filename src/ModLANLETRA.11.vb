@@ -278,7 +278,7 @@ ErrorHandler:
     End Sub
     ''' <summary>
     ''' The output is the first file, then MyDeli five times as UTF-8, then the second file. Any
-    ''' exception gives False.
+    ''' exception or a failed write gives False.
     ''' </summary>
     Public Function AssembleFiles(ByVal FirstFile As String,
                                    ByVal SecondFile As String,
@@ -292,8 +292,7 @@ ErrorHandler:
             Dim bContentSecondFile As Byte() = GetFileBinary(SecondFile)
             Dim bOutput As Byte() = ByteArrayAppend(bContentFirstFile, bDeli)
             bOutput = ByteArrayAppend(bOutput, bContentSecondFile)
-            PutFileBinary(OutputFile, bOutput, True)
-            result = True
+            result = PutFileBinary(OutputFile, bOutput, True)
         Catch ex As Exception
             result = False
         End Try

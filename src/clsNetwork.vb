@@ -171,7 +171,8 @@ Partial Public Class clsNetwork
                                        ByVal ssl As Boolean, Optional ByVal timeout As Integer = 30000) As String
         BasicFunc.WriteLog("Do clsNetwork.SendMailext: " & mailTo & " via " & host, 1100, 0, 0, True)
         Try
-            Using msg As New MailMessage()
+            ' Mono's MailMessage.Dispose leaves the attachments' files open; the collection's Dispose closes them.
+            Using msg As New MailMessage(), files As AttachmentCollection = msg.Attachments
                 msg.From = New MailAddress(mailFrom)
                 For Each a As String In Split(Replace(mailTo, ";", ","), ",")
                     If Trim(a).Length > 0 Then msg.To.Add(Trim(a))

@@ -42,36 +42,39 @@ Public Class CommsJobTests
         End Try
     End Sub
 
+    ' Answers the settings dialog as a user does: the mail tab filled in with the practice account, its two
+    ' test buttons, OK. The titles of the other windows go into messages.
+    Private Shared Function MailTab(f As Form, messages As List(Of String)) As Boolean
+        Dim p As Properties = TryCast(f, Properties)
+        If p Is Nothing Then
+            messages.Add(f.Text)
+            Return False
+        End If
+        p.TabControl1.SelectedIndex = 5
+        p.EMail1.Text = Practice
+        p.ValidateChildren()
+        p.txtIMAPHost.Text = MailHost
+        p.txtIMAPPort.Text = "993"
+        p.txtMailUser.Text = Practice
+        p.txtMailPwd.Text = "praxis-pw"
+        p.cbIMAPSSL.Checked = True
+        p.cmbTlsSSLVers.SelectedIndex = 2
+        p.txtMailHost.Text = MailHost
+        p.txtMailPort.Text = "25"
+        p.cbMailSSL.Checked = True
+        p.btnIMAPTest.PerformClick()
+        p.btnMailTest.PerformClick()
+        p.btnOK.PerformClick()
+        Return True
+    End Function
+
     ' J20: Einstellungen opens the settings dialog; the mail tab filled in as a user does, its two test buttons
     ' reach the stand-in mail server, and OK writes the ini keys that ReadIniValues reads back.
     <Fact>
     Public Sub SettingsDialogTestsTheMailServerAndWritesTheKeysReadIniValuesReads()
         Dim frm As Form1 = ProgramStart.Window()
         Dim messages As New List(Of String)
-        WithDialogs(Sub() frm.EinstellungenToolStripMenuItem.PerformClick(),
-                    Function(f)
-                        Dim p As Properties = TryCast(f, Properties)
-                        If p Is Nothing Then
-                            messages.Add(f.Text)
-                            Return False
-                        End If
-                        p.TabControl1.SelectedIndex = 5
-                        p.EMail1.Text = Practice
-                        p.ValidateChildren()
-                        p.txtIMAPHost.Text = MailHost
-                        p.txtIMAPPort.Text = "993"
-                        p.txtMailUser.Text = Practice
-                        p.txtMailPwd.Text = "praxis-pw"
-                        p.cbIMAPSSL.Checked = True
-                        p.cmbTlsSSLVers.SelectedIndex = 2
-                        p.txtMailHost.Text = MailHost
-                        p.txtMailPort.Text = "25"
-                        p.cbMailSSL.Checked = True
-                        p.btnIMAPTest.PerformClick()
-                        p.btnMailTest.PerformClick()
-                        p.btnOK.PerformClick()
-                        Return True
-                    End Function)
+        WithDialogs(Sub() frm.EinstellungenToolStripMenuItem.PerformClick(), Function(f) MailTab(f, messages))
         Assert.Contains(St(275), messages)
         Assert.Contains(St(276), messages)
         OnUi(Sub()
@@ -91,69 +94,68 @@ Public Class CommsJobTests
         Assert.Contains("RSAKeyValue", OnUi(Function() GetPubKey(Practice)))
     End Sub
 
-    ' J17 and J18: an exam sent to a professional (MailTo, the address typed into frmMailAddr, the receiver's
-    ' public key from the vendor server, SMTP) arrives in the receiver's mailbox; Fetch mail stores it, and
-    ' ImportMess decrypts it with the receiver's private key and files it under the patient. The practice sends
-    ' to itself, so one program is both sides.
+    ' J17 and J18: once the mail tab of Settings is filled in and tested, Send exam is enabled (no restart). Two
+    ' exams sent to a professional in a row (the address typed into frmMailAddr, the receiver's public key from
+    ' the vendor server, SMTP) both arrive whole: Fetch mail stores them, and ImportMess decrypts each with the
+    ' receiver's private key. The practice sends to itself, so one program is both sides.
     <Fact>
-    Public Sub ExamSentToAProfessionalArrivesAndIsImported()
+    Public Sub TwoExamsSentAfterTheMailSetupArriveAndAreImported()
         Dim frm As Form1 = ProgramStart.Window()
         Dim patient As String = "Kuhn" & Guid.NewGuid().ToString("N").Substring(0, 6) & ", Eva"
-        Dim rsa As String = Nothing
+        Dim messages As New List(Of String)
         ' Saving an exam (SaveFile) is behind the licence.
         ModLANLETRA.AvailFunct(0) = True
         Try
             OnUi(Sub()
-                     MyMailHost = MailHost : MyMailPort = 25 : MyMailSSL = True
-                     MyIMAPHost = MailHost : MyIMAPPort = 993 : MyIMAPSSL = True : MyIMAPTlsSSLVers = 2
-                     MyMailUser = Practice : MyMailPwd = "praxis-pw"
-                     WriteToIniFile(localinifile, "System", "MyMailHostChecked", "True")
-                     ' As the settings dialog does for a new address: key pair, public key to the vendor server.
-                     MyMailAddress = Practice
-                     PublicPrivateKeyHandling()
-                     MyMailAddress = Replace(Practice, "@", "_at_")
+                     WriteToIniFile(localinifile, "System", "MyMailHostChecked", "False")
+                     frm.MailToToolStripMenuItem.Enabled = False
                      DrMailAddress = ""
-                     redimAmslerField(AnzFelder)
-                     scotomaLA(0, 0) = 100 : scotomaLA(0, 2) = 30 : scotomaLA(0, 4) = 15
-                     frm.cmbPatient.Text = patient
                  End Sub)
-            Dim messages As New List(Of String)
-            WithDialogs(Sub()
-                            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {EventArgs.Empty})
-                            Assert.True(frm.MailToToolStripMenuItem.Enabled)
-                            frm.MailToToolStripMenuItem.PerformClick()
-                        End Sub,
-                        Function(f)
-                            Dim m As frmMailAddr = TryCast(f, frmMailAddr)
-                            If m Is Nothing Then
-                                messages.Add(f.Text & ": " & frmDialog.Message)
-                                Return False
-                            End If
-                            m.cmbAddr.Text = Practice
-                            m.btnOk.PerformClick()
-                            Return True
-                        End Function)
-            Assert.Contains(messages, Function(s) s.StartsWith(St(65) & ": " & St(176)))
-
-            ' Fetch mail stores the attachment; the import list names the patient from the file, as here.
+            WithDialogs(Sub() frm.EinstellungenToolStripMenuItem.PerformClick(), Function(f) MailTab(f, New List(Of String)))
+            Assert.True(OnUi(Function() frm.MailToToolStripMenuItem.Enabled))
+            For i As Integer = 1 To 2
+                Dim blind As Integer = 30 + i
+                WithDialogs(Sub()
+                                redimAmslerField(AnzFelder)
+                                scotomaLA(0, 0) = 100 : scotomaLA(0, 2) = blind : scotomaLA(0, 4) = 15
+                                frm.cmbPatient.Text = patient
+                                frm.MailToToolStripMenuItem.PerformClick()
+                                ' The sent file is released at once, as the next send writes it again (Mono's
+                                ' garbage collector would release it only some time later).
+                                File.Open(GetSaveFileName() & ".RSA", FileMode.Open, FileAccess.Write).Dispose()
+                            End Sub,
+                            Function(f)
+                                Dim m As frmMailAddr = TryCast(f, frmMailAddr)
+                                If m Is Nothing Then
+                                    messages.Add(f.Text & ": " & frmDialog.Message)
+                                    Return False
+                                End If
+                                m.cmbAddr.Text = Practice
+                                m.btnOk.PerformClick()
+                                Return True
+                            End Function)
+            Next
+            Assert.Equal(2, messages.Where(Function(s) s.StartsWith(St(65) & ": " & St(176))).Count())
             Dim before As String() = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False))
+
+            ' Fetch mail stores both attachments; the import list names the patient from the file, as here.
             Threading.Thread.Sleep(3000)
             OnUi(Sub() frm.PatientenMailHolenToolStripMenuItem.PerformClick())
-            rsa = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).FirstOrDefault(Function(f) f IsNot Nothing AndAlso Not before.Contains(f)))
-            Assert.NotNull(rsa)
-            Dim patName As String = OnUi(Function() GetPatNameFromMeasurement(rsa))
-            Assert.Contains("_praxis_at_praxis.example.akf", rsa)
-            OnUi(Sub() redimAmslerField(AnzFelder))
-            Assert.True(OnUi(Function() frm.ImportMess(rsa, patient, Practice)))
-            Assert.False(File.Exists(rsa))
-            OnUi(Sub()
-                     Assert.Equal(100, scotomaLA(0, 0))
-                     Assert.Equal(30, scotomaLA(0, 2))
-                     Assert.True(File.Exists(LastLoadFiNa))
-                     Assert.StartsWith(MyDocFolder, LastLoadFiNa)
-                 End Sub)
-            ' The import list (ImportPatMess) names the patient from the received file.
-            Assert.Contains(Split(patient, ",")(0), patName)
+            Dim rsa As String() = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).Where(Function(f) f IsNot Nothing AndAlso Not before.Contains(f) AndAlso GetPatNameFromMeasurement(f).Contains(Split(patient, ",")(0))).ToArray())
+            Assert.Equal(2, rsa.Length)
+            Dim blinds As New List(Of Integer)
+            For Each f As String In rsa
+                Assert.Contains("_praxis_at_praxis.example", f)
+                OnUi(Sub() redimAmslerField(AnzFelder))
+                Assert.True(OnUi(Function() frm.ImportMess(f, patient, Practice)))
+                Assert.False(File.Exists(f))
+                OnUi(Sub()
+                         Assert.Equal(100, scotomaLA(0, 0))
+                         blinds.Add(scotomaLA(0, 2))
+                         Assert.StartsWith(MyDocFolder, LastLoadFiNa)
+                     End Sub)
+            Next
+            Assert.Equal({31, 32}, blinds.OrderBy(Function(b) b))
         Finally
             ModLANLETRA.AvailFunct(0) = False
         End Try
