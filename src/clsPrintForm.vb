@@ -133,6 +133,11 @@ Public Class clsPrintForm
                 Dim Rect As New Rectangle
                 Rect.Size = m_Frm.Size
                 m_Frm.DrawToBitmap(bmp, Rect)
+                ' Mono's DrawToBitmap leaves out the child controls: each is drawn at its place, the
+                ' top one last.
+                For i As Integer = m_Frm.Controls.Count - 1 To 0 Step -1
+                    If m_Frm.Controls(i).Visible Then m_Frm.Controls(i).DrawToBitmap(bmp, m_Frm.Controls(i).Bounds)
+                Next
 
                 Dim lImgWidth As Single = bmp.Width * (m_Zoom / 100)
                 Dim lImgHeight As Single = bmp.Height * (m_Zoom / 100)
