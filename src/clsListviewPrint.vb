@@ -58,7 +58,10 @@ Public Class clsListviewPrint
 
     Private Sub pd_PrintPage(sender As Object, e As PrintPageEventArgs)
         Dim g As Graphics = e.Graphics
-        Dim m As Rectangle = e.MarginBounds
+        ' Drawn in points, the unit Mono's printer surface places and clips in whatever the page unit;
+        ' the margins (1/100 inch) are turned into points.
+        g.PageUnit = GraphicsUnit.Point
+        Dim m As Rectangle = Rectangle.Round(New RectangleF(e.MarginBounds.X * 0.72F, e.MarginBounds.Y * 0.72F, e.MarginBounds.Width * 0.72F, e.MarginBounds.Height * 0.72F))
         Dim f As Font = lv.Font
         Dim lineH As Single = f.GetHeight(g) + 4
         Dim y As Single = m.Top
