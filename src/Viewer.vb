@@ -303,6 +303,7 @@ catch_:
             ' Same GraphFilter test as in Viewer_Load, with the branches in reverse order.
             If InStr(GraphFilter, GetFileExt(showPicFinaDecrypt, True, True), CompareMethod.Text) > 0 Then
                 Call getImage2Pic(showPicFinaDecrypt)
+                RealFileOnDisk = showPicFinaDecrypt
             Else
                 Me.GroupBox1.Visible = False
                 Me.HScrollBar1.Visible = False
@@ -423,8 +424,8 @@ Ende:
     Private Sub PrintImage(sender As Object, e As PrintPageEventArgs)
         Try
             Dim _image As Image
-            ' RealFileOnDisk is assigned only in Viewer_Load; the image is drawn at its own pixel
-            ' size at the page's top-left.
+            ' RealFileOnDisk is the shown image's working copy (set on load and on add); the image is
+            ' drawn at its own pixel size at the page's top-left.
             _image = Global.System.Drawing.Image.FromFile(GetLongPath(RealFileOnDisk))
             e.Graphics.DrawImage(_image, 0, 0)
         Catch ex As Exception
