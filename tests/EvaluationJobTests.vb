@@ -55,14 +55,44 @@ Public Class EvaluationJobTests
         Return t
     End Function
 
-    ' cups-pdf names the file after the job's title and overwrites an older one of the same name.
+    ' cups-pdf names every job's file alike and overwrites it: the first file written since the job is copied at once.
     Private Shared Function NewPdf(since As Date) As String
-        For i As Integer = 1 To 120
+        For i As Integer = 1 To 300
             Dim pdf As String = Directory.GetFiles(Spool, "*.pdf", SearchOption.AllDirectories).FirstOrDefault(Function(f) File.GetLastWriteTimeUtc(f) >= since)
-            If pdf IsNot Nothing Then Threading.Thread.Sleep(1500) : Return pdf
-            Threading.Thread.Sleep(500)
+            If pdf IsNot Nothing Then
+                Threading.Thread.Sleep(700)
+                Dim copy As String = Path.GetTempFileName()
+                File.Copy(pdf, copy, True)
+                Return copy
+            End If
+            Threading.Thread.Sleep(200)
         Next
         Return Nothing
+    End Function
+
+    ' Runs a poppler tool on the PDF: its text (pdftotext) or its first page as an image (pdftoppm, 150 dpi).
+    Private Shared Function Poppler(tool As String, args As String) As String
+        Using p As Process = Process.Start(New ProcessStartInfo(tool, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim o As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o
+        End Using
+    End Function
+
+    Private Shared Function PdfPage(pdf As String) As Bitmap
+        Poppler("pdftoppm", "-r 150 -png -singlefile """ & pdf & """ """ & pdf & """")
+        Return New Bitmap(pdf & ".png")
+    End Function
+
+    ' Counts the page's pixels of which the test holds.
+    Private Shared Function Pixels(page As Bitmap, test As Func(Of Color, Boolean)) As Integer
+        Dim n As Integer = 0
+        For x As Integer = 0 To page.Width - 1
+            For y As Integer = 0 To page.Height - 1
+                If test(page.GetPixel(x, y)) Then n += 1
+            Next
+        Next
+        Return n
     End Function
 
     ' J13: the patient's context menu "evaluate" gathers the exams of the tree (entries with St(46)/St(47) and
@@ -94,7 +124,10 @@ Public Class EvaluationJobTests
                      g.PrintToolStripMenuItem.PerformClick()
                  End Sub)
             ProgramStart.KeepDialogs = False
-            Assert.NotNull(NewPdf(before))
+            ' The page shows the graph the window shows: its dark labels, the right eye's blue curve and legend.
+            Dim page As Bitmap = PdfPage(NewPdf(before))
+            Assert.True(Pixels(page, Function(c) c.GetBrightness() < 0.4) > 100, "dark")
+            Assert.True(Pixels(page, Function(c) c.B > 180 AndAlso c.R < 100 AndAlso c.G < 100) > 100, "blue")
         Finally
             ProgramStart.KeepDialogs = False
             If g IsNot Nothing Then OnUi(Sub() g.Close())
@@ -158,23 +191,25 @@ Public Class EvaluationJobTests
                      rep.btnPrint.PerformClick()
                  End Sub)
             ProgramStart.KeepDialogs = False
-            Assert.NotNull(NewPdf(before))
+            Dim printed As String = Poppler("pdftotext", "-layout """ & NewPdf(before) & """ -")
 
             Assert.Contains(rows, Function(r) r(0).Contains("Anna"))
             Assert.DoesNotContain(rows, Function(r) CDate(r(1)).Date = Date.Today)
+            ' The printed list holds the rows the window lists: each name with its date on one line.
+            Assert.All(rows, Sub(r) Assert.Matches(r(0) & " +" & CDate(r(1)).ToString("dd.MM.yyyy"), printed))
         Finally
             ProgramStart.KeepDialogs = False
             If rep IsNot Nothing Then OnUi(Sub() rep.Close())
         End Try
     End Sub
     ' J15: a level-2 tree entry opens the OCT viewer; with nothing stored for it the viewer asks for a file at
-    ' once, keeps an encrypted copy beside the data and shows it; opened again it shows the stored copy and
-    ' prints it.
+    ' once, keeps an encrypted copy beside the data, shows it and prints it; opened again it shows the stored copy.
     <Fact>
     Public Sub OctViewerAddsShowsAndPrintsAnImage()
         Dim frm = ProgramStart.Window()
         Dim png As String = Path.Combine(Path.GetTempPath(), "oct_" & Guid.NewGuid.ToString("N") & ".png")
         Using b As New Bitmap(60, 40)
+            Graphics.FromImage(b).Clear(Color.Red)
             b.Save(png, Imaging.ImageFormat.Png)
         End Using
         Dim before As Date = Date.UtcNow.AddSeconds(-1)
@@ -195,16 +230,17 @@ Public Class EvaluationJobTests
                      ProgramStart.KeepDialogs = False
                      Dim v As Viewer = Application.OpenForms.OfType(Of Viewer)().Last()
                      Assert.NotNull(v.PB1.Image)
+                     v.DruckenToolStripMenuItem.PerformClick()
                      v.Close()
                      frm.OCTAnzeigenToolStripMenuItem.PerformClick()
                      v = Application.OpenForms.OfType(Of Viewer)().Last()
                      Assert.Equal(60, v.PB1.Image.Width)
-                     v.DruckenToolStripMenuItem.PerformClick()
                      v.Close()
                  End Sub)
         Finally
             ProgramStart.KeepDialogs = False
         End Try
-        Assert.NotNull(NewPdf(before))
+        ' The page holds the added image: its red.
+        Assert.True(Pixels(PdfPage(NewPdf(before)), Function(c) c.R > 200 AndAlso c.G < 60 AndAlso c.B < 60) > 1000)
     End Sub
 End Class
