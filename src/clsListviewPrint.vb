@@ -58,10 +58,13 @@ Public Class clsListviewPrint
 
     Private Sub pd_PrintPage(sender As Object, e As PrintPageEventArgs)
         Dim g As Graphics = e.Graphics
-        ' Drawn in points, the unit Mono's printer surface places and clips in whatever the page unit;
-        ' the margins (1/100 inch) are turned into points.
-        g.PageUnit = GraphicsUnit.Point
-        Dim m As Rectangle = Rectangle.Round(New RectangleF(e.MarginBounds.X * 0.72F, e.MarginBounds.Y * 0.72F, e.MarginBounds.Width * 0.72F, e.MarginBounds.Height * 0.72F))
+        Dim m As Rectangle = e.MarginBounds
+        ' Mono's printer surface places in points whatever the page unit, but clips text in the page
+        ' unit: a printed page is drawn in points, its margins (1/100 inch) turned into points.
+        If Not CType(sender, PrintDocument).PrintController.IsPreview Then
+            g.PageUnit = GraphicsUnit.Point
+            m = Rectangle.Round(New RectangleF(m.X * 0.72F, m.Y * 0.72F, m.Width * 0.72F, m.Height * 0.72F))
+        End If
         Dim f As Font = lv.Font
         Dim lineH As Single = f.GetHeight(g) + 4
         Dim y As Single = m.Top
