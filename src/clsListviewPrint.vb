@@ -59,6 +59,12 @@ Public Class clsListviewPrint
     Private Sub pd_PrintPage(sender As Object, e As PrintPageEventArgs)
         Dim g As Graphics = e.Graphics
         Dim m As Rectangle = e.MarginBounds
+        ' Mono's printer surface places in points whatever the page unit, but clips text in the page
+        ' unit: a printed page is drawn in points, its margins (1/100 inch) turned into points.
+        If Not CType(sender, PrintDocument).PrintController.IsPreview Then
+            g.PageUnit = GraphicsUnit.Point
+            m = Rectangle.Round(New RectangleF(m.X * 0.72F, m.Y * 0.72F, m.Width * 0.72F, m.Height * 0.72F))
+        End If
         Dim f As Font = lv.Font
         Dim lineH As Single = f.GetHeight(g) + 4
         Dim y As Single = m.Top
