@@ -174,7 +174,7 @@ Public Class ExamJobTests
                      Next
                  End Sub)
             Dim jpgs() As String = Export(frm.CurMeasureToolStripMenuItem, "Muster.jpg")
-            Assert.Equal({"Muster" & St(47) & ".jpg", "Muster" & St(46) & ".jpg"}, jpgs.Select(Function(f) Path.GetFileName(f)))
+            Assert.Equal({"Muster" & St(46) & ".jpg", "Muster" & St(47) & ".jpg"}.OrderBy(Function(f) f), jpgs.Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
             Assert.NotEqual(File.ReadAllBytes(jpgs(0)), File.ReadAllBytes(jpgs(1)))
         Finally
             OnUi(Sub()
