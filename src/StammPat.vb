@@ -35,6 +35,8 @@ Public Class StammPat
     ''' whether to write.
     ''' </summary>
     Dim oldSDt As StammPatDataStrk = initStammPatData()
+    ''' <summary>The history text as last loaded or saved, compared the same way.</summary>
+    Dim oldHistory As String = ""
     Dim MsgBoxO As Form
     Public Sub New()
 
@@ -535,6 +537,9 @@ Public Class StammPat
             If oldSDt.Vorname <> sDt.Vorname Then newrecord = True
             If oldSDt.deleted <> sDt.deleted Then newrecord = True
             If oldSDt.reminderlevel <> sDt.reminderlevel Then newrecord = True
+            If oldSDt.Tel <> sDt.Tel Then newrecord = True
+            If oldSDt.Mobile <> sDt.Mobile Then newrecord = True
+            If oldHistory <> rtbHistory.Rtf Then newrecord = True
 
             If newrecord Or DatahasChanged Then
                 ' A rename writes the hash of the new name and the hash of the old name, both
@@ -567,6 +572,7 @@ Public Class StammPat
             DatahasChanged = False
             ' Later saves compare against what was just written, so saving twice writes once.
             oldSDt = sDt
+            oldHistory = rtbHistory.Rtf
         Catch ex As Exception
             WriteLog("StammPat.Ok_Button_Click: " & ex.StackTrace & vbCrLf & ex.Message, logmode, 0, 0, True)
         Finally
@@ -750,6 +756,7 @@ L0:
             cbDeleted.Checked = sdt.deleted
 
             rtbHistory.Rtf = loadRTBHistory(sdt.KdNr)
+            oldHistory = rtbHistory.Rtf
         Catch ex As Exception
             WriteLog("StammPat.fillMasterform: " & ex.StackTrace & vbCrLf & ex.Message, logmode, 0, 0, True)
         Finally
@@ -832,6 +839,8 @@ L0:
         tbEMail.Text = ""
         tbMobile.Text = ""
         tbTel.Text = ""
+        rtbHistory.Clear()
+        oldHistory = rtbHistory.Rtf
         cbDeleted.Checked = False
         tbNachname.Focus()
     End Sub

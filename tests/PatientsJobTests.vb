@@ -237,4 +237,37 @@ Public Class PatientsJobTests
         Assert.True(File.Exists(marker))
     End Sub
 
+    ' J9: in the patient file opened from Master data > Patient file, an edit of only the phone or only the
+    ' mobile number is written by Save, one of only the history by switching to another patient; New starts
+    ' with an empty history.
+    <Fact>
+    Public Sub PhoneMobileAndHistoryEditsAreSaved()
+        Dim frm = ProgramStart.Window()
+        Dim a As StammPatDataStrk = initStammPatData(), b As StammPatDataStrk = initStammPatData()
+        OnUi(Sub()
+                 a.NachName = "Telefon" : a.Vorname = "Tina" : SaveMasterData(a)
+                 b.NachName = "Wechsel" : b.Vorname = "Willi" : SaveMasterData(b)
+             End Sub)
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   sp.AktualisierenToolStripMenuItem.PerformClick()
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Telefon, Tina"))
+                                   sp.tbTel.Text = "030 1234"
+                                   sp.btnOk.PerformClick()
+                                   Assert.Equal("030 1234", GetMasterData(a.KdNr, "", "").Tel)
+                                   sp.tbMobile.Text = "0170 5678"
+                                   sp.btnOk.PerformClick()
+                                   Assert.Equal("0170 5678", GetMasterData(a.KdNr, "", "").Mobile)
+                                   sp.rtbHistory.Text = "Glaukom seit 2019"
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Wechsel, Willi"))
+                                   Assert.Contains("Glaukom seit 2019", loadRTBHistory(a.KdNr))
+                                   Assert.DoesNotContain("Glaukom", sp.rtbHistory.Text)
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Telefon, Tina"))
+                                   Assert.Contains("Glaukom", sp.rtbHistory.Text)
+                                   sp.btnNew.PerformClick()
+                                   Assert.Equal("", sp.rtbHistory.Text)
+                                   sp.Close()
+                               End Sub)
+    End Sub
+
 End Class
