@@ -566,7 +566,6 @@ Partial Public Class Form1
 3020:    lblValues.Text = ""
 3030:    PDelim = "Patient:"
 3040:    RDelim = "Remark:"
-3050:    Me.Width = Me.Height + (2 * cmdSave.Width)
 3060:    PicB1.BackColor = bkcol
 3070:    StdBackgroundCol = CheckBox1.BackColor
 3080:    cbHori.Checked = True

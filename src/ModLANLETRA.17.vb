@@ -118,11 +118,19 @@ Partial Module ModLANLETRA
         Try
             ws = ReadFromIniFile(localinifile, Header, item, def)
             bounds = Split(ws, ",")
-            For i = 0 To UBound(bounds)
+            ' Only width and height are held to at least 100; the position comes back as it was left.
+            For i = 2 To UBound(bounds)
                 If Val_(bounds(i)) < 100 Then
                     bounds(i) = 100
                 End If
             Next
+            ' The size is set first, so a window left at 0,0 (maximised) is centred at its stored size.
+            If UBound(bounds) >= 2 Then
+                frm.Width = MussGTInt(CLng(Val_(bounds(2))), 200, False)
+            End If
+            If UBound(bounds) >= 3 Then
+                frm.Height = MussGTInt(CLng(Val_(bounds(3))), 200, False)
+            End If
             If reset = True Or (Val_(bounds(0)) = 0 And Val_(bounds(1)) = 0) Then
                 frm.Top = CInt(Screen.PrimaryScreen.Bounds.Height / 2 - frm.Height / 2)
                 frm.Left = CInt(Screen.PrimaryScreen.Bounds.Width / 2 - frm.Width / 2)
@@ -132,12 +140,6 @@ Partial Module ModLANLETRA
                 End If
                 If UBound(bounds) >= 1 Then
                     frm.Left = CInt(Val_(bounds(1)))
-                End If
-                If UBound(bounds) >= 2 Then
-                    frm.Width = MussGTInt(CLng(Val_(bounds(2))), 200, False)
-                End If
-                If UBound(bounds) >= 3 Then
-                    frm.Height = MussGTInt(CLng(Val_(bounds(3))), 200, False)
                 End If
                 If frm.Top > ScreenSize(frm).Y - 20 Then
                     frm.Top = ScreenSize(frm).Y - 40

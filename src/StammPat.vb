@@ -172,7 +172,7 @@ Public Class StammPat
     End Sub
 
     Private Sub StammPat_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        SetWinSizePos(Me, "PatRecord", "WinSize", "", False)
+        SetWinSizePos(Me, "PatRecord", "WinSize", "0,0,1284,610", False)
     End Sub
 
     Private Sub StammPat_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseHover

@@ -110,7 +110,7 @@ L0:
     Private Sub frmPatient_Load(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles MyBase.Load
         ' FormResize on Shown then resets width and height, so of the saved values only the
         ' position takes effect.
-        SetWinSizePos(Me, "frmPatient", "WinSize", "", False)
+        SetWinSizePos(Me, "frmPatient", "WinSize", "0,0", False)
     End Sub
 
     Private Sub frmPatient_Shown(eventSender As Object, eventArgs As EventArgs) Handles MyBase.Shown

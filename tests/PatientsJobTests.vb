@@ -270,4 +270,47 @@ Public Class PatientsJobTests
                                End Sub)
     End Sub
 
+    ' J9 window sizes: the patient file opens the first time at a size that shows its buttons below the group
+    ' boxes, and opens again where and as large as it was closed. The main window's place and width, set by
+    ' the start's sizing (calcMainFormSize) from the stored value, are what its close (answered No) stores.
+    <Fact>
+    Public Sub WindowsOpenAsTheyWereLeft()
+        Dim frm = ProgramStart.Window()
+        Dim was As Rectangle
+        OnUi(Sub() WriteToIniFile(localinifile, "PatRecord", "WinSize", "", 3, True))
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   Assert.True(sp.TableLayoutPanel1.Top >= sp.gb3.Bottom)
+                                   sp.Bounds = New Rectangle(70, 40, 1320, 660)
+                                   For i As Integer = 1 To 10
+                                       Application.DoEvents()
+                                       Thread.Sleep(100)
+                                   Next
+                                   was = sp.Bounds
+                                   sp.Close()
+                               End Sub)
+        Assert.Equal(New Size(1320, 660), was.Size)
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   Assert.Equal(was, sp.Bounds)
+                                   sp.Close()
+                               End Sub)
+        Dim before As String = OnUi(Function() frm.Top & "," & frm.Left & "," & frm.Width & "," & frm.Height)
+        Dim stored As String = "60,50,1400," & OnUi(Function() frm.Height)
+        Try
+            OnUi(Sub()
+                     WriteToIniFile(localinifile, "MainWin", "WinSize", stored)
+                     calcMainFormSize(frm, True)
+                 End Sub)
+            Thread.Sleep(1500)
+            WithModal(Of Form)(Sub() frm.Close(), Sub(dlg) dlg.DialogResult = DialogResult.No)
+            Assert.Equal(stored, OnUi(Function() ReadFromIniFile(localinifile, "MainWin", "WinSize", "")))
+        Finally
+            OnUi(Sub()
+                     WriteToIniFile(localinifile, "MainWin", "WinSize", before)
+                     calcMainFormSize(frm, True)
+                 End Sub)
+        End Try
+    End Sub
+
 End Class
