@@ -285,4 +285,80 @@ Public Class PatientsJobTests
         End Try
     End Sub
 
+    ' J9: in the patient file opened from Master data > Patient file, an edit of only the phone or only the
+    ' mobile number is written by Save, one of only the history by switching to another patient; New starts
+    ' with an empty history.
+    <Fact>
+    Public Sub PhoneMobileAndHistoryEditsAreSaved()
+        Dim frm = ProgramStart.Window()
+        Dim a As StammPatDataStrk = initStammPatData(), b As StammPatDataStrk = initStammPatData()
+        OnUi(Sub()
+                 a.NachName = "Telefon" : a.Vorname = "Tina" : SaveMasterData(a)
+                 b.NachName = "Wechsel" : b.Vorname = "Willi" : SaveMasterData(b)
+             End Sub)
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   sp.AktualisierenToolStripMenuItem.PerformClick()
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Telefon, Tina"))
+                                   sp.tbTel.Text = "030 1234"
+                                   sp.btnOk.PerformClick()
+                                   Assert.Equal("030 1234", GetMasterData(a.KdNr, "", "").Tel)
+                                   sp.tbMobile.Text = "0170 5678"
+                                   sp.btnOk.PerformClick()
+                                   Assert.Equal("0170 5678", GetMasterData(a.KdNr, "", "").Mobile)
+                                   sp.rtbHistory.Text = "Glaukom seit 2019"
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Wechsel, Willi"))
+                                   Assert.Contains("Glaukom seit 2019", loadRTBHistory(a.KdNr))
+                                   Assert.DoesNotContain("Glaukom", sp.rtbHistory.Text)
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Telefon, Tina"))
+                                   Assert.Contains("Glaukom", sp.rtbHistory.Text)
+                                   sp.btnNew.PerformClick()
+                                   Assert.Equal("", sp.rtbHistory.Text)
+                                   sp.Close()
+                               End Sub)
+    End Sub
+
+    ' J9 window sizes: the patient file opens the first time at a size that shows its buttons below the group
+    ' boxes, and opens again where and as large as it was closed. The main window's place and width, set by
+    ' the start's sizing (calcMainFormSize) from the stored value, are what its close (answered No) stores.
+    <Fact>
+    Public Sub WindowsOpenAsTheyWereLeft()
+        Dim frm = ProgramStart.Window()
+        Dim was As Rectangle
+        OnUi(Sub() WriteToIniFile(localinifile, "PatRecord", "WinSize", "", 3, True))
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   Assert.True(sp.TableLayoutPanel1.Top >= sp.gb3.Bottom)
+                                   sp.Bounds = New Rectangle(70, 40, 1320, 660)
+                                   For i As Integer = 1 To 10
+                                       Application.DoEvents()
+                                       Thread.Sleep(100)
+                                   Next
+                                   was = sp.Bounds
+                                   sp.Close()
+                               End Sub)
+        Assert.Equal(New Size(1320, 660), was.Size)
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   Assert.Equal(was, sp.Bounds)
+                                   sp.Close()
+                               End Sub)
+        Dim before As String = OnUi(Function() frm.Top & "," & frm.Left & "," & frm.Width & "," & frm.Height)
+        Dim stored As String = "60,50,1400," & OnUi(Function() frm.Height)
+        Try
+            OnUi(Sub()
+                     WriteToIniFile(localinifile, "MainWin", "WinSize", stored)
+                     calcMainFormSize(frm, True)
+                 End Sub)
+            Thread.Sleep(1500)
+            WithModal(Of Form)(Sub() frm.Close(), Sub(dlg) dlg.DialogResult = DialogResult.No)
+            Assert.Equal(stored, OnUi(Function() ReadFromIniFile(localinifile, "MainWin", "WinSize", "")))
+        Finally
+            OnUi(Sub()
+                     WriteToIniFile(localinifile, "MainWin", "WinSize", before)
+                     calcMainFormSize(frm, True)
+                 End Sub)
+        End Try
+    End Sub
+
 End Class
