@@ -483,11 +483,12 @@ Err_:
 20:
             WriteLog("Do Form1_cmbSuchtext_KeyUp: from: " & sender.ToString, 1100, 0, 0, True)
 30:
+            Dim typedName As String = formatNameText(cmbSuchtext.Text, 3)
             If findTagInTreeview(Me, TreeView1, cmbSuchtext.Text, 9) Then
                 chooseFoundPatient(TreeView1.SelectedNode.Text)
-            ElseIf MasterDataEx(splitName(formatNameText(cmbSuchtext.Text, 3))) Then
+            ElseIf MasterDataEx(splitName(typedName)) Then
                 ' A patient of the master data who has no exam yet is not in the tree.
-                chooseFoundPatient(formatNameText(cmbSuchtext.Text, 3))
+                chooseFoundPatient(typedName)
             End If
         Else
 40:
