@@ -208,6 +208,9 @@ Partial Module ModLANLETRA
                                       Optional PatName As String = "", Optional immedSort As Boolean = False) As Boolean
         Dim frm As Form1 = Form1
         Dim skipped As Boolean
+        ' Nothing is selected while the file is read: its display (CalculateAmsler) writes the shown values
+        ' into a selected eye line, which here is another exam's. Add2Treeview selects the new exam's line.
+        frm.TreeView1.SelectedNode = Nothing
         If loadFile(frm, FiNa) Then
             If PatName.Length > 0 Then
                 chgCmbPatname(frm, PatName)

@@ -134,6 +134,51 @@ Public Class EvaluationJobTests
         End Try
     End Sub
 
+    ' J11/J13: View > Refresh reads all exam files again; each exam's right-eye line keeps the values of its own file
+    ' (it got those of the file read next), so Evaluate patient plots the same trend as before. The grid's horizontal
+    ' lines are bent more at each exam, and another patient's exam is read after them.
+    <Fact>
+    Public Sub RefreshKeepsEachExamsValuesForTheTrend()
+        Dim frm = ProgramStart.Window()
+        Dim lines = Function() frm.TreeView1.Nodes.Cast(Of TreeNode).Where(Function(p) p.Text.StartsWith("Kurve, ")).SelectMany(Function(p) p.Nodes.Cast(Of TreeNode)).
+                               Select(Function(x) x.FullPath & Span(x.Nodes.Cast(Of TreeNode).First(Function(l) l.Text.StartsWith(St(46) & dDelim)).Text, St(121))).OrderBy(Function(t) t).ToList()
+        Dim trend = Function() As Double()
+                        SelectNode(frm, frm.TreeView1.Nodes.Cast(Of TreeNode).First(Function(p) p.Text = "Kurve, Karl"))
+                        frm.PatientenAuswertenToolStripMenuItem.PerformClick()
+                        Dim g As Grafik = Application.OpenForms.OfType(Of Grafik)().Last()
+                        g.Close()
+                        Return g.RAMeta
+                    End Function
+        Try
+            Dim before = OnUi(Function()
+                                  ModLANLETRA.AvailFunct(0) = True
+                                  For Each k As Integer In {1, 2, 3, 4}
+                                      Dim pat As String = If(k < 4, "Kurve, Karl", "Kurve, Klara"), d As Date = Date.Today.AddDays(10 * k - 45).AddHours(10)
+                                      frm.initPatient(False, pat)
+                                      frm.cbVert.Checked = False
+                                      For t As Integer = 1 To 2 * k
+                                          GetType(Control).GetMethod("OnMouseWheel", BindingFlags.Instance Or BindingFlags.NonPublic) _
+                                              .Invoke(frm.PicB1, {New MouseEventArgs(MouseButtons.None, 1, CInt(5.3 * AFeldBreite), AmslerBezierFeldH(5, 3, 1).Y, -120)})
+                                      Next
+                                      Assert.True(SaveFile(frm, pat, GetProfSaveFileName(frm, True, pat, d), True, True, "", True, d.ToString(), False))
+                                  Next
+                                  Return {lines(), trend()}
+                              End Function)
+            Assert.Equal(3, CType(before(1), Double()).Distinct().Count())
+            Dim after = OnUi(Function()
+                                 frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
+                                 Return {lines(), trend()}
+                             End Function)
+            Assert.Equal(before, after)
+        Finally
+            OnUi(Sub()
+                     ModLANLETRA.AvailFunct(0) = False
+                     HasChanged = False
+                     chgCmbPatname(frm, "")
+                 End Sub)
+        End Try
+    End Sub
+
     ' J14: the 3D view needs WPF, which Mono lacks. The menu item and the tree's "open" end in the program's
     ' own error handling instead of an exception out of the click; "open" still loads the exam first.
     <Fact>
