@@ -58,6 +58,8 @@ Partial Public Class Form1
                     ToolStripProgressBar1.Value = II + 1
 110:
                     If Patienten(II).Length > 0 Then
+120:
+                        cmbSuchtext.Items.Add(Patienten(II))
 130:
                         PatientenStringCol.Add(Patienten(II))
                     End If

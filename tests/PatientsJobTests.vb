@@ -57,7 +57,7 @@ Public Class PatientsJobTests
     End Sub
 
     ' J10: the name cache written by GetAllPatientenNamen (on its thread) is encrypted, fills the
-    ' search list, and Enter in the search box selects the patient in the tree.
+    ' search list, and Enter in the search box or a name picked from its list selects the patient in the tree.
     <Fact>
     Public Sub NameCacheIsEncryptedAndTheSearchBoxFindsThePatient()
         Dim frm = ProgramStart.Window()
@@ -97,6 +97,10 @@ Public Class PatientsJobTests
                      Handler(frm, "TreeView1_DrawNode", frm.TreeView1, New DrawTreeNodeEventArgs(g, found, New Rectangle(0, 0, 120, 20), TreeNodeStates.Selected))
                      Assert.NotEqual(frm.TreeView1.BackColor.ToArgb, bmp.GetPixel(5, 10).ToArgb)
                  End Using
+                 ' A name picked from the search box's list is chosen as Enter chooses it.
+                 frm.cmbSuchtext.SelectedIndex = frm.cmbSuchtext.Items.IndexOf("Sucher, Bernd")
+                 Assert.Equal("Sucher, Bernd", frm.TreeView1.SelectedNode.Text)
+                 Assert.Equal("Sucher, Bernd", frm.cmbPatient.Text)
                  frm.cmbSuchtext.Text = ""
              End Sub)
     End Sub
