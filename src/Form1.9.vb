@@ -497,6 +497,7 @@ Partial Public Class Form1
 
 3000:   ChatToolStripMenuItem.Text = St(401)
 3010:   ToolStripMenuItem21.Text = St(287)
+3015:   MoveScotMarkToolStripMenuItem.Text = St(427)
 
 3020:   TreeView1.DrawMode = TreeViewDrawMode.OwnerDrawText
 

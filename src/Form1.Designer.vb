@@ -697,7 +697,6 @@ Partial Class Form1
         '
         'MoveScotMarkToolStripMenuItem
         '
-        Me.MoveScotMarkToolStripMenuItem.Text = "MoveScotMark"
         Me.MoveScotMarkToolStripMenuItem.Name = "MoveScotMarkToolStripMenuItem"
         '
         'cmbSuchtext

@@ -143,6 +143,23 @@ Public Class GridJobTests
              End Sub)
     End Sub
 
+    ' J3: the right button on the grid opens its context menu, whose items are named in words (one showed its
+    ' internal name, MoveScotMark).
+    <Fact>
+    Public Sub GridContextMenuNamesItsItemsInWords()
+        Dim frm = ProgramStart.Window()
+        OnUi(Sub()
+                 GetType(Control).GetMethod("OnMouseUp", BindingFlags.Instance Or BindingFlags.NonPublic) _
+                     .Invoke(frm.PicB1, {New MouseEventArgs(MouseButtons.Right, 1, 100, 100, 0)})
+                 Try
+                     Assert.True(frm.ContextMenuStripPicB1.Visible)
+                     Assert.All(frm.ContextMenuStripPicB1.Items.OfType(Of ToolStripMenuItem)(), Sub(i) Assert.Matches("^[A-Z][a-z]+( [a-z]+)+$", i.Text))
+                 Finally
+                     frm.ContextMenuStripPicB1.Close()
+                 End Try
+             End Sub)
+    End Sub
+
     ' Raises a key of the main window as Windows Forms does, so Form1_KeyUp runs.
     Private Shared Sub Taste(frm As Form1, k As Keys)
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, {New KeyEventArgs(k)})
