@@ -246,26 +246,57 @@ Public Class StartJobTests
         End Try
     End Sub
 
-    ' J27: the clean-up at close stops the timers, marks this station offline in the chat list,
-    ' takes it out of the network hosts and stores the program mode; afterwards the test puts the
-    ' running program back as it was.
+    ' J27: File > Exit, answered Yes, runs the clean-up at close: it stops the timers, marks this station offline in
+    ' the chat list, takes it out of the network hosts, stores the program mode and releases in Net.ini the two exams
+    ' opened from the tree (node, then File > Open). The test cancels the close after the program's own handler and
+    ' afterwards puts the running program back as it was.
     <Fact>
     Public Sub ClosingCleanUpTakesTheStationOffline()
         Dim frm = ProgramStart.Window()
         Dim host As String = cvtBase642Hex(SerialHash)
-        Dim cleanUp As MethodInfo = GetType(Form1).GetMethod("ClosingGarbageCollection", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim timer10 As Boolean = OnUi(Function() frm.Timer10sec.Enabled)
+        Dim keepOpen As FormClosingEventHandler = Sub(s, e) e.Cancel = True
+        Dim answer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                        f.DialogResult = If(f.GetType().Name = "MessageBoxForm", DialogResult.Yes, DialogResult.Cancel)
+                                    Next
+                                End Sub
         Try
             OnUi(Sub()
+                     AvailFunct(0) = True
+                     frm.AnzeigenToolStripMenuItem.Enabled = True ' as the licensed start leaves it
+                     Dim names() As String = {"Schluss, Anna", "Schluss, Bert"}
+                     Dim fiNas() As String = names.Select(Function(n) GetProfSaveFileName(frm, True, n, Date.MinValue)).ToArray
+                     For i As Integer = 0 To 1
+                         Assert.True(SaveFile(frm, names(i), fiNas(i), True, True, names(i), True, "", False))
+                     Next
+                     For Each f As String In fiNas
+                         FindnSelectNode(frm.TreeView1, GetFileName(f), True)
+                         frm.AnzeigenToolStripMenuItem.PerformClick()
+                         Assert.Equal(host, ReadFromIniFile(NETini, "Files", GetFileName(f), "", IniRetVal.Text, "", 0))
+                     Next
+                     AvailFunct(0) = False
                      WriteToIniFile(NETini, "Hosts", host, CStr(Now()), 3, False, "", 0)
-                     cleanUp.Invoke(frm, Nothing)
+                     ProgramStart.KeepDialogs = True
+                     AddHandler frm.FormClosing, keepOpen
+                     answer.Start()
+                     frm.ProgrammBeendenToolStripMenuItem.PerformClick()
                  End Sub)
+            For Each section As String In {"Files", "Lock Time", "Locked by"}
+                Assert.Equal("", ReadFromIniFile(NETini, section, "", "", IniRetVal.Text, "", IniContext.Section).ToString.Trim)
+            Next
             Assert.Equal("offline", ReadFromIniFile(ChatFileIni, "Members", CurrentUserAndHost, "", IniRetVal.Text, "", 0))
             Assert.Equal("", ReadFromIniFile(NETini, "Hosts", host, "", IniRetVal.Text, "", 0))
             Assert.Equal(CStr(PrgMode), ReadFromIniFile(localinifile, "System", "PrgMode", "", IniRetVal.Text, "", 0))
             Assert.False(OnUi(Function() frm.Timer5min.Enabled Or frm.Timer10sec.Enabled))
         Finally
             OnUi(Sub()
+                     answer.Stop()
+                     ProgramStart.KeepDialogs = False
+                     RemoveHandler frm.FormClosing, keepOpen
+                     AvailFunct(0) = False
+                     frm.AnzeigenToolStripMenuItem.Enabled = False
                      Abbruch = False : escKey = False
                      frm.Timer5min.Enabled = True : frm.Timer10sec.Enabled = timer10
                      WriteToIniFile(ChatFileIni, "Members", CurrentUserAndHost, "online", 3, False, "", 0)
