@@ -15,6 +15,9 @@ Public Class SplashScreen1
 
     Private Sub SplashScreen1_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
         If Not Me.Visible Then Return
+        ' A start that asks the first password leaves this instance hidden but not closed, and Mono's ShowDialog
+        ' disables every open form, this one too: About would open greyed out and could not be closed.
+        If Me.Modal Then Me.Enabled = True
         Try
             lblTitle.Text = SplashScreenTitle
             lblMotto.Text = SplashScreenMotto

@@ -202,6 +202,21 @@ Public Class StartJobTests
         Assert.False(kontextHilfe)
     End Sub
 
+    ' J24: a licensed start leaves the splash hidden but open (shown with the main window as owner, hidden for
+    ' the first password); Help > About then opens usable: OK closes it and the main window is enabled again.
+    <Fact>
+    Public Sub AboutAfterTheLicensedStartClosesWithOk()
+        Dim frm = ProgramStart.Window()
+        Dim splash As SplashScreen1 = OnUi(Function() WindowsApplication1.My.MyProject.Forms.SplashScreen1)
+        OnUi(Sub()
+                 splash.Show(frm)
+                 splash.Hide()
+             End Sub)
+        WithModal(Of SplashScreen1)(Sub() frm.ÜberUnsToolStripMenuItem.PerformClick(), Sub(s) s.btnOk.PerformClick())
+        Assert.Equal(DialogResult.OK, OnUi(Function() splash.DialogResult))
+        Assert.True(OnUi(Function() frm.Enabled))
+    End Sub
+
     ' J11: View > Hide hides the patient tree; a double click on the window shows it again.
     <Fact>
     Public Sub HideMenuHidesTheTreeAndADoubleClickShowsIt()
