@@ -38,4 +38,10 @@ Partial Public Class Form1
             WriteLog("Form1.thrCheckNetworkDrv: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
         End Try
     End Sub
+
+    ' Fetch mail (GetAKFfromMail) shows each whole mail here: only its first line is kept, as the status bar sized to
+    ' thousands of lines can't be drawn under X (the window then showed the red cross); drawing it took long too.
+    Private Sub ToolStripStatusLabel1_TextChanged(sender As Object, e As EventArgs) Handles ToolStripStatusLabel1.TextChanged
+        If ToolStripStatusLabel1.Text.Contains(vbLf) Then ToolStripStatusLabel1.Text = Split(ToolStripStatusLabel1.Text, vbLf)(0).TrimEnd(vbCr)
+    End Sub
 End Class

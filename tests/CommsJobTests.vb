@@ -143,6 +143,15 @@ Public Class CommsJobTests
             OnUi(Sub() frm.PatientenMailHolenToolStripMenuItem.PerformClick())
             Dim rsa As String() = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False).Where(Function(f) f IsNot Nothing AndAlso Not before.Contains(f) AndAlso GetPatNameFromMeasurement(f).Contains(Split(patient, ",")(0))).ToArray())
             Assert.Equal(2, rsa.Length)
+            ' The fetch showed each whole mail in the status bar: the window still draws, no paint ended in the red cross.
+            Dim shot As Bitmap = OnUi(Function()
+                                          frm.Refresh()
+                                          Dim r As Rectangle = frm.RectangleToScreen(frm.ClientRectangle)
+                                          Dim b As New Bitmap(r.Width, r.Height)
+                                          Graphics.FromImage(b).CopyFromScreen(r.Location, Point.Empty, r.Size)
+                                          Return b
+                                      End Function)
+            Assert.DoesNotContain(Color.Red.ToArgb(), From x In Enumerable.Range(0, shot.Width) From y In Enumerable.Range(0, shot.Height) Select shot.GetPixel(x, y).ToArgb())
             Dim blinds As New List(Of Integer)
             For Each f As String In rsa
                 Assert.Contains("_praxis_at_praxis.example", f)
