@@ -294,7 +294,7 @@ Partial Public Module BasicFunc
                 If d.Length > 0 AndAlso Not Directory.Exists(d) Then Directory.CreateDirectory(d)
                 For i As Integer = 1 To Math.Max(versuche, 1)
                     Try
-                        File.WriteAllText(f, String.Join(vbCrLf, lines.ToArray) & vbCrLf, New UTF8Encoding(False))
+                        File.WriteAllText(f, String.Concat(lines.Select(Function(l) l & vbCrLf)), New UTF8Encoding(False))
                         Exit For
                     Catch ex As IOException
                         If i >= versuche Then Throw
