@@ -93,6 +93,12 @@ Public Class MacuFixJobTests
     Public Sub DistanceDisplayFollowsTheSensor()
         Dim frm = ProgramStart.Window()
         Dim oldMm As String = IO.File.ReadAllText(DistFile)
+        ' Each Timer10sec tick enables the menu item from [System] DevComPort, which the device search it starts
+        ' writes: a tick before the first search has written it disables the item until the next tick.
+        For i As Integer = 1 To 30
+            If CBool(ReadFromIniFile(localinifile, "System", "DevComPort", "false", IniRetVal.Logisch, "", 0)) AndAlso OnUi(Function() frm.MNUDistanceToolStripMenuItem.Enabled) Then Exit For
+            Threading.Thread.Sleep(1000)
+        Next
         OnUi(Sub()
                  Dim oldWatch As Boolean = bWatchDistance
                  Try
