@@ -589,8 +589,10 @@ Partial Module ModLANLETRA
             WriteToIniFile(iniFile, "Accounting", "Signatur", clsCrypto.crtFileHash(AccFile), 3L, False, "mellano", 0)
         End If
 
-        ' The placeholder remark St(25) is not added to the patient history.
-        If frm.RTB1.Text <> St(25) Then
+        ' The placeholder remark St(25) is not added to the patient history, nor is a save under
+        ' another key (otherkeyword, as a send's): the history is encrypted with aesKey, which is
+        ' then not the user's key.
+        If frm.RTB1.Text <> St(25) And Not otherkeyword Then
             addPatHistory(frm, cmbPatText, frm.RTB1.Rtf)
         End If
         codepg = CryptCode
