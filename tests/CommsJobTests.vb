@@ -97,12 +97,14 @@ Public Class CommsJobTests
     ' J17 and J18: once the mail tab of Settings is filled in and tested, Send exam is enabled (no restart). Two
     ' exams sent to a professional in a row (the address typed into frmMailAddr, the receiver's public key from
     ' the vendor server, SMTP) both arrive whole: Fetch mail stores them, and ImportMess decrypts each with the
-    ' receiver's private key. The practice sends to itself, so one program is both sides.
+    ' receiver's private key. The practice sends to itself, so one program is both sides. An invalid address
+    ' first gets its note whole on the screen; the patient's history, as the patient file shows it, keeps its entry.
     <Fact>
     Public Sub TwoExamsSentAfterTheMailSetupArriveAndAreImported()
         Dim frm As Form1 = ProgramStart.Window()
         Dim patient As String = "Kuhn" & Guid.NewGuid().ToString("N").Substring(0, 6) & ", Eva"
         Dim messages As New List(Of String)
+        Dim notesOffScreen As New List(Of Rectangle)
         ' Saving an exam (SaveFile) is behind the licence.
         ModLANLETRA.AvailFunct(0) = True
         Try
@@ -110,6 +112,9 @@ Public Class CommsJobTests
                      WriteToIniFile(localinifile, "System", "MyMailHostChecked", "False")
                      frm.MailToToolStripMenuItem.Enabled = False
                      DrMailAddress = ""
+                     Dim pd As StammPatDataStrk = initStammPatData()
+                     pd.NachName = Split(patient, ",")(0) : pd.Vorname = "Eva" : SaveMasterData(pd)
+                     saveRTBHistory(pd.KdNr, New RichTextBox With {.Text = "Glaukom seit 2019"}.Rtf)
                  End Sub)
             WithDialogs(Sub() frm.EinstellungenToolStripMenuItem.PerformClick(), Function(f) MailTab(f, New List(Of String)))
             Assert.True(OnUi(Function() frm.MailToToolStripMenuItem.Enabled))
@@ -128,14 +133,26 @@ Public Class CommsJobTests
                                 Dim m As frmMailAddr = TryCast(f, frmMailAddr)
                                 If m Is Nothing Then
                                     messages.Add(f.Text & ": " & frmDialog.Message)
+                                    If Not Screen.FromControl(f).WorkingArea.Contains(f.Bounds) Then notesOffScreen.Add(f.Bounds)
                                     Return False
                                 End If
+                                m.cmbAddr.Text = "arzt@augenarzt"
+                                m.btnOk.PerformClick()
                                 m.cmbAddr.Text = Practice
                                 m.btnOk.PerformClick()
                                 Return True
                             End Function)
             Next
             Assert.Equal(2, messages.Where(Function(s) s.StartsWith(St(65) & ": " & St(176))).Count())
+            Assert.Equal(2, messages.Where(Function(s) s = St(39) & ": " & St(132)).Count())
+            Assert.Empty(notesOffScreen)
+            WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                                   Sub(sp)
+                                       sp.AktualisierenToolStripMenuItem.PerformClick()
+                                       Assert.True(FindnSelectNode(sp.TreeView1, patient))
+                                       Assert.Contains("Glaukom seit 2019", sp.rtbHistory.Text)
+                                       sp.Close()
+                                   End Sub)
             Dim before As String() = OnUi(Function() GetSubFiles(MyDocFolder, "*.RSA", 0, True, False))
 
             ' Fetch mail stores both attachments; the import list names the patient from the file, as here.

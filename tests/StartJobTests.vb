@@ -263,17 +263,20 @@ Public Class StartJobTests
 
     ' J27: File > Exit, answered Yes, runs the clean-up at close: it stops the timers, marks this station offline in
     ' the chat list, takes it out of the network hosts, stores the program mode and releases in Net.ini the two exams
-    ' opened from the tree (node, then File > Open). The test cancels the close after the program's own handler and
-    ' afterwards puts the running program back as it was.
+    ' opened from the tree (node, then File > Open). With a report window open, the question names it and asks
+    ' to close, not to save. The test cancels the close after the program's own handler and afterwards puts the
+    ' running program back as it was.
     <Fact>
     Public Sub ClosingCleanUpTakesTheStationOffline()
         Dim frm = ProgramStart.Window()
         Dim host As String = cvtBase642Hex(SerialHash)
         Dim timer10 As Boolean = OnUi(Function() frm.Timer10sec.Enabled)
         Dim keepOpen As FormClosingEventHandler = Sub(s, e) e.Cancel = True
+        Dim question As String = ""
         Dim answer As New Windows.Forms.Timer With {.Interval = 300}
         AddHandler answer.Tick, Sub()
                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                        If f.GetType().Name = "MessageBoxForm" Then question = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f))
                                         f.DialogResult = If(f.GetType().Name = "MessageBoxForm", DialogResult.Yes, DialogResult.Cancel)
                                     Next
                                 End Sub
@@ -295,9 +298,17 @@ Public Class StartJobTests
                      WriteToIniFile(NETini, "Hosts", host, CStr(Now()), 3, False, "", 0)
                      ProgramStart.KeepDialogs = True
                      AddHandler frm.FormClosing, keepOpen
+                     frm.NotseenToolStripMenuItem.PerformClick()
+                 End Sub)
+            Threading.Thread.Sleep(1000)
+            Dim report As Form = OnUi(Function() Application.OpenForms.OfType(Of frmReports)().First())
+            OnUi(Sub()
                      answer.Start()
                      frm.ProgrammBeendenToolStripMenuItem.PerformClick()
                  End Sub)
+            Assert.Contains(vbLf & OnUi(Function() report.Text) & vbLf, question)
+            Assert.DoesNotContain("save", question.ToLower())
+            OnUi(Sub() report.Close())
             For Each section As String In {"Files", "Lock Time", "Locked by"}
                 Assert.Equal("", ReadFromIniFile(NETini, section, "", "", IniRetVal.Text, "", IniContext.Section).ToString.Trim)
             Next
