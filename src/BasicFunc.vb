@@ -353,10 +353,7 @@ Partial Public Module BasicFunc
                 If owner Is Nothing Then dlg.StartPosition = FormStartPosition.CenterScreen
                 ' Mono centres on the owner even past the screen's edge; the note is kept on the
                 ' screen as Windows keeps it, after frmDialog has fitted its height when shown.
-                AddHandler dlg.Shown, Sub()
-                                          Dim wa As Rectangle = Screen.FromControl(dlg).WorkingArea
-                                          dlg.Location = New Point(Math.Max(wa.Left, Math.Min(dlg.Left, wa.Right - dlg.Width)), Math.Max(wa.Top, Math.Min(dlg.Top, wa.Bottom - dlg.Height)))
-                                      End Sub
+                AddHandler dlg.Shown, Sub() clsNormFenster.NormFensterSub(dlg)
                 dr = dlg.ShowDialog(owner)
             End Using
         Else
