@@ -276,8 +276,12 @@ Public Class StartJobTests
         Dim answer As New Windows.Forms.Timer With {.Interval = 300}
         AddHandler answer.Tick, Sub()
                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                        If f.GetType().Name = "MessageBoxForm" Then question = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f))
-                                        f.DialogResult = If(f.GetType().Name = "MessageBoxForm", DialogResult.Yes, DialogResult.Cancel)
+                                        If f.GetType().Name = "MessageBoxForm" Then
+                                            question = CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
+                                            f.DialogResult = DialogResult.Yes
+                                        Else
+                                            f.DialogResult = DialogResult.Cancel
+                                        End If
                                     Next
                                 End Sub
         Try
