@@ -349,7 +349,7 @@ L1:     ' Error Handler
                             ' handler blocked the whole time.
                             WriteLog("Form1.watchlog wait too long (TreeViewLockFile): " & TreeViewLockFile, logmode)
                         End If
-                        If FileEx(e.FullPath) Then
+                        If Not FileEx(e.FullPath) Then
 290:                        NetTreeviewHasChanged = True
                         Else
                             NetTreeviewHasChanged = False
@@ -427,7 +427,7 @@ L1:     ' Error Handler
 150:            StammPat.NeuAnlegen = False
             Else
 200:            StammPat.tEMail = ""
-210:            StammPat.NeuAnlegen = False
+210:            StammPat.NeuAnlegen = True
             End If
 
 220:        StammPat.ShowDialog(Me)
