@@ -406,10 +406,10 @@ err_:
                     errLine = 120
                     calcdist = Val(calcDistance(True))
                     errLine = 130
-                    ' The corrected value is at or below minus SpacingKorr / 10 only when the raw
+                    ' The corrected value is at or below SpacingKorr / 10 only when the raw
                     ' reading was zero or negative. That case is taken as a device fault, so the
                     ' sensor is probed again.
-                    If dist <= (SpacingKorr / 10) * -1 Then
+                    If dist <= (SpacingKorr / 10) Then
                         'USB device error? 
                         'no .. perhaps not conected?
                         cbWatchDistance.Enabled = clsUSB.isDistanceDevAvail(sDistComPort, 1)
@@ -732,7 +732,7 @@ err_:
             If RTB1.Text = St(25) Then
                 RTBTxtChanged = False
                 RTB1.Text = ""
-                RTB1.ForeColor = colHintText
+                RTB1.ForeColor = colText
                 RTBTxtChanged = True
             End If
         Catch ex
