@@ -79,6 +79,7 @@ Partial Public Class Form1
                                 MsgBox_(mellanoFontMSG, St(274) + ControlChars.Lf + sResult, MsgBoxO, MessageBoxButtons.OK, St(39), MessageBoxIcon.Asterisk, 0)
                             End If
                         End If
+                        ynp.Dispose()
                         ynp = Nothing
                     Else ' Patient hat keine mail-Addresse 
                         MsgBox_(mellanoFontMSG, St(274), MsgBoxO, MessageBoxButtons.OK, St(39), MessageBoxIcon.Asterisk, 0)
@@ -98,6 +99,9 @@ Partial Public Class Form1
                     ' below.
                     If InStr(clsUSB.rtvComPorts(), PhonePort, CompareMethod.Text) > 0 Then
                         templateTXT = GetTextFile(tplFilename, 8, True, ControlChars.CrLf)
+                        Dim rtf2hSms As New RTF2HTML
+                        rtf2hSms.rtf = replTemplateValues(templateTXT, mData)
+                        templateTXT = rtf2hSms.plain
                         If PhonePort.Length > 0 Then
                             clsSMSCom.SendSmsAT(templateTXT, mData.Mobile, PhonePort)
                         End If
