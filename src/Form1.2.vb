@@ -107,7 +107,8 @@ Partial Public Class Form1
 220:     setFilesNFolder()
 
 230:     debugMode = ReadFromIniFile(localinifile, "System", "debug", "false", IniRetVal.Logisch, "", 0)
-240:     If CStr(ReadFromIniFile(localinifile, "System", "CurVersion", "0.0.0.0", IniRetVal.Text, "", 0)) < clsUpdate.GetAssemblyVersion() Then
+         Dim curVer As Version = Nothing
+240:     If Not Version.TryParse(CStr(ReadFromIniFile(localinifile, "System", "CurVersion", "0.0.0.0", IniRetVal.Text, "", 0)), curVer) OrElse curVer < New Version(clsUpdate.GetAssemblyVersion()) Then
             NewVersionFirstRun = True
          End If
 250:     Dim strHash As String = clsNetwork.GetHttpFile(UrlAMDDB & "LANLETRA_prof_rech.txt", False, "", 5000, "")
@@ -611,7 +612,7 @@ Partial Public Class Form1
                   Exit For
                End If
             Next
-4040:       For zz = tmppos - 1 To UBound(cmdArgs, 1)
+4040:       For zz = Math.Min(tmppos, UBound(cmdArgs, 1)) To UBound(cmdArgs, 1)
 4050:          If InStr(cmdArgs(zz), "/pwd", CompareMethod.Text) = 0 Then
                   argline = argline & cmdArgs(zz) & " "
                End If
@@ -708,6 +709,7 @@ Partial Public Class Form1
             pBarAdd(5, SplashScreen1.SplashProgressBar)
          End If
 7300:    Dim theGraphics = PBLogoMellano.CreateGraphics()
+         theGraphics.Dispose()
 7310:    Dim ImageX As New Bitmap(My.Resources.mellano_logo_01)
 7320:    PBLogoMellano.BackColor = System.Drawing.Color.Transparent
 7330:    PBLogoMellano.Image = ImageX
