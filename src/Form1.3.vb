@@ -95,7 +95,11 @@ ErrorHandler:
 40:     If checkForWinkey Then
 50:         existingWinkey = WinKey(False)
         End If
-60:     If lockNetTreeviewIsTrue() Then Exit Sub
+60:     If lockNetTreeviewIsTrue() Then
+            Timer5min.Enabled = True
+            ScreenMousePointer(Me, MousePointer.normal)
+            Exit Sub
+        End If
 70:     MaskPatName = ReadFromIniFile(iniFile, "View", "MaskPatName", "False", IniRetVal.Logisch, "", 0)
 80:     UseKdNrInTree = ReadFromIniFile(iniFile, "View", "KdNrInTree", "False", IniRetVal.Logisch, "", 0)
 90:     TreeviewIsUpdating = True
