@@ -55,6 +55,9 @@ Partial Public Class Form1
         ' ShowIndex is forced on for every printed page and restored afterwards.
         Dim oldShowIndex As Boolean
         Dim Sx As Rectangle
+        Dim fntTitle As System.Drawing.Font = Nothing
+        Dim fntText As System.Drawing.Font = Nothing
+        Dim fntBold As System.Drawing.Font = Nothing
 
 10:     olddirektPrint = Me.CheckBox2.Checked
 20:     blRA = False
@@ -64,6 +67,9 @@ Partial Public Class Form1
 60:     oldMacusanalyse = Me.CheckBox1.Checked
 70:     Font_Arial = "Arial"
 80:     Font_Arial_Bold = "Arial Bold"
+        fntTitle = New System.Drawing.Font(Font_Arial, 14, FontStyle.Bold)
+        fntText = New System.Drawing.Font(Font_Arial, 10)
+        fntBold = New System.Drawing.Font(Font_Arial, 10, FontStyle.Bold)
 90:     MyMarginLeft = 75
 100:    strPatientLine = ""
 110:    LI = 30
@@ -200,19 +206,19 @@ Partial Public Class Form1
 900:                If blPaintPrint Then
                         ' Print Head enter letter AMSLER in form
 910:                    e.Graphics.DrawString(Left_(MyStdTitle, InStr(MyStdTitle, "®")) _
-                            , New System.Drawing.Font(Font_Arial, 14, FontStyle.Bold), System.Drawing.Brushes.Black _
+                            , fntTitle, System.Drawing.Brushes.Black _
                             , startpoint - 190, 1 + LI, drawFormat)
 
-920:                    e.Graphics.DrawString(strPatientLine + " " + St(130) + " " + exDate, New System.Drawing.Font(Font_Arial, 10) _
+920:                    e.Graphics.DrawString(strPatientLine + " " + St(130) + " " + exDate, fntText _
                             , System.Drawing.Brushes.Black, startpoint - 180, 25 + LI, drawFormat)
-930:                    e.Graphics.DrawString(St(24) + " " + cmbPatient.Text, New System.Drawing.Font(Font_Arial, 10, FontStyle.Bold), System.Drawing.Brushes.Black, MyMarginLeft, 40 + LI)
+930:                    e.Graphics.DrawString(St(24) + " " + cmbPatient.Text, fntBold, System.Drawing.Brushes.Black, MyMarginLeft, 40 + LI)
 940:                    e.Graphics.DrawImage(Picb1Bitmap, intFent, 60 + LI, intRand, intRand) ' Bild plott
 
 950:                    lLine = 70 + 1 * intRand + LI
-960:                    e.Graphics.DrawString(Headerline2, New System.Drawing.Font(Font_Arial, 10), System.Drawing.Brushes.Black, MyMarginLeft, lLine)
+960:                    e.Graphics.DrawString(Headerline2, fntText, System.Drawing.Brushes.Black, MyMarginLeft, lLine)
 
 970:                    lLine += 45
-980:                    e.Graphics.DrawString(sFormStatus, New System.Drawing.Font(Font_Arial, 10), System.Drawing.Brushes.Black, MyMarginLeft, lLine)
+980:                    e.Graphics.DrawString(sFormStatus, fntText, System.Drawing.Brushes.Black, MyMarginLeft, lLine)
 990:                    lLine += 45
                         ' Legende
 1000:                   If blIndex Then lLine += 115
@@ -220,18 +226,18 @@ Partial Public Class Form1
 1010:                   strText2Print = SplitText(Me.RTB1.Text, 90)
 
                         ' The Bemerkungstext on the next line
-1020:                   e.Graphics.DrawString(St(25), New System.Drawing.Font(Font_Arial, 10, FontStyle.Bold), System.Drawing.Brushes.Black, MyMarginLeft, lLine)
+1020:                   e.Graphics.DrawString(St(25), fntBold, System.Drawing.Brushes.Black, MyMarginLeft, lLine)
 1030:                   lLine += 15
 
 1040:                   If strText2Print <> St(25) Then
-1050:                       e.Graphics.DrawString(strInversLine, New System.Drawing.Font(Font_Arial, 10), System.Drawing.Brushes.Black, MyMarginLeft, lLine)
+1050:                       e.Graphics.DrawString(strInversLine, fntText, System.Drawing.Brushes.Black, MyMarginLeft, lLine)
 1060:                       lLine += 15
-1070:                       e.Graphics.DrawString(strText2Print, New System.Drawing.Font(Font_Arial, 10), System.Drawing.Brushes.Black, MyMarginLeft, lLine)
+1070:                       e.Graphics.DrawString(strText2Print, fntText, System.Drawing.Brushes.Black, MyMarginLeft, lLine)
                         Else
-1080:                       e.Graphics.DrawString(strInversLine, New System.Drawing.Font(Font_Arial, 10), System.Drawing.Brushes.Black, MyMarginLeft, lLine)
+1080:                       e.Graphics.DrawString(strInversLine, fntText, System.Drawing.Brushes.Black, MyMarginLeft, lLine)
                         End If
                         ' Seitenzahl
-1090:                   e.Graphics.DrawString(St(345) & DelimDP & Printer_AktPage, New System.Drawing.Font(Font_Arial, 10) _
+1090:                   e.Graphics.DrawString(St(345) & DelimDP & Printer_AktPage, fntText _
                             , System.Drawing.Brushes.Black, Sx.Width - Sx.X - 100, Sx.Height - Sx.Y - 150)
 
                     End If
@@ -240,10 +246,10 @@ Partial Public Class Form1
                 ' False once the page counter reaches 4, each of them ends the print job.
                 Case 5, 6
 1100:               If blPaintPrint Then
-1110:                   e.Graphics.DrawString(strPatientLine + " " + St(130) + DelimDP + exDate, New System.Drawing.Font(Font_Arial, 10) _
+1110:                   e.Graphics.DrawString(strPatientLine + " " + St(130) + DelimDP + exDate, fntText _
                           , System.Drawing.Brushes.Black, startpoint - 170, 15)
 1120:                   e.Graphics.DrawImage(Picb1Bitmap, intFent, 80, intRand, intRand) ' Bild plott
-1130:                   e.Graphics.DrawString(St(345) & DelimDP & Printer_AktPage, New System.Drawing.Font(Font_Arial, 10) _
+1130:                   e.Graphics.DrawString(St(345) & DelimDP & Printer_AktPage, fntText _
                              , System.Drawing.Brushes.Black, Sx.Width - Sx.X - 100, Sx.Height - Sx.Y - 150)
 
                     End If
@@ -268,6 +274,9 @@ Partial Public Class Form1
 1230:       e.Cancel = True
 1240:       PrintDocument1.Dispose()
         End If
+        If fntTitle IsNot Nothing Then fntTitle.Dispose()
+        If fntText IsNot Nothing Then fntText.Dispose()
+        If fntBold IsNot Nothing Then fntBold.Dispose()
 
         Exit Sub
 ErrorHandler:
@@ -342,14 +351,14 @@ ErrorHandler:
         WriteLog("Do PicB1_MouseWheel, Value bRedrawActiv: " & bRedrawActiv, 1100, 0, 0, True)
         If bRedrawActiv Then Exit Sub
 
-        ' The wheel is forwarded only when X < PicB1.Width and Y < PicB1.Height - PicB1.Top. So
-        ' the accepted band gets smaller as the box sits lower on the form.
+        ' The wheel is forwarded only when X < PicB1.Width and Y < PicB1.Height, both relative
+        ' to the picture box.
         On Error GoTo ErrorHandler
 
         ' Amsler-Feld, Bildgröße anpassen
 10:     WriteLog("Do Form1.PicB1_MouseWheel from:" + sender.ToString, 1100, 0, 0, True)
 
-20:     If e.X < PicB1.Width And e.Y < PicB1.Height - PicB1.Top Then
+20:     If e.X < PicB1.Width And e.Y < PicB1.Height Then
 30:         CtrlMouseWheel(Me, sender, e)
         End If
         Exit Sub
@@ -368,13 +377,16 @@ ErrorHandler:
         On Error GoTo ErrorHandler
         WriteLog("Do Form1_PicB1_Paint: from:" + sender.ToString, 1100, 0, 0, True)
 
+        If mygraphics IsNot Nothing Then mygraphics.Dispose()
 10:     mygraphics = Nothing
 20:     mygraphics = PicB1.CreateGraphics
 30:     mygraphics.SmoothingMode = SmoothMode
 40:     e.Graphics.SmoothingMode = SmoothMode
 
+        If Picb1Bitmap IsNot Nothing Then Picb1Bitmap.Dispose()
 50:     Picb1Bitmap = Nothing
 60:     Picb1Bitmap = New Bitmap(PicB1.Width, PicB1.Height, mygraphics)
+        mygraphics.Dispose()
 70:     mygraphics = Graphics.FromImage(Picb1Bitmap)
 80:     DrawAmsler(Me, PicB1, Me.cbHori.Checked, Me.cbVert.Checked, Me.CheckBox1.Checked, TreeView1, False)
 
