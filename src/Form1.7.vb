@@ -22,7 +22,7 @@ Partial Public Class Form1
         ' the next statement.
         On Error GoTo Err_
 
-        If dontTreeviewDraw = True Then Exit Sub
+        If dontTreeviewDraw = True Then GoTo Exit_
 
 10:
         If ShowTreeviewPerm Then GoTo 250   '---selektivdarstellung, kann ausgeschaltet werden Ansicht-"Auswahl ist nicht ausgeblendet"
@@ -90,7 +90,7 @@ Partial Public Class Form1
                 TextRenderer.DrawText(e.Graphics, e.Node.Text, mellanoFont, nB, Color.Black, Color.White)
             End If
         End If
-        Exit Sub
+        GoTo Exit_
 250:
         '---nicht Basissuchansicht
         If e.Node.IsSelected Then
@@ -118,6 +118,8 @@ Partial Public Class Form1
             TextRenderer.DrawText(e.Graphics, e.Node.Text, mellanoFont, e.Bounds, Color.Black, Color.White)
         End If
 Exit_:
+        bghintergrundfarbe.Dispose()
+        bghintergrundfarben.Dispose()
         Exit Sub
 Err_:
         WriteLog("Form1.TreeView1_DrawNode: " & Err.Description, logmode, Err.Number, Err.Erl, True)
@@ -144,9 +146,9 @@ Err_:
 20:
         If TreeView1.Nodes.Count = 0 Then
 30:
-            ' Reloads only when the backup file is larger than 100 bytes. FileLen raises an error
-            ' for a missing file, which the handler logs.
-            If FileLen(TreeViewBackupFile) > 100 Then
+            ' Reloads only when the backup file is larger than 100 bytes. A missing file is
+            ' skipped.
+            If FileEx(TreeViewBackupFile, False) AndAlso FileLen(TreeViewBackupFile) > 100 Then
 40:
                 ' Row height is 1.25 times the font height, so 16 becomes 20.
                 TreeviewLoad(TreeView1, TreeViewBackupFile, aesKey, ImageList1, mellanoFont, mellanoFont.Height * 1.25, True)
