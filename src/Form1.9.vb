@@ -495,9 +495,9 @@ Partial Public Class Form1
         End If
 2800:   If St(374).Length > 0 Then btnStart.Text = St(374)
 
-3000:   ChatToolStripMenuItem.Text = St(401)
-3010:   ToolStripMenuItem21.Text = St(287)
-3015:   MoveScotMarkToolStripMenuItem.Text = St(427)
+3000:   If St(401).Length > 0 Then ChatToolStripMenuItem.Text = St(401)
+3010:   If St(287).Length > 0 Then ToolStripMenuItem21.Text = St(287)
+3015:   If St(427).Length > 0 Then MoveScotMarkToolStripMenuItem.Text = St(427)
 
 3020:   TreeView1.DrawMode = TreeViewDrawMode.OwnerDrawText
 
