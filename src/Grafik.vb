@@ -462,28 +462,28 @@ Err_:
             TimeUnitLine = DateInterval.Minute
             TimeUnitInterval = DateInterval.Minute
             TimeUnitText = DateInterval.Hour
-            MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Hour, MaxDate)
+            MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Minute, MaxDate)
             If DateDifference > ScreenDim.X * 0.8 Then
                 DateDifference = DateDiff(DateInterval.Hour, MinDate, MaxDate)
                 DtMonth = 6
                 TimeUnitLine = DateInterval.Hour
                 TimeUnitInterval = DateInterval.Hour
                 TimeUnitText = DateInterval.Day
-                MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Day, MaxDate)
+                MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Hour, MaxDate)
                 If DateDifference > ScreenDim.X * 0.8 Then
                     DateDifference = DateDiff(DateInterval.Day, MinDate, MaxDate)
                     DtMonth = 7
                     TimeUnitLine = DateInterval.Day
                     TimeUnitInterval = DateInterval.Day
                     TimeUnitText = DateInterval.Month
-                    MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Month, MaxDate)
+                    MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Day, MaxDate)
                     If DateDifference > ScreenDim.X * 0.8 Then
                         DateDifference = DateDiff(DateInterval.Month, MinDate, MaxDate)
                         DtMonth = 8
                         TimeUnitLine = DateInterval.Month
                         TimeUnitInterval = DateInterval.Month
                         TimeUnitText = DateInterval.Year
-                        MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Year, MaxDate)
+                        MaxDate = DateAdd(TimeUnitInterval, 1 - MaxDate.Month, MaxDate)
                     End If
                 End If
             End If
@@ -892,6 +892,15 @@ Err_:
             DrawShadowLine(myGraphics, pointTrLAS(0).X, pointTrLAS(0).Y, pointTrLAS(maxX).X, pointTrLAS(maxX).Y)
             myGraphics.DrawLine(myPenLATrend, pointTrLAS(0), pointTrLAS(maxX))
         End If
+        myPenRA.Dispose()
+        myPenLA.Dispose()
+        myPenRAMe.Dispose()
+        myPenLAMe.Dispose()
+        myPenRATrend.Dispose()
+        myPenLATrend.Dispose()
+        myPenRAMeTrend.Dispose()
+        myPenLAMeTrend.Dispose()
+        myLinePen.Dispose()
         Exit Sub
 Err_:
         WriteLog("Grafik.drawGrafik " + Err.Description, logmode, Err.Number, 0, True)
@@ -992,10 +1001,13 @@ Err_:
     ''' </summary>
     Private Sub PB1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PB1.Paint
         On Error GoTo Err_
+        If myGraphics IsNot Nothing Then myGraphics.Dispose()
         myGraphics = Nothing
         myGraphics = PB1.CreateGraphics()
+        If Picb1Bitmap IsNot Nothing Then Picb1Bitmap.Dispose()
         Picb1Bitmap = Nothing
         Picb1Bitmap = New Bitmap(PB1.Width, PB1.Height, myGraphics)
+        myGraphics.Dispose()
         myGraphics = Graphics.FromImage(Picb1Bitmap)
         drawGrafik()
 
@@ -1164,17 +1176,17 @@ Err_:
     End Function
     Private Function HSV2RGB(ByVal Hue, ByVal Sat, ByVal Value, ByRef red, ByRef green, ByRef blue) As System.Drawing.Color
         On Error GoTo Err_
-        ' Mod 255 keeps Value within the byte range FromArgb takes.
-        Value = Value Mod 255
+        ' Mod 256 keeps Value within the byte range FromArgb takes.
+        Value = Value Mod 256
 
-        Dim hueRank As Integer = Math.Round((Hue / 60), 0)
-        Dim FF As Integer = ((Hue / 60) - hueRank)
+        Dim hueRank As Integer = Math.Floor(Hue / 60)
+        Dim FF As Double = ((Hue / 60) - hueRank)
         Dim p As Double = Value * (1 - Sat)
         Dim q As Double = Value * (1 - (Sat * FF))
         Dim t As Double = Value * (1 - (Sat * (1 - FF)))
         Dim returnColor As System.Drawing.Color = System.Drawing.Color.White
 
-        ' A hue that rounds to 6, near 360, is treated like 0.
+        ' A hue of 360 gives rank 6 and is treated like 0.
         Select Case hueRank
             Case 0, 6
                 returnColor = System.Drawing.Color.FromArgb(Value, t, p)
@@ -1303,6 +1315,7 @@ Err_:
                 printForm.Print(100, True, True, False, pSet)
             End If
         Catch ex As Exception
+            WriteLog("Grafik.Print: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
         End Try
     End Sub
 
