@@ -186,7 +186,7 @@ Public Class Grafik3D
                 For xh = 0 To gran - 1
                     xs1 = xh + gran * xs
                     ' Teil der Kurve berechnen
-                    If xh <= gran / 2 Then
+                    If xh < gran / 2 Then
                         If comp Then
                             xw = (Ba(1) - Ba(0)) / Math.Round(gran / 2, 0)
                         Else
@@ -195,7 +195,7 @@ Public Class Grafik3D
                         B(xs1) = Ba(0) + xw * (xh + 1)
                     Else
                         xw = (Ba(3) - Ba(2)) / Math.Round(gran / 2, 0)
-                        B(xs1) = Ba(2) + xw * (xh - Math.Round(gran / 2, 0))
+                        B(xs1) = Ba(3) - xw * (gran - 1 - xh)
                     End If
                 Next
             Next
@@ -256,7 +256,7 @@ Public Class Grafik3D
                 For yv = 0 To gran - 1
                     xs1 = yv + gran * xs
                     ' Teil der Kurve berechnen
-                    If yv <= gran / 2 Then
+                    If yv < gran / 2 Then
                         If comp Then
                             yw = (Ea(1) - Ea(0)) / Math.Round(gran / 2, 0)
                         Else
@@ -265,7 +265,7 @@ Public Class Grafik3D
                         B(xs1) = Ea(0) + yw * (yv + 1)
                     Else
                         yw = (Ea(3) - Ea(2)) / Math.Round(gran / 2, 0)
-                        B(xs1) = Ea(2) + yw * (yv - Math.Round(gran / 2, 0))
+                        B(xs1) = Ea(3) - yw * (gran - 1 - yv)
                     End If
                 Next
             Next
@@ -377,7 +377,7 @@ L0:     ' Fehlerausgang
             ' No nonzero value is left. The ramp runs from the last value to p(yl + fixVal / 2),
             ' normally 0, so the curve falls back to zero within half a band.
             If y = Ppmax Then
-                y = yl + CInt(fixVal / 2)
+                y = Math.Min(yl + CInt(fixVal / 2), Ppmax)
                 comp = True
             End If
             ' A gap wider than fixVal is not bridged from the last value; the ramp starts fixVal /
@@ -1271,7 +1271,7 @@ L0:     ' Fehlerausgang
 
         If sfd.ShowDialog() = DialogResult.OK Then
             Dim bf As BitmapFrame
-            Dim fname As String = BasicFunc.Erlaubt(sfd.FileName, " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890,;.-_+)(äöüÄÖÜ\&[]~", "_", False)
+            Dim fname As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(sfd.FileName), BasicFunc.Erlaubt(System.IO.Path.GetFileName(sfd.FileName), " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890,;.-_+)(äöüÄÖÜ\&[]~", "_", False))
             Dim FStream As Object
 
             Dim TrgBMP As New RenderTargetBitmap(CInt(h), CInt(v), dpi, dpi, PixelFormats.Pbgra32)
