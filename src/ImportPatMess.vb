@@ -182,7 +182,7 @@ ErrorHandler:
             Case (Keys.F2)
 
                 e.Handled = True
-                BeginEditListItem(LView1.SelectedItems.Item(0), 2)
+                BeginEditListItem(LView1.SelectedItems.Item(0), 1)
 
             Case (Keys.F5)
 
@@ -304,7 +304,9 @@ ErrorHandler:
                 If FileEx(file, False) Then
 
 
-                    If Form1.ImportMess(file, LView1.Items.Item(i).SubItems(1).Text, LView1.Items.Item(i).SubItems(0).Text) Then
+                    Dim imported As Boolean = False
+                    imported = Form1.ImportMess(file, LView1.Items.Item(i).SubItems(1).Text, LView1.Items.Item(i).SubItems(0).Text)
+                    If imported Then
                         LView1.Items.Item(i).BackColor = OKBackCol
                         LView1.Items.Item(i).Checked = False
                         ' Clearing the Tag keeps an imported row from being checked and imported a
