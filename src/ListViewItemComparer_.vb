@@ -60,7 +60,7 @@ Friend Class ListViewItemComparer
         ' Compare them.
         If m_SortOrder = SortOrder.Ascending Then
             If IsNumeric(str_x) And IsNumeric(str_y) Then
-                Return Val(str_x).CompareTo(Val(str_y))
+                Return CDbl(str_x).CompareTo(CDbl(str_y))
             Else
                 If IsDate(str_x) And IsDate(str_y) Then
                     Return DateTime.Parse(str_x).CompareTo(DateTime.Parse(str_y))
@@ -70,7 +70,7 @@ Friend Class ListViewItemComparer
             End If
         Else
             If IsNumeric(str_x) And IsNumeric(str_y) Then
-                Return Val(str_y).CompareTo(Val(str_x))
+                Return CDbl(str_y).CompareTo(CDbl(str_x))
             Else
                 If IsDate(str_x) And IsDate(str_y) Then
                     Return DateTime.Parse(str_y).CompareTo(DateTime.Parse(str_x))
