@@ -222,7 +222,10 @@ pnd:
 
         Try
             ' A file whose name already appears as a tag anywhere in the tree is not added again.
-            If findTagInTreeview(frm, frm.TreeView1, GetFileName(FiNa, True, "\", False, 0), 9) Then Return False
+            If findTagInTreeview(frm, frm.TreeView1, GetFileName(FiNa, True, "\", False, 0), 9) Then
+                ScreenMousePointer(frm, MousePointer.normal)
+                Return False
+            End If
             ' suchen ob Name im Treeview schon   
             For i = 0 To frm.TreeView1.Nodes.Count - 1
                 ' Empty tags are replaced by "" so the ToString comparison below cannot fail on
@@ -318,6 +321,7 @@ pnd:
         ' A file already in the tree clears LastLoadFiNa and is reported as not added.
         If findTagInTreeview(frm, tv, GetFileName(FiNa, True, "\", False, 0), 9) Then
             LastLoadFiNa = ""
+            ScreenMousePointer(frm, MousePointer.normal)
             Return False
         End If
 
