@@ -408,8 +408,11 @@ L0:
 
                 sNaVName = TV.Nodes(r).Text
                 sNaVName = MaskAText(sNaVName, 2, -1, "*")
+                TV.Nodes(r).Text = sNaVName
 
             Next
+
+            MaskThePatients = True
 
         Catch ex As Exception
             WriteLog("ModLANLETRA.MaskThePatients: " & Err.Description, logmode, 0, 0, True)
@@ -458,9 +461,9 @@ L0:
             jk = 0
             ja = False
             While ja = False And jk <= UBound(Zeias)
-                ' The first line containing "=" followed by KdNr, ignoring case, is taken, and
+                ' The first line ending in "=" followed by KdNr, ignoring case, is taken, and
                 ' only that one key is removed.
-                If InStr(Zeias(jk), "=" & KdNr, CompareMethod.Text) > 0 Then
+                If Trim(Zeias(jk)).EndsWith("=" & KdNr, StringComparison.CurrentCultureIgnoreCase) Then
                     ja = True
                 Else
                     jk = jk + 1
