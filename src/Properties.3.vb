@@ -7,6 +7,16 @@ Partial Public Class Properties
         On Error GoTo errhand
 
 10:     MsgBoxO = Form.ActiveForm
+        If Not PortTextIsValid(txtMailPort.Text) Then
+            TabControl1.SelectedTab = TabPage6
+            txtMailPort.Focus()
+            Exit Sub
+        End If
+        If Not PortTextIsValid(txtIMAPPort.Text) Then
+            TabControl1.SelectedTab = TabPage6
+            txtIMAPPort.Focus()
+            Exit Sub
+        End If
 20:     ScreenMousePointer(Me, MousePointer.hourglass)
 
         Dim setNewLanguage, ignoreIt, uiEnabled, LanguageHasChanged As Boolean
@@ -335,6 +345,15 @@ errhand:
         ScreenMousePointer(Me, MousePointer.normal)
         Resume Next
     End Sub
+
+    Private Function PortTextIsValid(text As String) As Boolean
+        Try
+            Dim p As Integer = CInt(text)
+            Return True
+        Catch
+            Return False
+        End Try
+    End Function
 
     Private Sub Properties_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
         formResize()
