@@ -187,7 +187,7 @@ Partial Public Class Properties
         lblMailHost.Text = St(225)
         lblIMAPHost.Text = St(225)
         lblMailPort.Text = St(317)
-        lblIMAPHost.Text = St(225)
+        lblIMAPPort.Text = St(317)
         lblDispKey.Text = St(332)
         tbDispKey.Text = "CTRL"
 
@@ -513,6 +513,7 @@ L0:
             Zeinfolder.Description = St(220)
             Zeinfolder.ShowDialog()
             auswahl = Zeinfolder.SelectedPath
+            Zeinfolder.Dispose()
             ' A cancelled dialog leaves SelectedPath empty, so the folder already in TextBox2 is
             ' kept.
             If auswahl.Length > 0 Then
