@@ -146,6 +146,7 @@ Partial Public Class Properties
         Try
             MailProv = ""
             i = 0
+            cbMailProvider.Items.Clear()
             For i = 0 To UBound(MailPro)
                 ' The entry's link text is the part between ">" and "<". Only non-empty texts that
                 ' contain a dot are offered.
