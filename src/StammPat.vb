@@ -152,7 +152,7 @@ Public Class StammPat
         End If
 
         If RTBTMP Then
-            If (e.KeyCode = Keys.Return) Then
+            If (e.KeyCode = Keys.Return) And Not rtbHistory.Multiline Then
                 rtbHistory.SelectedText = vbNewLine
                 e.SuppressKeyPress = False
             End If
@@ -268,7 +268,7 @@ Public Class StammPat
                 tbEMail.Text = tEMail
                 cbDeleted.Checked = False
                 NeuAnlegen = False
-            Else
+            ElseIf IsNothing(TreeView1.SelectedNode) Then
                 lblKdNr.Text = ""
             End If
         Catch ex As Exception
@@ -406,10 +406,10 @@ Public Class StammPat
         If sdt.deleted Then Return False
         Try
             If Len(sdt.KdNr) > 0 Then
-                ' Matches an existing top-level node by number or by display name. ii is
-                ' incremented after the match, so the node found is at ii - 1.
+                ' Matches an existing top-level node by number, or one without a number by display
+                ' name. ii is incremented after the match, so the node found is at ii - 1.
                 While Not sortchild And ii <= TreeView1.Nodes.Count - 1
-                    If cvtNothingStr(TreeView1.Nodes(ii).Tag) = sdt.KdNr Or TreeView1.Nodes(ii).Text = getName(sdt.NachName, sdt.Vorname) Then
+                    If cvtNothingStr(TreeView1.Nodes(ii).Tag) = sdt.KdNr Or (cvtNothingStr(TreeView1.Nodes(ii).Tag).Length = 0 And TreeView1.Nodes(ii).Text = getName(sdt.NachName, sdt.Vorname)) Then
                         sortchild = True
                     End If
                     ii += 1
@@ -420,14 +420,14 @@ Public Class StammPat
                     sortchild = False
                     ii = 0
                     While Not sortchild And ii <= TreeView1.Nodes.Count - 1
-                        If TreeView1.Nodes(ii).Text = getName(sdt.NachName, sdt.Vorname) Then
+                        If TreeView1.Nodes(ii).Text = getName(sdt.NachName, sdt.Vorname) And cvtNothingStr(TreeView1.Nodes(ii).Tag).Length = 0 Then
                             sortchild = True
                         Else : ii += 1
                         End If
                     End While
 
-                    ' The loop above found no node with this text, so the first node carrying it
-                    ' is the one just added.
+                    ' The loop above found no node without a number carrying this text, so the
+                    ' first such node is the one just added.
                     newNode = TreeView1.Nodes(ii)
                     newNode.Tag = sdt.KdNr
                     newNode.ToolTipText = St(250) & DelimDP & sdt.KdNr
@@ -435,11 +435,12 @@ Public Class StammPat
                     newNode = TreeView1.Nodes(ii - 1)
                     newNode.Text = getName(sdt.NachName, sdt.Vorname)
                     cnode = newNode.Nodes.Count
-                    ' Counts down because children are removed inside the loop. Children whose
-                    ' text equals any field of the record are removed here and added again below,
-                    ' so updating a record does not duplicate its lines.
+                    ' Counts down because children are removed inside the loop. All children are
+                    ' removed here and added again below, so updating a record does not keep old
+                    ' values or duplicate its lines.
                     For ppp = cnode To 1 Step -1
                         znode = newNode.Nodes(ppp - 1)
+                        znode.Remove()
                         Dim nString As String = ""
                         For ppp2 = 0 To sdt.GetType().GetFields().Count
                             If cvtNothingStr(getValueFromStruct(sdt, ppp2)) = znode.Text.ToString Then znode.Remove()
@@ -987,7 +988,7 @@ L0:
                         ' single customer number.
                         If Not LCase(alltag) = "key" And Not LCase(alltag) = "kdnr" Then
                             For jj = 0 To dropNode.Nodes.Count - 1
-                                If dropNode.Nodes(jj).Tag.ToString = alltag Then tagfound = True
+                                If cvtNothingStr(dropNode.Nodes(jj).Tag) = alltag Then tagfound = True
                             Next
                             If Not tagfound Then
                                 dropNode.Nodes.Add(dragNode.Nodes(ii).Text)
@@ -1008,7 +1009,6 @@ L0:
                         If dragNode.Nodes(jj).ImageIndex = 1 Then ldchild = True
                         If ldchild Then Exit For
                     Next
-                    dropNode.Nodes.Add(dragNode.Nodes(jj).Tag, dragNode.Nodes(jj).Text, dragNode.Nodes(jj).ImageIndex)
                     If Not ldchild Then
                         dragNode.Remove()
                         dropNode.EnsureVisible()
@@ -1021,6 +1021,7 @@ L0:
                                 dragNode.EnsureVisible()
                                 tvw.SelectedNode = dragNode
                             End If
+                            dragNode.Remove()
                         Else
                             dragNode.Remove()
                         End If
