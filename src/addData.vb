@@ -17,7 +17,7 @@ Public Class addData
         DataGridView1.Columns(0).Name = " "
         DataGridView1.Columns(1).Name = "Product Name"
         DataGridView1.Columns(0).HeaderText = St(232)
-        DataGridView1.Columns(0).HeaderText = St(233)
+        DataGridView1.Columns(1).HeaderText = St(233)
         DataGridView1.ColumnHeadersVisible = False
         DataGridView1.RowHeadersVisible = False
         DataGridView1.Columns(0).AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
