@@ -79,7 +79,9 @@ Public Class clsBitmaps
 
         bms.Dispose()
 
-        Return New Bitmap(szc)
+        invertBitmap = New Bitmap(szc)
+        szc.Dispose()
+        Exit Function
 
 ' On failure bms is not disposed and szc is returned as far as it got, or Nothing if it was never
 ' created.
