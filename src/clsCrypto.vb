@@ -304,6 +304,15 @@ Public Class clsCrypto
                 modXML.addXMLComment(XMLFiNa, "signature:")
                 plaintxt = BasicFunc.GetTextFile(XMLFiNa, 8)
                 xmll = BasicFunc.GetTextFile2Array(XMLFiNa, 8)
+                txt = ""
+                For i = 0 To UBound(xmll)
+                    If xmll(i) Is Nothing Then xmll(i) = ""
+                    If InStr(xmll(i), "<!--signature:", CompareMethod.Text) > 0 Then xmll(i) = "<!--signature:-->"
+                    If xmll(i).Length > 0 Then
+                        Dim chain As String = txt & xmll(i)
+                        txt = BasicFunc.ByteArray2TextString(CreateSHA256Hash(BasicFunc.TextString2ByteArray(chain, CodePages.UTF8)), , CodePages.UTF8)
+                    End If
+                Next i
             End If
             txt = txt.Trim(vbNewLine)
             sig = RSASign(txt, PrivateKey)
@@ -398,7 +407,7 @@ Public Class clsCrypto
 
             Return objMemoryStream
         Catch ex As Exception
-            Return Original
+            Return Nothing
         End Try
     End Function
     Public Shared Function EncryptAES(ByVal Original() As Byte, ByVal aesKey() As Byte, Optional ByVal AESKeySize As Integer = 256) As Byte()
@@ -420,12 +429,14 @@ Public Class clsCrypto
     End Function
     '
     Public Shared Function EncryptAESFolder(ByVal FolNa As String, ByVal aesKey() As Byte) As Boolean
-        Dim ret As Boolean = False
+        Dim ret As Boolean = True
         Dim FiNas() As String = BasicFunc.GetSubFiles(BasicFunc.AddSlash(FolNa), "*.*")
         Dim x As Int32 = 0
         For x = 0 To UBound(FiNas)
             If clsCrypto.EncryptAESFile(FiNas(x), FiNas(x) + ".aes", aesKey) Then
                 BasicFunc.MoveFile(FiNas(x) + ".aes", FiNas(x))
+            Else
+                ret = False
             End If
         Next
 
@@ -464,7 +475,7 @@ Public Class clsCrypto
                     If cnt + read > bytes Then read = bytes - cnt
                 End While
                 ret = BasicFunc.PutFileBinary(toFileName, bigstring)
-                Return True
+                Return ret
             Else
                 Return False
             End If
@@ -581,7 +592,9 @@ Public Class clsCrypto
                     End While
                     cnt += Len(CryptDeli)
 
-                    bigDecString = BasicFunc.ByteArrayAppend(bigDecString, BasicFunc.TextString2ByteArray(clsCrypto.DecryptAES(dat, aesKey), CodePages._Default))
+                    Dim dectxt As String = clsCrypto.DecryptAES(dat, aesKey)
+                    If dectxt.Length = 0 Then Return False ' block could not be decrypted
+                    bigDecString = BasicFunc.ByteArrayAppend(bigDecString, BasicFunc.TextString2ByteArray(dectxt, CodePages._Default))
                 End While
                 BasicFunc.PutFileBinary(toFileName, bigDecString, OverwriteIfExist)
                 Return True
@@ -923,7 +936,7 @@ Public Class clsCrypto
         csDecrypt.Read(decrypted, 0, toEncrypt.Length)
         ' Convert the bytes back into a string.
         wholeString = System.Text.Encoding.ASCII.GetString(decrypted)
-        Return decrypted
+        Return fromEncrypt
     End Function
     '
     Shared Function CreateMD5Hash(ByVal Key() As Byte) As Byte()
@@ -1063,11 +1076,11 @@ Public Class clsCrypto
     Public Shared Function SaltPwd(ByVal pwd() As Byte, ByVal pwdLaenge As Int32) As Byte()
         Dim ret(pwdLaenge - 1) As Byte
         Dim c As Int32 = 0
-        For c = 0 To pwd.Length - 1
+        For c = 0 To Math.Min(pwd.Length, pwdLaenge) - 1
             ret(c) = pwd(c)
         Next c
-        ' fill up to 31
-        For c = pwd.Length To 31
+        ' fill up to 31, within the requested length
+        For c = pwd.Length To Math.Min(31, pwdLaenge - 1)
             ret(c) = CType(c, Byte)
         Next c
         Return ret
@@ -1175,7 +1188,10 @@ L0:     BasicFunc.WriteLog("clsCrypto.ColorProgressbar: " & Err.Description, Bas
 
         ' Test for inMax = Long.MaxValue and for inMin = Long.MinValue
         If inMax < Long.MaxValue Then
-            Return GenRND.Next(CInt(inMin), CInt(inMax + 1))
+            If inMin >= Integer.MinValue AndAlso inMax < Integer.MaxValue Then
+                Return GenRND.Next(CInt(inMin), CInt(inMax + 1))
+            End If
+            Return RandomLongInRange(GenRND, inMin, inMax)
         ElseIf inMin > Long.MinValue Then
             Return GenRND.Next(CInt(inMin - 1), CInt(inMax)) + 1
         Else
@@ -1188,6 +1204,13 @@ L0:     BasicFunc.WriteLog("clsCrypto.ColorProgressbar: " & Err.Description, Bas
             ' Second, get positive or negative Integer
             Return BitConverter.ToInt32(buffer, 0)
         End If
+    End Function
+    '
+    Private Shared Function RandomLongInRange(ByVal rnd As Random, ByVal inMin As Long, ByVal inMax As Long) As Long
+        Dim buffer(7) As Byte
+        rnd.NextBytes(buffer)
+        Dim range As Decimal = CDec(inMax) - CDec(inMin) + 1D
+        Return CLng(CDec(inMin) + Decimal.Remainder(CDec(BitConverter.ToUInt64(buffer, 0)), range))
     End Function
     '
     Public Shared Function GenRandomBig(ByVal lCryptLength As Long) As String
