@@ -26,15 +26,17 @@ Public Class clsSMSCom
 
         Try
             ' Build mail message.
-            Dim myMsg As New MailMessage(mFrom, mTo, mSubject, mMsg)
+            Using myMsg As New MailMessage(mFrom, mTo, mSubject, mMsg)
 
             '   Send.
-            Dim sendit As New System.Net.Mail.SmtpClient(mMailServer)
+            Using sendit As New System.Net.Mail.SmtpClient(mMailServer)
 
             ' Authenticates to the SMTP server as the Windows account running the process.
             sendit.UseDefaultCredentials = True
             sendit.Send(myMsg)
             MessageBox.Show("The mail message has been sent to " & myMsg.To.ToString(), "Mail", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            End Using
+            End Using
         Catch ex As FormatException
             MessageBox.Show(ex.StackTrace, ex.Message, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Catch ex As SmtpException
