@@ -35,7 +35,7 @@ Public Class clsUpdate
             End If
             DownloadSignatur = clsCrypto.hex2txt(CStr(BasicFunc.ReadFromIniFile(tmpdateiName, MyShortTitle & " V" & UpdateVersion, "signatur", "", IniRetVal.Text, "", 0)))
 
-            If UpdateVersion > GetAssemblyVersion() Then
+            If New Version(UpdateVersion) > New Version(GetAssemblyVersion()) Then
                 ret = True
             Else
                 ret = False
@@ -90,9 +90,9 @@ Public Class clsUpdate
             ' evt. Downloading beenden
             ' Evt. File löschen
             downClient.CancelAsync()
-            downClient.Dispose()
             BasicFunc.Kill_(AktFileName, 3, True)
         End If
+        downClient.Dispose()
 
         Return downloadedFiName
     End Function
@@ -111,6 +111,7 @@ Public Class clsUpdate
                 pr.StartInfo.UseShellExecute = False
             End If
             pr.Start()
+            ret = True
 
         Catch ex As Exception
             BasicFunc.WriteLog("Form1.Execute: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
