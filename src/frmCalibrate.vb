@@ -65,7 +65,9 @@ Public Class frmCalibrate
     End Sub
 
     Private Sub pbCalibration_MouseHover(sender As Object, e As System.EventArgs) Handles pbCalibration.MouseHover
-        ToolTip1.Show(St(146), Me)
+        If showtooltipps Then
+            ToolTip1.Show(St(146), Me)
+        End If
     End Sub
 
 
@@ -89,10 +91,13 @@ Public Class frmCalibrate
     Private Sub pbCalibration_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles pbCalibration.Paint
         ' The bitmap takes the screen graphics' resolution. Then mygraphics is pointed at the
         ' bitmap, so DrawPoint draws off-screen.
+        If mygraphics IsNot Nothing Then mygraphics.Dispose()
         mygraphics = pbCalibration.CreateGraphics()
         mygraphics.SmoothingMode = SmoothMode
+        If PicCalBitmap IsNot Nothing Then PicCalBitmap.Dispose()
         PicCalBitmap = Nothing
         PicCalBitmap = New Bitmap(pbCalibration.Width, pbCalibration.Height, mygraphics)
+        mygraphics.Dispose()
         mygraphics = Graphics.FromImage(PicCalBitmap)
         DrawPoint(pbCalibration)
         If PicCalBitmap IsNot Nothing Then
@@ -125,6 +130,10 @@ Public Class frmCalibrate
         ' default.
         Dim winsizestring As String = Top & "," & Left & "," & Width & "," & Height
         WriteToIniFile(localinifile, "Calibration", "WinSize", winsizestring, 3L, False, "", 0)
+    End Sub
+
+    Private Sub frmCalibrate_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+        myPen.Dispose()
     End Sub
 
     Private Sub frmCalibrate_Resize(sender As Object, e As System.EventArgs) Handles MyBase.Resize
@@ -173,6 +182,7 @@ Public Class frmCalibrate
             mygraphics.DrawLine(myPen, centerpoint, 0, centerpoint, pb.Height)
             mygraphics.DrawLine(myPen, 0, centerpoint, pb.Width, centerpoint)
         Next
+        PenPoint.Dispose()
     End Sub
 
     Private Sub SetLanguage()
