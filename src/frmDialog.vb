@@ -47,6 +47,7 @@ Public Class frmDialog
 
         formGraphics = System.Drawing.Graphics.FromHwnd(Me.Handle)
         stringSize = formGraphics.MeasureString(lblMsg.Text, mellanoFont, lblMsg.Width - 10)
+        formGraphics.Dispose()
         lblMsg.Top = 10
         lblMsg.Height = CInt(stringSize.Height + 10)
         CheckBox1.Top = lblMsg.Top + lblMsg.Height + 10
