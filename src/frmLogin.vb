@@ -199,11 +199,13 @@ L0:
             If howToUseLoginFrm = loginas.chgDatafolder Then
             End If
 
-            WriteToIniFile(localinifile, "System", "AutoLogin", CStr(cbAutoLogin.Checked), 3, False, "", 0)
-            If cbAutoLogin.CheckState = CheckState.Unchecked And FileEx(AutoLoginFile, False) = True Then
-                Kill_(AutoLoginFile, 3, True)
+            If howToUseLoginFrm <> loginas.chgDatafolder Then
+                WriteToIniFile(localinifile, "System", "AutoLogin", CStr(cbAutoLogin.Checked), 3, False, "", 0)
+                If cbAutoLogin.CheckState = CheckState.Unchecked And FileEx(AutoLoginFile, False) = True Then
+                    Kill_(AutoLoginFile, 3, True)
+                End If
+                bAutoLogin = cbAutoLogin.Checked
             End If
-            bAutoLogin = cbAutoLogin.Checked
 
             Me.Close()
         Catch ex As Exception
