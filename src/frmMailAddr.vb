@@ -46,8 +46,12 @@ Public Class frmMailAddr
         If clsNetwork.IsEmail(MailAddRet) = True Then
             Dim s As String
             s = GetTextFile(myPartnerMailAddrFiNa, 8, True, vbLf)
-            ' Case-insensitive substring search over the whole file; any hit skips the append.
-            If InStr(s, MailAddRet, CompareMethod.Text) = 0 Then
+            ' Case-insensitive comparison against each stored line; any match skips the append.
+            Dim found As Boolean = False
+            For Each line As String In Split(s, vbLf)
+                If String.Compare(line.Trim(), MailAddRet, True) = 0 Then found = True
+            Next
+            If Not found Then
                 PutTextFile(myPartnerMailAddrFiNa, MailAddRet & vbCrLf, True, 0, False, "")
             End If
             Me.DialogResult = Windows.Forms.DialogResult.OK
