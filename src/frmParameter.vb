@@ -25,13 +25,14 @@ Public Class frmParameter
                 .SelectedIndex = .FindStringExact(SelPrinter)
             Else
                 MessageBox.Show("No printers installed, quitting!", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                Me.Close()
+                AddHandler Me.Shown, Sub(s As Object, ev As EventArgs) Me.Close()
             End If
             End With
             ' paper directly from the printer
             i = 0
-            ' Sizes come from PrintDocument1's own settings, which name the default printer, and
-            ' are not reloaded when another printer is picked.
+            ' Sizes come from PrintDocument1's own settings, which follow the printer picked in
+            ' cboPrinters and are reloaded when another printer is picked.
+            cboPageSizes.Items.Clear()
             For i = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
                 oPaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
                 ' you can also add/modify/delete from the created array of paper sizes 
@@ -54,5 +55,18 @@ Public Class frmParameter
             SelPrinterPageSize = cboPageSizes.SelectedItem.ToString
         End If
         Me.Close()
+    End Sub
+
+    Private Sub cboPrinters_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cboPrinters.SelectedIndexChanged
+        If cboPrinters.SelectedItem Is Nothing Then Return
+        Try
+            PrintDocument1.PrinterSettings.PrinterName = cboPrinters.SelectedItem.ToString
+            cboPageSizes.Items.Clear()
+            For Each oPaperSize As System.Drawing.Printing.PaperSize In PrintDocument1.PrinterSettings.PaperSizes
+                cboPageSizes.Items.Add(oPaperSize.PaperName & " (" & oPaperSize.Height & " x " & oPaperSize.Width & ")")
+            Next
+        Catch ex As Exception
+            WriteLog("frmParameter.cboPrinters_SelectedIndexChanged: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
+        End Try
     End Sub
 End Class
