@@ -200,15 +200,19 @@ L0:
                         If EditResult = MsgBoxResult.No Then
                             optEye = 0
                             strResult = "cancel"
+                        Else
+                            strResult = ""
                         End If
                     End If
                 Else
                     strResult = formatNameText((cmbPats.Text), 0)
-                    If cmbPats.Text = getName(St(235), St(236)) Then
+                    If cmbPats.Text = getName(St(235), St(236)) Or cmbPats.Text = St(074) Or (OnlyNoInPName And cmbPats.Text = "123456") Then
                         EditResult = MsgBox_(mellanoFontMSG, St(304), MsgBoxO, MessageBoxButtons.YesNo, St(039), MessageBoxIcon.Information, 0)    '"Keine Patient wählen" / Abbrechen  / Ignorieren
                         If EditResult = MsgBoxResult.No Then
                             optEye = 0
                             strResult = "cancel"
+                        Else
+                            strResult = ""
                         End If
                     End If
                 End If
@@ -328,7 +332,7 @@ L0:
                     For CmbPatsIndx = 0 To UBound(Patienten)
                         strArr = Split(Patienten(CmbPatsIndx), DelimNames)
                         'strArr(1).length>0 wegen text from Gui in DelimName
-                        If strArr(0).Trim = cmbPats.Text.Trim AndAlso strArr.Length > 1 AndAlso strArr(1).Length > 0 AndAlso cmbPatsVornamen.FindString(strArr(1)) = -1 Then
+                        If strArr(0).Trim = cmbPats.Text.Trim AndAlso strArr.Length > 1 AndAlso strArr(1).Length > 0 AndAlso cmbPatsVornamen.FindStringExact(strArr(1)) = -1 Then
                             cmbPatsVornamen.Items.Add(strArr(1))
                         End If
                     Next
