@@ -14,7 +14,11 @@ Public Class frmQuickProp
         ' Value raises ValueChanged only when it differs from the default 0, which applies the
         ' speed and fills the label cleared in SetLanguage.
         TrackBar1.Value = ClickSensitivity * 100
+        If TrackBar1.Value = 0 Then TrackBar1_ValueChanged(TrackBar1, EventArgs.Empty)
 
+    End Sub
+    Private Sub frmQuickProp_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        setMouseSpeed(ClickSensitivity * 100 / 5)
     End Sub
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
@@ -100,7 +104,7 @@ Public Class myGroupBox
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim tSize As Size = TextRenderer.MeasureText(Me.Text, Me.Font)
-        Dim borderRect As Rectangle = e.ClipRectangle
+        Dim borderRect As Rectangle = Me.ClientRectangle
         ' Starts the border at half the caption height so the caption sits on the line.
         borderRect.Y = borderRect.Y + (tSize.Height / 2)
         borderRect.Height = borderRect.Height - (tSize.Height / 2)
@@ -111,13 +115,17 @@ Public Class myGroupBox
         borderRect.X = borderRect.X + 1
         borderRect.Width = borderRect.Width - 2
         ControlPaint.DrawBorder(e.Graphics, borderRect, borderColor, ButtonBorderStyle.Solid)
-        Dim textRect As Rectangle = e.ClipRectangle
+        Dim textRect As Rectangle = Me.ClientRectangle
         textRect.X = textRect.X + 6
         textRect.Width = tSize.Width
         textRect.Height = tSize.Height
         ' Fills behind the caption so the border line does not show through the text.
-        e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), textRect)
-        e.Graphics.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), textRect)
+        Using backBrush As New SolidBrush(Me.BackColor)
+            e.Graphics.FillRectangle(backBrush, textRect)
+        End Using
+        Using foreBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(Me.Text, Me.Font, foreBrush, textRect)
+        End Using
     End Sub
 
 End Class
