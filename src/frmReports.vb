@@ -26,7 +26,7 @@ Public Class frmReports
 
         ' FormClosing writes Top, Left, Width, Height under this same section and key, so the
         ' default keeps that order.
-        SetWinSizePos(Me, "Reports", "WinSize", "100,100,570,1076")
+        SetWinSizePos(Me, "Reports", "WinSize", "100,100,1076,570")
 
         FormResize()
 
@@ -682,7 +682,7 @@ L0:
 
         Dim lvp As clsListviewPrint
         Dim mHeader As String = ReportHeader
-        Dim mPrinter As String = Nothing
+        Dim mPrinter As String = mPrinterName
 
         lvp = New clsListviewPrint(LView1, mHeader)
         Using frmPrintStart = New frmPrintStart
@@ -885,7 +885,7 @@ L0:
         LView1_KeyUp(sender, e)
     End Sub
 
-    Private Sub btnExec_ForeColorChanged(sender As Object, e As EventArgs) Handles btnExec.ForeColorChanged
+    Private Sub btnExec_KeyUp(sender As Object, e As KeyEventArgs) Handles btnExec.KeyUp
         LView1_KeyUp(sender, e)
     End Sub
 
