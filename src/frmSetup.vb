@@ -77,7 +77,7 @@ Partial Public Class frmSetup
         btnEnd.Left = btnManual.Left + btnManual.Width + CInt(btnback.Width / 15)
         btnForward.Left = btnEnd.Left + btnEnd.Width + CInt(btnback.Width / 15)
 
-        btnback.Enabled = False
+        btnback.Enabled = curPageNo > 0
     End Sub
     Sub setLanguage()
         If right2left Then
@@ -257,6 +257,7 @@ ErrorHandler:        WriteLog("frmSetup.LoadSetupHelpPages: " & Err.Description,
         End Select
         ' The first and the last page show no settings dialog.
         If curPageNo > 0 And curPageNo < maxPageNo Then props.ShowDialog()
+        props.Dispose()
         props = Nothing
     End Sub
 End Class
