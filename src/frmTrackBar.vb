@@ -20,13 +20,13 @@ Public Class frmTrackBar
     End Sub
     ''' <summary>
     ''' The window size is saved on every close attempt. The close is cancelled unless the owner
-    ''' form is closing, so only closing the owner really closes this window.
+    ''' form is closing, Windows is shutting down or the application is exiting.
     ''' </summary>
     Private Sub frmTrackBar_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         On Error GoTo ErrorHandler
 10:     Dim s As String = MussGTInt(Me.Top, 1, False) & "," & MussGTInt(Me.Left, 1, False) & "," & Me.Width & "," & Me.Height
 20:     WriteToIniFile(localinifile, "TrackBar", "WinSize", s, 3, False, "", 0)
-30:     If e.CloseReason <> System.Windows.Forms.CloseReason.FormOwnerClosing Then
+30:     If e.CloseReason <> System.Windows.Forms.CloseReason.FormOwnerClosing AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.WindowsShutDown AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.ApplicationExitCall Then
 40:         e.Cancel = True
         End If
         Exit Sub
