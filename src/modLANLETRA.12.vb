@@ -87,10 +87,12 @@ Partial Module ModLANLETRA
 
         '3. Zeichnung vorbereiten
 140:
+        If myBezPen IsNot Nothing Then myBezPen.Dispose()
         myBezPen = New Pen(focol, mythick)
 150:
         myBezPen.Width = mythick
 160:
+        If myBezPenFat IsNot Nothing Then myBezPenFat.Dispose()
         myBezPenFat = New Pen(focol, SelLineThick)
 170:
         myPen = New Pen(focol, 1)  'Zeichenstift eindicken
@@ -243,6 +245,7 @@ Partial Module ModLANLETRA
                     X1 = CSng(Int((scotoma(i0, 0) - scotoma(i0, 2) / 2) * ZoomFaktorAmsler)) 'Verschiebung auf links oben ohne Dimensionen
 790:
                     Y1 = CSng(Int((scotoma(i0, 1) - scotoma(i0, 3) / 2) * ZoomFaktorAmsler))
+                    myPen.Dispose()
 800:
                     If i0 = scotomaCur Then
 810:
@@ -291,6 +294,7 @@ Partial Module ModLANLETRA
                         X1 = CSng(Int((scotoma_Meta(i0, 0) - scotoma_Meta(i0, 2) / 2) * ZoomFaktorAmsler)) 'Verschiebung auf links oben ohne Dimensionen
 1010:
                         Y1 = CSng(Int((scotoma_Meta(i0, 1) - scotoma_Meta(i0, 3) / 2) * ZoomFaktorAmsler))
+                        myPen.Dispose()
                         If i0 = scotomaCur_Meta Then
 1020:
                             myPen = New Pen(focol, 2)
@@ -323,9 +327,11 @@ Partial Module ModLANLETRA
                 Next
             End If
         End If
+        mygraphics.ResetTransform()
 
 
         If bDrawScotom Then
+            myPen.Dispose()
 1200:
             myPen = New Pen(bkcol, 2)
 1210:
@@ -345,6 +351,7 @@ Partial Module ModLANLETRA
                 mygraphics.DrawLine(myPenFat, myP0, myP1)
 
             Next
+            myPenFat.Dispose()
 
         End If
 
@@ -391,6 +398,7 @@ Partial Module ModLANLETRA
             Do Until sz.Width + 20 <= frm.PicB1.Width Or ff <= 8
 1460:
                 ff -= 2
+                myfont.Dispose()
 1470:
                 myfont = New Font("Century Gothic", ff)
 1480:
@@ -401,6 +409,8 @@ Partial Module ModLANLETRA
                 TextRenderer.DrawText(mygraphics, St(328), myfont, rec, Color.LightGray)
             End Using
         End If
+        myBrush.Dispose()
+        myPen.Dispose()
         '7. letzte Einstellungen
 1600:
         ' 2 is the right eye and 1 the left. If both boxes are checked, the left eye wins. If
@@ -580,7 +590,9 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 10:     Dim BezierP(3) As Point
 20:     Dim BezierSteps(3) As Single
+        If myBezPen IsNot Nothing Then myBezPen.Dispose()
 30:     myBezPen = New Pen(focol, thickness)
+        If myBezPenFat IsNot Nothing Then myBezPenFat.Dispose()
 40:     myBezPenFat = New Pen(focol, SelLineThick)
 45:     If P Is Nothing Then Exit Sub
 
