@@ -138,7 +138,7 @@ ender:
         On Error GoTo ender
 10:     itm = LCase(itm)
         Select Case itm
-            Case "nachname" 'case delete...
+            Case "deleted", "delete" 'case delete...
 20:             ret.deleted = False
 30:             If LCase(wert) = "true" Then ret.deleted = True
             ' And binds tighter than Or: the value is written when writeIfEmpty is False, or when
@@ -224,7 +224,7 @@ ender:
             ' The file holds Base64 text of the AES ciphertext, despite the .rtf name.
             ' HistoryFolder is joined without a separator, so it must end with one.
             ok = PutFileBinary(HistoryFolder & Kdnr & ".rtf", TextString2ByteArray(Base64Tx))
-            Return True
+            Return ok
         Catch ex As Exception
             WriteLog("ModLANLETRA.saveRTBHistory: " & Err.Description, 0)
             Return False
@@ -315,11 +315,12 @@ ender:
 90:         TreeviewLoad(tv, TreeViewBackupFile, aesKey, il, app4eyesFont, app4eyesFont.Height * 1.25)
 100:        PutTextFile(TreeViewLockFile, System.Environment.UserDomainName.ToString)
 110:        GetTViewData(Nothing, Nothing)
-120:        tv.EndUpdate()
             Return True
         Catch ex As Exception
             WriteLog("ModLANLETRA.lockNetTreeview: (Versuche): " & zähler & vbNewLine & " " & ex.StackTrace & vbNewLine & ex.Message, logmode, ex.HResult, Err.Erl)
             Return False
+        Finally
+            tv.EndUpdate()
         End Try
     End Function
     ''' <summary>
