@@ -29,9 +29,9 @@ Partial Module ModLANLETRA
             Dim name As String = formatNameText(strName, 0)
             Dim index As Integer
             Dim stamm As StammPatDataStrk = GetNamesFromStamm(name)
-            index = frm.cmbPatient.FindString(name)
-            ' FindString matches by prefix, so a name that starts an existing entry counts as
-            ' present and is not added again.
+            index = frm.cmbPatient.FindStringExact(name)
+            ' FindStringExact matches the whole name, so only an existing entry with the same
+            ' name counts as present and is not added again.
             If index < 0 And name.Length > 0 Then
                 frm.cmbPatient.Items.Add(name) 'add new patient if not exist
                 StammPat.DatahasChanged = True
