@@ -70,8 +70,8 @@ Module modXML
             answer = Create_New_XML(XML_FileName, XML_Path, Value_Name, Nothing, Attribute_Name, Attribute_Value)
         Else
             checked = Check_Att(XML_FileName, XML_Path, Value_Name, Attribute_Name, Attribute_Value)
-            ' Check_Att returns "True" only when an element already has this attribute with this
-            ' exact value. Anything else, including an error message, goes to add_xml_att.
+            ' Check_Att returns "True" only when an element already has this attribute, whatever
+            ' its value. Anything else, including an error message, goes to add_xml_att.
             If checked.ToLower = "true" Then
                 checked = update_att(XML_FileName, XML_Path, Value_Name, Attribute_Name, Attribute_Value)
                 answer = checked
@@ -275,7 +275,7 @@ Module modXML
                                         i += 1
                                         ' Stopping at the last slot keeps the gap fill from
                                         ' writing past a fixed-size array.
-                                        If i = UBound(retAr) Then Exit For
+                                        If retSize > 0 And i = UBound(retAr) Then Exit For
                                     Next
                                 End If
                                 If rda.Value.Length > 0 Then
@@ -299,7 +299,7 @@ Module modXML
                 End Select
                 ' In fixed-size mode the read ends when i hits UBound. For example, retSize 10
                 ' fills slots 0 to 9 and leaves slot 10 unset.
-                If retSize > 0 And i = UBound(retAr) Then Exit Do
+                If retSize > 0 And i >= UBound(retAr) Then Exit Do
             Loop
             rda.Close()
             ' This loop skips the last slot, so that slot may still be Nothing. The substitute
@@ -329,8 +329,8 @@ Module modXML
                         ' Retrying after a fresh download calls XMLReaderFast with
                         ' GetDownloadableFile False, so a second failure returns the error array
                         ' instead of downloading again. It also passes CheckForIsSigned True, so
-                        ' the replacement file must carry a valid signature. The other three
-                        ' readers use the same fallback.
+                        ' the replacement file must carry a valid signature. XMLReaderFast and
+                        ' XMLReaderEasier use the same fallback.
                         retAr = XMLReaderFast(FiNa, xmlpath, retSize, MsgBoxO, inclNodeName, xml_CheckAttrib, xml_Substitute, False, Nothing, True)
                     End If
                 End If
@@ -547,7 +547,7 @@ Module modXML
                 dlFile = clsNetwork.GetHttpFile(orgFileURL & GetFileName(FiNa, True, "\", True, 0), False, "", 30000, "")
                 If InStr(CStr(dlFile), GetFileName(FiNa, True, "\", True, 0), CompareMethod.Text) > 0 Then
                     If MoveFile(CStr(dlFile), FiNa, True, False, 1) Then
-                        retAr = XMLReaderFast(FiNa, xmlpath, retSize, MsgBoxO, inclNodeName, xml_CheckAttrib, xml_Substitute, False, Nothing, True)
+                        retAr = XMLReadValuesSerial(FiNa, xmlpath, retSize, MsgBoxO, inclNodeName, xml_CheckAttrib, xml_Substitute, False, Nothing, True)
                     End If
                 End If
             End If
@@ -603,11 +603,11 @@ Module modXML
         Try
             xmlDoc = New XmlDocument()
             xmlDoc.Load(xml_filename)
-            ' att_value goes into the predicate without quotes, so XPath compares it as a number,
-            ' as in [@index=3]. The text check below then requires an exact string match.
-            node = xmlDoc.SelectSingleNode(xpath & "/" & value_name & "[@" & att_name & "=" & att_value & "]")
+            ' Any value_name element carrying att_name counts, whatever its current value, so an
+            ' existing attribute is updated in place.
+            node = xmlDoc.SelectSingleNode(xpath & "/" & value_name & "[@" & att_name & "]")
             If node Is Nothing = False Then
-                If node.Attributes(att_name).Value.ToString = att_value Then
+                If node.Attributes(att_name) IsNot Nothing Then
                     Check_Att = "True"
                 Else
                     Return Check_Att
@@ -661,7 +661,7 @@ Module modXML
                 xml_path = pat.Remove(0, slash_pos)
                 xml_add = "<" & short_path & ">" & insert & "</" & short_path & ">"
                 insert = xml_add
-                trimmed = pat.Replace(xml_path, "")
+                trimmed = pat.Remove(slash_pos)
                 pat = trimmed
             Else
                 xml_add = "<" & pat & ">" & insert & "</" & pat & ">"
@@ -677,7 +677,7 @@ Module modXML
                                     ByVal att_name As String,
                                     ByVal att_value As String) As String
         Dim settings As Xml.XmlWriterSettings
-        Dim w_xml As Xml.XmlWriter
+        Dim w_xml As Xml.XmlWriter = Nothing
         Dim n_path As String
         Dim write_path As String
         Try
@@ -689,7 +689,7 @@ Module modXML
             value = cvtNothingStr(value)
             With w_xml
                 .WriteStartDocument()
-                .WriteComment("XML Document Constructed on " & CStr(Date.Now.Date) & "/" & CStr(Date.Now.Month) & "/" & CStr(Date.Now.Year))
+                .WriteComment("XML Document Constructed on " & CStr(Date.Now.Day) & "/" & CStr(Date.Now.Month) & "/" & CStr(Date.Now.Year))
                 .WriteComment("mellano")
                 n_path = xml_path.Trim("/")
                 write_path = n_path & "/" & value_name
@@ -709,6 +709,7 @@ Module modXML
                 Create_New_XML = True
             End With
         Catch exc As Exception
+            If w_xml IsNot Nothing Then w_xml.Close()
             Create_New_XML = exc.Message
         End Try
     End Function
@@ -720,7 +721,10 @@ Module modXML
 
             ' The [@name=value] predicate is removed from the path so it does not end up inside an
             ' element name in the generated markup.
+            Dim att_path As String = ""
             If InStr(xml_path, "[") > 0 Then
+                att_path = xml_path.Substring(0, xml_path.IndexOf("[")).Trim("/"c)
+                If att_path.IndexOf("/") >= 0 Then att_path = att_path.Substring(att_path.IndexOf("/") + 1) Else att_path = ""
                 att_name_ = GetPartStr(xml_path, "[@", "]", True, False, False, True, 1, False, False, False)
                 xml_path = Replace(xml_path, "[@" & att_name_ & "]", "", , -1, CompareMethod.Text)
                 att_value = Mid_(att_name_, InStr(att_name_, "=") + 1, 0)
@@ -743,6 +747,9 @@ Module modXML
                 Dim sn As XmlNode = .DocumentElement
                 ElementNode = .CreateElement(value_name)
                 If Not att_name_.Length = 0 Then
+                    Dim attElem As XmlElement = Nothing
+                    If att_path.Length > 0 Then attElem = TryCast(xml_doc.SelectSingleNode(att_path), XmlElement)
+                    If attElem IsNot Nothing Then attElem.SetAttribute(att_name_, att_value)
 
                 End If
                 sn.AppendChild(xml_doc)
@@ -763,10 +770,13 @@ Module modXML
         find = xmlDoc.SelectSingleNode(xml_path & "/" & Value_Name)
         Try
             If find Is Nothing = False Then
-                ' InnerXml parses Value as markup, so text containing < or & must already be valid
-                ' XML. A parse error is caught and reported as "wrong", which makes the callers
-                ' append a new child instead.
-                find.InnerXml = Value
+                ' InnerXml parses Value as markup. Text that does not parse, such as a bare < or
+                ' &, is stored as escaped text instead.
+                Try
+                    find.InnerXml = Value
+                Catch exX As XmlException
+                    find.InnerText = Value
+                End Try
                 Edit_XML_Entry = "True"
                 xmlDoc.Save(xml_filename)
             Else
@@ -1028,6 +1038,8 @@ Module modXML
                     Case XmlNodeType.Comment
 
                     Case XmlNodeType.Element
+                        Dim isEmptyEl As Boolean = xtr.IsEmptyElement
+                        Dim emptyElName As String = xtr.Name
                         If IsStrInArray(xtr.Name, AvailLanguages, CompareMethod.Text) Then
                             ' This is a single-line If, so both statements after Else run only for
                             ' the current language. Elements of other languages set inLang, so
@@ -1051,6 +1063,16 @@ Module modXML
                                 Next
                                 curPath = Left_(curPath, curPath.Length - 1) & "/"
                             End If
+                        End If
+                        If isEmptyEl Then
+                            If Not inLang Then
+                                If Not IsStrInArray(curPath, retAr, CompareMethod.Text) Then
+                                    retAr(UBound(retAr)) = curPath
+                                    ReDim Preserve retAr(UBound(retAr) + 1)
+                                End If
+                                curPath = SpanS(curPath, emptyElName, CompareMethod.Binary, 1, False)
+                            End If
+                            inLang = False
                         End If
                     Case XmlNodeType.Text
                         If Not inLang Then
@@ -1129,7 +1151,7 @@ Module modXML
                     ' The offset 11 is the length of publickey: (10) plus one, so one character
                     ' after the colon is skipped. The public key runs to the end of the text.
                     publicKey = Mid_(retVal, InStr(retVal, "publickey:", CompareMethod.Text) + 11, 0)
-                    retVal = SpanS(retVal, "publickey:", CompareMethod.Binary, 1, False)
+                    retVal = SpanS(retVal, "publickey:", CompareMethod.Text, 1, False)
                     ' The offset 13 is the length of privatekey: (11) plus two, skipping two
                     ' characters after the colon. Without a PublicKey: marker, the whole decrypted
                     ' text is returned as the key.
