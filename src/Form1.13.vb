@@ -263,9 +263,9 @@ Partial Public Class Form1
 		sd.FileName = Erlaubt(Replace(Trim(Mid_(Me.Text, InStr(Me.Text, MinusDelim) + MinusDelim.Length)), " ", ""), " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890.-_+)(äöüÄÖÜ[]~")
 		If sd.ShowDialog = DialogResult.OK Then
 			fName1 = sd.FileName
-			' This list also keeps the backslash and the slash, so folder separators in the chosen path survive
-			' the filter.
-			fName = Erlaubt(fName1, " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890,;.-_+)(äöüÄÖÜ\/&[]~")
+			' This list also keeps the backslash, the slash and the colon, so folder separators and a drive in the
+			' chosen path survive the filter.
+			fName = Erlaubt(fName1, " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890,;.-_+)(äöüÄÖÜ\/:&[]~")
 			Dim myEncoderInfo As System.Drawing.Imaging.ImageCodecInfo
 			Dim myEncoder As System.Drawing.Imaging.Encoder
 			Dim myEncoderParameter As System.Drawing.Imaging.EncoderParameter
