@@ -245,7 +245,7 @@ Module ModLANLETRA
                 If PatName.Length = 0 Then
                     PatName = kdnr.NachName & DelimNames & kdnr.Vorname
                 End If
-                If frm.cmbPatient.FindString(PatName) = -1 Then
+                If frm.cmbPatient.FindStringExact(PatName) = -1 Then
                     frm.cmbPatient.Items.Add(PatName)
                 End If
 
