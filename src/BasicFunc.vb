@@ -562,8 +562,8 @@ Partial Public Module BasicFunc
     ''' </summary>
     Public Function Val_(ByVal s As Object, Optional ByVal KommaIstDezimal As Boolean = True, Optional ByVal textDavorUeberspringen As Boolean = False, Optional ByVal mitTausender As Boolean = False) As Double
         Dim t As String = Trim(cvtNothingStr(s))
-        If mitTausender Then t = Replace(t, ".", "")
-        If KommaIstDezimal Then t = Replace(t, ",", ".")
+        If mitTausender Then t = t.Replace(".", "")
+        If KommaIstDezimal Then t = t.Replace(",", ".")
         If textDavorUeberspringen Then
             Dim m = Text.RegularExpressions.Regex.Match(t, "[-+]?\.?[0-9]")
             t = If(m.Success, t.Substring(m.Index), "")
