@@ -134,6 +134,38 @@ Public Class EvaluationJobTests
         End Try
     End Sub
 
+    ' J13 over years: exams more than four years apart put the axis in months; both lie on it, so the left eye's
+    ' red scotoma line runs from the first exam to the last, across the plot's right half.
+    <Fact>
+    Public Sub TrendGraphOverYearsDrawsTheCurve()
+        Dim frm = ProgramStart.Window()
+        Dim g As Grafik = Nothing
+        Try
+            g = OnUi(Function()
+                         SelectNode(frm, SaveExams(frm, "Jahre, Jana", 2000, 30))
+                         Dim tooFew As Windows.Forms.Timer = AnswerDialog("frmDialog", Sub(f) f.Close())
+                         frm.PatientenAuswertenToolStripMenuItem.PerformClick()
+                         tooFew.Stop()
+                         Return Application.OpenForms.OfType(Of Grafik)().FirstOrDefault()
+                     End Function)
+            Assert.NotNull(g)
+            Dim shot As Bitmap = OnUi(Function()
+                                          g.PB1.Refresh()
+                                          Return New Bitmap(g.Picb1Bitmap)
+                                      End Function)
+            Dim n As Integer = 0
+            For x As Integer = shot.Width \ 2 To shot.Width * 9 \ 10
+                For y As Integer = 0 To shot.Height * 3 \ 4
+                    Dim c As Color = shot.GetPixel(x, y)
+                    If c.R > 180 AndAlso c.G < 140 AndAlso c.B < 140 Then n += 1
+                Next
+            Next
+            Assert.True(n > 100, "red line: " & n)
+        Finally
+            If g IsNot Nothing Then OnUi(Sub() g.Close())
+        End Try
+    End Sub
+
     ' J11/J13: View > Refresh reads all exam files again; each exam's right-eye line keeps the values of its own file
     ' (it got those of the file read next), so Evaluate patient plots the same trend as before. The grid's horizontal
     ' lines are bent more at each exam, and another patient's exam is read after them.

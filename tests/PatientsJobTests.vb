@@ -56,6 +56,37 @@ Public Class PatientsJobTests
                                End Sub)
     End Sub
 
+    ' J9 with no patient selected: File > New patient opens an empty record even when the patient file last
+    ' showed another patient, so the name typed in becomes a new patient and the other one keeps its data.
+    <Fact>
+    Public Sub NewPatientWithoutSelectionLeavesTheLastShownPatient()
+        Dim frm = ProgramStart.Window()
+        Dim a As StammPatDataStrk = initStammPatData()
+        OnUi(Sub()
+                 a.NachName = "Alt" : a.Vorname = "Anna" : a.Strasse = "Altweg 1" : SaveMasterData(a)
+             End Sub)
+        WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   sp.AktualisierenToolStripMenuItem.PerformClick()
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Alt, Anna"))
+                                   sp.Close()
+                               End Sub)
+        OnUi(Sub() frm.TreeView1.SelectedNode = Nothing)
+        WithModal(Of StammPat)(Sub() frm.NeuerPatientToolStripMenuItem.PerformClick(),
+                               Sub(sp)
+                                   Assert.Equal("", sp.tbNachname.Text)
+                                   sp.tbNachname.Text = "Neu"
+                                   sp.tbVorname.Text = "Nina"
+                                   sp.btnOk.PerformClick()
+                                   sp.Close()
+                               End Sub)
+        Dim old As StammPatDataStrk = GetMasterData(a.KdNr, "", "")
+        Assert.Equal("Alt", old.NachName)
+        Assert.Equal("Altweg 1", old.Strasse)
+        Assert.NotEqual("", GetMasterData("", "Neu", "Nina").KdNr)
+        Assert.NotEqual(a.KdNr, GetMasterData("", "Neu", "Nina").KdNr)
+    End Sub
+
     ' J10: the name cache written by GetAllPatientenNamen (on its thread) is encrypted, fills the
     ' search list, and Enter in the search box or a name picked from its list selects the patient in the tree.
     <Fact>
@@ -290,14 +321,14 @@ Public Class PatientsJobTests
     End Sub
 
     ' J9: in the patient file opened from Master data > Patient file, an edit of only the phone or only the
-    ' mobile number is written by Save, one of only the history by switching to another patient; New starts
+    ' mobile number is written by Save, a changed street takes the old one's place in the tree, one of only the history by switching to another patient; New starts
     ' with an empty history.
     <Fact>
     Public Sub PhoneMobileAndHistoryEditsAreSaved()
         Dim frm = ProgramStart.Window()
         Dim a As StammPatDataStrk = initStammPatData(), b As StammPatDataStrk = initStammPatData()
         OnUi(Sub()
-                 a.NachName = "Telefon" : a.Vorname = "Tina" : SaveMasterData(a)
+                 a.NachName = "Telefon" : a.Vorname = "Tina" : a.Strasse = "Altweg 1" : SaveMasterData(a)
                  b.NachName = "Wechsel" : b.Vorname = "Willi" : SaveMasterData(b)
              End Sub)
         WithModal(Of StammPat)(Sub() frm.PatAnlegenToolStripMenuItem.PerformClick(),
@@ -310,6 +341,12 @@ Public Class PatientsJobTests
                                    sp.tbMobile.Text = "0170 5678"
                                    sp.btnOk.PerformClick()
                                    Assert.Equal("0170 5678", GetMasterData(a.KdNr, "", "").Mobile)
+                                   sp.tbStrasse.Text = "Neuweg 2"
+                                   sp.btnOk.PerformClick()
+                                   Assert.True(FindnSelectNode(sp.TreeView1, "Telefon, Tina"))
+                                   Dim lines = sp.TreeView1.SelectedNode.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text)
+                                   Assert.Contains("Neuweg 2", lines)
+                                   Assert.DoesNotContain("Altweg 1", lines)
                                    sp.rtbHistory.Text = "Glaukom seit 2019"
                                    Assert.True(FindnSelectNode(sp.TreeView1, "Wechsel, Willi"))
                                    Assert.Contains("Glaukom seit 2019", loadRTBHistory(a.KdNr))
