@@ -68,7 +68,7 @@ Public Class CommsJobTests
         Return True
     End Function
 
-    ' J20: Einstellungen opens the settings dialog; the mail tab filled in as a user does, its two test buttons
+    ' Einstellungen opens the settings dialog; the mail tab filled in as a user does, its two test buttons
     ' reach the stand-in mail server, and OK writes the ini keys that ReadIniValues reads back.
     <Fact>
     Public Sub SettingsDialogTestsTheMailServerAndWritesTheKeysReadIniValuesReads()
@@ -94,7 +94,7 @@ Public Class CommsJobTests
         Assert.Contains("RSAKeyValue", OnUi(Function() GetPubKey(Practice)))
     End Sub
 
-    ' J17 and J18: once the mail tab of Settings is filled in and tested, Send exam is enabled (no restart). Two
+    ' Once the mail tab of Settings is filled in and tested, Send exam is enabled (no restart). Two
     ' exams sent to a professional in a row (the address typed into frmMailAddr, the receiver's public key from
     ' the vendor server, SMTP) both arrive whole: Fetch mail stores them, and ImportMess decrypts each with the
     ' receiver's private key. The practice sends to itself, so one program is both sides. An invalid address
@@ -187,7 +187,7 @@ Public Class CommsJobTests
         End Try
     End Sub
 
-    ' J23: Update (menu) finds the newer version.txt on the vendor server; after Yes, frmDownloadFile loads the
+    ' Update (menu) finds the newer version.txt on the vendor server; after Yes, frmDownloadFile loads the
     ' setup file, which carries no signature: it is refused with a message and deleted.
     <Fact>
     Public Sub UnsignedUpdateIsRefusedAndDeleted()
@@ -211,7 +211,7 @@ Public Class CommsJobTests
         Assert.False(File.Exists(setup))
     End Sub
 
-    ' J23: Help > Help index with no manual in the data folder loads the manual from the vendor server
+    ' Help > Help index with no manual in the data folder loads the manual from the vendor server
     ' (frmDownloadFile) and puts it into the data folder, where the next click opens it.
     <Fact>
     Public Sub HelpIndexLoadsTheManualIntoTheDataFolder()
@@ -257,7 +257,7 @@ Public Class CommsJobTests
         WriteToIniFile(localinifile, "System", "MyMailHostChecked", "True")
     End Sub
 
-    ' J19: EMail with a patient selected whose master data holds an address: with no template yet, the notepad
+    ' EMail with a patient selected whose master data holds an address: with no template yet, the notepad
     ' makes one (TemplateMailCom); the template filled with the patient's values is shown again, and OK sends it
     ' over SMTP into the patient's mailbox.
     <Fact>
@@ -295,7 +295,7 @@ Public Class CommsJobTests
         End Try
     End Sub
 
-    ' J12: Fehlermeldung with the mail server checked: the text written in the notepad goes over SMTP to the
+    ' Fehlermeldung with the mail server checked: the text written in the notepad goes over SMTP to the
     ' support ticket address, with the program's log file attached.
     <Fact>
     Public Sub BugReportArrivesAtTheTicketAddressWithTheLog()
@@ -315,7 +315,7 @@ Public Class CommsJobTests
         Assert.Contains(Path.GetFileName(OnUi(Function() LogFileName)), mail)
     End Sub
 
-    ' J18 automatic import: with autoMailImport and autoreplyOnImport on (as ReadIniValues reads them), the
+    ' Automatic import: with autoMailImport and autoreplyOnImport on (as ReadIniValues reads them), the
     ' window's Timer5min tick fetches the exam a patient mailed to the practice and opens the import list; the
     ' exam imported there is filed, and the patient (master data address) gets the reply template (Templates
     ' menu) filled in.

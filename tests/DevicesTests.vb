@@ -4,7 +4,7 @@ Public Class DevicesTests
     Private Const SensorPort As String = "/dev/ttyUSB90"
     Private Const ModemPort As String = "/dev/ttyACM90"
 
-    ' J26: the search thread finds the sensor (not the modem, asked first), tells the window
+    ' The search thread finds the sensor (not the modem, asked first), tells the window
     ' through [System] DevComPort, and the reading comes in the unit shown.
     <Fact>
     Public Sub DistanceSensorIsFoundAndRead()
@@ -25,7 +25,7 @@ Public Class DevicesTests
         Assert.Equal(0.0, clsUSB.GetDistance(ModemPort, 1))
     End Sub
 
-    ' J19: the modem port offered by the settings is in the port list, and the AT dialogue of
+    ' The modem port offered by the settings is in the port list, and the AT dialogue of
     ' clsSMSCom hands the message to the modem.
     <Fact>
     Public Sub SmsReachesTheModem()
@@ -43,7 +43,7 @@ Public Class DevicesTests
         Assert.Equal("+4917012345" & vbLf & text, found)
     End Sub
 
-    ' J7: printer choice (Ctrl+print) and the A4 page of the preview.
+    ' Printer choice (Ctrl+print) and the A4 page of the preview.
     <Fact>
     Public Sub PrinterSelectionHelpers()
         Assert.True(SelPrinterExist("PDF"))

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' J13-J16 through the started program: the trend graph, the 3D view, the OCT viewer, the reports. The exams they read are
+' Through the started program: the trend graph, the 3D view, the OCT viewer, the reports. The exams they read are
 ' saved by the program's own SaveFile (behind the licence: AvailFunct(0) is set by the test and put back).
 <Collection("Program")>
 Public Class EvaluationJobTests
@@ -95,7 +95,7 @@ Public Class EvaluationJobTests
         Return n
     End Function
 
-    ' J13: the patient's context menu "evaluate" gathers the exams of the tree (entries with St(46)/St(47) and
+    ' The patient's context menu "evaluate" gathers the exams of the tree (entries with St(46)/St(47) and
     ' St(97)), fits the trends and opens the graph, which prints through the print dialog to the PDF printer.
     <Fact>
     Public Sub TrendGraphOpensForThePatientsExamsAndPrints()
@@ -134,7 +134,7 @@ Public Class EvaluationJobTests
         End Try
     End Sub
 
-    ' J13 over years: exams more than four years apart put the axis in months; both lie on it, so the left eye's
+    ' The trend over years: exams more than four years apart put the axis in months; both lie on it, so the left eye's
     ' red scotoma line runs from the first exam to the last, across the plot's right half.
     <Fact>
     Public Sub TrendGraphOverYearsDrawsTheCurve()
@@ -166,7 +166,7 @@ Public Class EvaluationJobTests
         End Try
     End Sub
 
-    ' J11/J13: View > Refresh reads all exam files again; each exam's right-eye line keeps the values of its own file
+    ' View > Refresh reads all exam files again; each exam's right-eye line keeps the values of its own file
     ' (it got those of the file read next), so Evaluate patient plots the same trend as before. The grid's horizontal
     ' lines are bent more at each exam, and another patient's exam is read after them.
     <Fact>
@@ -211,7 +211,7 @@ Public Class EvaluationJobTests
         End Try
     End Sub
 
-    ' J14: the 3D view needs WPF, which Mono lacks. The menu item and the tree's "open" end in the program's
+    ' The 3D view needs WPF, which Mono lacks. The menu item and the tree's "open" end in the program's
     ' own error handling instead of an exception out of the click; "open" still loads the exam first.
     <Fact>
     Public Sub View3DFailsIntoTheProgramsErrorHandling()
@@ -239,7 +239,7 @@ Public Class EvaluationJobTests
         ProgramStart.KeepDialogs = False
     End Sub
 
-    ' J16: the reports list the patients from the tree; the list prints through frmPrintStart to the PDF
+    ' The reports list the patients from the tree; the list prints through frmPrintStart to the PDF
     ' printer. Not seen since the cutoff (a month back): the patient last seen 60 days ago, not today's.
     <Fact>
     Public Sub ReportsListPatientsAndPrint()
@@ -279,7 +279,7 @@ Public Class EvaluationJobTests
             If rep IsNot Nothing Then OnUi(Sub() rep.Close())
         End Try
     End Sub
-    ' J15: a level-2 tree entry opens the OCT viewer; with nothing stored for it the viewer asks for a file at
+    ' A level-2 tree entry opens the OCT viewer; with nothing stored for it the viewer asks for a file at
     ' once, keeps an encrypted copy beside the data, shows it and prints it; opened again it shows the stored copy.
     <Fact>
     Public Sub OctViewerAddsShowsAndPrintsAnImage()

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' J5-J8 through the started program: save (cmdSave), open (loadnCheckPatient), print (cmdPrint to the
+' Through the started program: save (cmdSave), open (loadnCheckPatient), print (cmdPrint to the
 ' CUPS PDF printer) and the JPEG export (its two menu items). Jobs behind the licence set AvailFunct(0) themselves.
 <Collection("Program")>
 Public Class ExamJobTests
@@ -67,7 +67,7 @@ Public Class ExamJobTests
              End Sub)
     End Sub
 
-    ' J6: the routine that cmdOpen, a tree node and the command line hand the file to (cmdOpen itself ends in
+    ' The routine that cmdOpen, a tree node and the command line hand the file to (cmdOpen itself ends in
     ' redrawControls, whose tree repaint does not settle under Mono yet).
     <Fact>
     Public Sub OpenedExamIsLoadedAndEnteredInTheTree()
@@ -124,7 +124,7 @@ Public Class ExamJobTests
         Assert.Equal(4, System.Text.RegularExpressions.Regex.Matches(content, "/Type\s*/Page\b").Count)
     End Sub
 
-    ' J8: the export item's Save dialog answered as a user does: the path typed into its name box, then Save.
+    ' The export item's Save dialog answered as a user does: the path typed into its name box, then Save.
     ' Returns the JPEGs written into the folder, each checked to be a picture of the grid's size with lines on it (more than one colour along its diagonal).
     Private Shared Function Export(item As ToolStripMenuItem, name As String) As String()
         Dim frm = ProgramStart.Window()

@@ -4,7 +4,7 @@ Imports System.Runtime.Serialization
 
 Public Class Form1LayoutTests
 
-    ' Speichern has no handler of its own: it must run the save handler of cmdSave (J5).
+    ' Speichern has no handler of its own: it must run the save handler of cmdSave.
     <Fact>
     Public Sub SpeichernMenuRunsTheSaveHandler()
         ' Form1's constructor is the whole start-up, so the form is taken without it; the

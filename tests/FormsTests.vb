@@ -2,7 +2,7 @@ Imports System.Reflection
 
 Public Class FormsTests
 
-    ' J19: the mail body is the plain text of the notepad's RTF.
+    ' The mail body is the plain text of the notepad's RTF.
     <Fact>
     Public Sub Rtf2Html_plain_strips_markup()
         Dim r As New RTF2HTML
@@ -14,7 +14,7 @@ Public Class FormsTests
         Assert.Equal("", r.plain)
     End Sub
 
-    ' J12: the patient history written by saveRTBHistory opens decrypted in the notepad, and what
+    ' The patient history written by saveRTBHistory opens decrypted in the notepad, and what
     ' the notepad saves is read back by loadRTBHistory.
     <Fact>
     Public Sub Notepad_history_roundtrip_encrypted()
@@ -71,7 +71,7 @@ Public Class FormsTests
         Assert.Equal("", frmNotepad.NotepadRTFReturn)
     End Sub
 
-    ' J19: a mail template saved in the notepad is found again through [System] TemplateMailCom.
+    ' A mail template saved in the notepad is found again through [System] TemplateMailCom.
     <Fact>
     Public Sub Notepad_mail_template_is_saved_and_registered()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "npt_" & Guid.NewGuid.ToString("N")) & Path.DirectorySeparatorChar
@@ -96,7 +96,7 @@ Public Class FormsTests
         End Try
     End Sub
 
-    ' J1 and every dialog: all images, icons and strings of My.Resources and the form resources
+    ' The start and every dialog: all images, icons and strings of My.Resources and the form resources
     ' that the designers load are there.
     <Fact>
     Public Sub Resources_all_load()

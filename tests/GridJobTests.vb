@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' J3 and J4 through the started program: the mouse on PicB1 (its handlers run as Windows Forms raises the
+' Through the started program: the mouse on PicB1 (its handlers run as Windows Forms raises the
 ' events), cmdNull, the eye buttons, the EyeSwap and CopyValues menus, and the result line lblValues.
 <Collection("Program")>
 Public Class GridJobTests
@@ -38,7 +38,7 @@ Public Class GridJobTests
         setnotChangeable(wasLocked, frm)
     End Sub
 
-    ' J3: the wheel and a click bend the line segment under the pointer (the wheel reaches PicB1 itself,
+    ' The wheel and a click bend the line segment under the pointer (the wheel reaches PicB1 itself,
     ' as on a current system); cmdNull straightens it; a freehand loop becomes a metamorphopsia ellipse.
     <Fact>
     Public Sub MouseMarksAndBendsTheGridAndResetStraightensIt()
@@ -92,7 +92,7 @@ Public Class GridJobTests
              End Sub)
     End Sub
 
-    ' J4: the result line follows [System] CalcMethod (values behind the licence); the
+    ' The result line follows [System] CalcMethod (values behind the licence); the
     ' eye buttons keep each eye's grid, EyeSwap exchanges them, CopyValues puts a tree entry's values on
     ' the clipboard.
     <Fact>
@@ -143,7 +143,7 @@ Public Class GridJobTests
              End Sub)
     End Sub
 
-    ' J3: the right button on the grid opens its context menu, whose items are named in words (one showed its
+    ' The right button on the grid opens its context menu, whose items are named in words (one showed its
     ' internal name, MoveScotMark).
     <Fact>
     Public Sub GridContextMenuNamesItsItemsInWords()
@@ -165,7 +165,7 @@ Public Class GridJobTests
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, {New KeyEventArgs(k)})
     End Sub
 
-    ' J3: Ctrl+A marks the whole field, the trackbar (shown on touch screens) turns that ellipse, Delete
+    ' Ctrl+A marks the whole field, the trackbar (shown on touch screens) turns that ellipse, Delete
     ' removes it, PageDown bends the line under the pointer; inverted colours follow the eye; the click
     ' sensitivity set in frmQuickProp (Tools menu) is the value the click code reads and the key the start reads.
     <Fact>

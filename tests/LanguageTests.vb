@@ -4,7 +4,7 @@ Public Class LanguageTests
         Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
     End Function
 
-    ' J1/J20: the shipped Languages.xml, read by GetLanguage as Form1.New does (LanguagesPath =
+    ' The shipped Languages.xml, read by GetLanguage as Form1.New does (LanguagesPath =
     ' App_Path), gives the captions and tool tips Form1_SetLanguage sets, and the settings list.
     <Fact>
     Public Sub GetLanguageLoadsTheShippedTexts()
@@ -26,7 +26,7 @@ Public Class LanguageTests
         Assert.Equal("", AvailLanguages(2))
     End Sub
 
-    ' J21/J20: the setup wizard's list names English (with one spare slot for its shift), sets the
+    ' The setup wizard's list names English (with one spare slot for its shift), sets the
     ' stored language, and the settings dialog finds the file of that language (Languages<help_ext>.xml).
     <Fact>
     Public Sub AvailLanguagesListEnglish()
@@ -45,7 +45,7 @@ Public Class LanguageTests
         Assert.False(getFontDirection(LanguagesPath & "Languages.xml", "automatic"))
     End Sub
 
-    ' J1/J20: the data files lie in the data folder, the auto-login file on this machine.
+    ' The data files lie in the data folder, the auto-login file on this machine.
     <Fact>
     Public Sub SetFilesNFolderDerivesThePaths()
         MyDocFolder = "/data/LANLETRA-Dateien\"
@@ -75,7 +75,7 @@ Public Class LanguageTests
         Assert.Equal(4 + 15, RSAAttached(File.ReadAllBytes(o)))
     End Sub
 
-    ' J20/J3: what the settings dialog and the calibration store is what ReadIniValues reads.
+    ' What the settings dialog and the calibration store is what ReadIniValues reads.
     <Fact>
     Public Sub SettingsAreReadWhereTheyAreWritten()
         localinifile = TempIni()

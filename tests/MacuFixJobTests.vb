@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' J25, J26 and J28 through the started program: the MacuFix tab with its standard cards, the test run
+' Through the started program: the MacuFix tab with its standard cards, the test run
 ' (btnStart, its timers, the answer buttons), the .ak1 saved and loaded back; the viewing distance shown
 ' while cbWatchDistance watches the sensor stand-in; the webcam menu item the code keeps disabled.
 <Collection("Program")>
@@ -15,7 +15,7 @@ Public Class MacuFixJobTests
         Return GetSubFiles(folder, muster, 0, True, False).ToList()
     End Function
 
-    ' J25: Standard card makes the card set, the MacuFix tab shows the run's controls; btnStart starts a
+    ' Standard card makes the card set, the MacuFix tab shows the run's controls; btnStart starts a
     ' run, a right answer, a card left to the interval timer and a wrong answer are recorded, btnStart
     ' ends it and saves the .ak1, which loads back with the same answers.
     <Fact>
@@ -86,7 +86,7 @@ Public Class MacuFixJobTests
              End Sub)
     End Sub
 
-    ' J26: with the sensor allowed in the settings, the View menu's distance item checks cbWatchDistance;
+    ' With the sensor allowed in the settings, the View menu's distance item checks cbWatchDistance;
     ' each TimerReadDist tick shows the reading against the distance the grid needs (calcDistance): the
     ' bar at half for the right distance, the status text and the colour of the values.
     <Fact>
@@ -126,7 +126,7 @@ Public Class MacuFixJobTests
              End Sub)
     End Sub
 
-    ' J28: the webcam item stays disabled; its handler opens the (empty) Eyetracking window without a fault.
+    ' The webcam item stays disabled; its handler opens the (empty) Eyetracking window without a fault.
     <Fact>
     Public Sub WebcamItemStaysDisabledAndItsWindowOpens()
         Dim frm = ProgramStart.Window()

@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports System.Threading
 
-' J9-J11 and J22 through the started program: patient master data (StammPat from the menu), finding a
+' Through the started program: patient master data (StammPat from the menu), finding a
 ' patient (the encrypted name cache and the search box), the patient tree (rebuild and hiding an exam)
 ' and the backup. Jobs behind the licence set AvailFunct(0) themselves and put it back.
 <Collection("Program")>
@@ -28,7 +28,7 @@ Public Class PatientsJobTests
         chgCmbPatname(frm, "")
     End Sub
 
-    ' J9: File > New patient opens the patient file; a new record typed in after "New" is saved with a
+    ' File > New patient opens the patient file; a new record typed in after "New" is saved with a
     ' number when the window closes, and opening the file again shows it.
     <Fact>
     Public Sub NewPatientFromTheMenuIsSavedWithANumber()
@@ -56,7 +56,7 @@ Public Class PatientsJobTests
                                End Sub)
     End Sub
 
-    ' J9 with no patient selected: File > New patient opens an empty record even when the patient file last
+    ' With no patient selected: File > New patient opens an empty record even when the patient file last
     ' showed another patient, so the name typed in becomes a new patient and the other one keeps its data.
     <Fact>
     Public Sub NewPatientWithoutSelectionLeavesTheLastShownPatient()
@@ -87,7 +87,7 @@ Public Class PatientsJobTests
         Assert.NotEqual(a.KdNr, GetMasterData("", "Neu", "Nina").KdNr)
     End Sub
 
-    ' J10: the name cache written by GetAllPatientenNamen (on its thread) is encrypted, fills the
+    ' The name cache written by GetAllPatientenNamen (on its thread) is encrypted, fills the
     ' search list, and Enter in the search box or a name picked from its list selects the patient in the tree.
     <Fact>
     Public Sub NameCacheIsEncryptedAndTheSearchBoxFindsThePatient()
@@ -136,7 +136,7 @@ Public Class PatientsJobTests
              End Sub)
     End Sub
 
-    ' J11: View > Refresh rebuilds the tree from the exam files (each exam node tagged with its file name
+    ' View > Refresh rebuilds the tree from the exam files (each exam node tagged with its file name
     ' relative to the data folder, as the openers join it: MyDocFolder & Tag); an exam hidden from the
     ' menu leaves the tree at once (the tree lock reloads the tree first) and stays out after a rebuild.
     <Fact>
@@ -179,7 +179,7 @@ Public Class PatientsJobTests
         Thread.Sleep(500)
     End Sub
 
-    ' J11: Ctrl+click on the right eye's line of one exam and the left eye's line of another fills the flicker
+    ' Ctrl+click on the right eye's line of one exam and the left eye's line of another fills the flicker
     ' list; Flicker switches the mode on, PageDown opens each exam with its eye in turn, and Flicker again
     ' ends the mode and takes the marks out of the tree.
     <Fact>
@@ -232,7 +232,7 @@ Public Class PatientsJobTests
         End Try
     End Sub
 
-    ' J22: File > Backup writes the data archive into the folder chosen in the dialog and notes the
+    ' File > Backup writes the data archive into the folder chosen in the dialog and notes the
     ' folder and the date for the next automatic backup and the reminder; File > Restore brings back from it
     ' a file deleted since.
     <Fact>
@@ -281,7 +281,7 @@ Public Class PatientsJobTests
         Assert.True(File.Exists(marker))
     End Sub
 
-    ' J5/J9/J10: a patient of the master data chosen in the search box (name and Enter) is the patient of a
+    ' A patient of the master data chosen in the search box (name and Enter) is the patient of a
     ' new exam, which frees the grid the start leaves locked; his exam is saved under his name when the
     ' next patient is chosen (autosave). Two exams for two new patients land in two files under their
     ' names, each in the tree under its patient, and no record under the combo's hint appears.
@@ -320,7 +320,7 @@ Public Class PatientsJobTests
         End Try
     End Sub
 
-    ' J9: in the patient file opened from Master data > Patient file, an edit of only the phone or only the
+    ' In the patient file opened from Master data > Patient file, an edit of only the phone or only the
     ' mobile number is written by Save, a changed street takes the old one's place in the tree, one of only the history by switching to another patient; New starts
     ' with an empty history.
     <Fact>
@@ -359,7 +359,7 @@ Public Class PatientsJobTests
                                End Sub)
     End Sub
 
-    ' J9 window sizes: the patient file opens the first time at a size that shows its buttons below the group
+    ' Window sizes: the patient file opens the first time at a size that shows its buttons below the group
     ' boxes, and opens again where and as large as it was closed. The main window's place and width, set by
     ' the start's sizing (calcMainFormSize) from the stored value, are what its close (answered No) stores.
     <Fact>

@@ -36,7 +36,7 @@ Public Class StartJobTests
         End SyncLock
     End Function
 
-    ' J2: Tools > PutSerial (open while unlicensed) shows the licence dialog with the machine code; a
+    ' Tools > PutSerial (open while unlicensed) shows the licence dialog with the machine code; a
     ' voucher typed in goes to the licence server, which refuses it: the refusal is shown and the
     ' program stays unlicensed.
     <Fact>
@@ -55,7 +55,7 @@ Public Class StartJobTests
         Assert.Contains(DialogsSince(n), Function(d) d.EndsWith(": " & St(39)))
     End Sub
 
-    ' J2: with the machine code in the dialog, its button orders a key by mail: the mail program gets
+    ' With the machine code in the dialog, its button orders a key by mail: the mail program gets
     ' a mail to the vendor whose text (the vendor's invoice template) carries the machine code.
     <Fact>
     Public Sub LicenceDialogOrdersAKeyByMailWithTheMachineCode()
@@ -70,7 +70,7 @@ Public Class StartJobTests
         Assert.False(AvailFunct(0))
     End Sub
 
-    ' J21: Tools > Setup wizard opens the wizard on its second page, which brings up the settings
+    ' Tools > Setup wizard opens the wizard on its second page, which brings up the settings
     ' dialog on its tab for that page.
     <Fact>
     Public Sub SetupWizardMenuOpensTheWizardWithItsSettingsPage()
@@ -87,7 +87,7 @@ Public Class StartJobTests
         Assert.False(OnUi(Function() Application.OpenForms.OfType(Of frmSetup)().Any()))
     End Sub
 
-    ' J21: Tools > Change password with the old password and the new one typed twice: the vault is
+    ' Tools > Change password with the old password and the new one typed twice: the vault is
     ' encrypted anew with the new password and still holds the data key, and the registry keeps the
     ' new password's hash.
     <Fact>
@@ -118,7 +118,7 @@ Public Class StartJobTests
         End Try
     End Sub
 
-    ' J20: File > Settings with a new data folder typed in and English chosen instead of the automatic
+    ' File > Settings with a new data folder typed in and English chosen instead of the automatic
     ' language; OK and Yes to the language question: the data files move there (the local ini stays
     ' and keeps DocFolder for the next start), the program works from it, English is stored and the
     ' main window's captions are set anew.
@@ -169,7 +169,7 @@ Public Class StartJobTests
         End Try
     End Sub
 
-    ' J24: Help > Help on the Internet > FAQ opens the vendor's FAQ page in the browser.
+    ' Help > Help on the Internet > FAQ opens the vendor's FAQ page in the browser.
     <Fact>
     Public Sub FaqMenuOpensTheFaqPageInTheBrowser()
         Dim frm = ProgramStart.Window()
@@ -177,7 +177,7 @@ Public Class StartJobTests
         Assert.Equal(FAQsystemURL, opened)
     End Sub
 
-    ' J24: Help > About shows the splash window with its version and an OK button that closes it;
+    ' Help > About shows the splash window with its version and an OK button that closes it;
     ' the context help of the eye label shows its help text in the help window.
     <Fact>
     Public Sub AboutShowsTheSplashWithOkAndHelpTextsOpenTheHelpWindow()
@@ -202,7 +202,7 @@ Public Class StartJobTests
         Assert.False(kontextHilfe)
     End Sub
 
-    ' J24: a licensed start leaves the splash hidden but open (shown with the main window as owner, hidden for
+    ' A licensed start leaves the splash hidden but open (shown with the main window as owner, hidden for
     ' the first password); Help > About then opens usable: OK closes it and the main window is enabled again.
     <Fact>
     Public Sub AboutAfterTheLicensedStartClosesWithOk()
@@ -217,7 +217,7 @@ Public Class StartJobTests
         Assert.True(OnUi(Function() frm.Enabled))
     End Sub
 
-    ' J11: View > Hide hides the patient tree; a double click on the window shows it again.
+    ' View > Hide hides the patient tree; a double click on the window shows it again.
     <Fact>
     Public Sub HideMenuHidesTheTreeAndADoubleClickShowsIt()
         Dim frm = ProgramStart.Window()
@@ -229,7 +229,7 @@ Public Class StartJobTests
              End Sub)
     End Sub
 
-    ' J27: File > Exit asks first, and cancelling keeps the program open. Unlicensed nothing can be
+    ' File > Exit asks first, and cancelling keeps the program open. Unlicensed nothing can be
     ' saved, so the exam's changes are dropped without a save prompt; licensed with autosave off
     ' (autosave saves without asking), the save prompt comes and its Cancel neither saves nor closes.
     <Fact>
@@ -261,7 +261,7 @@ Public Class StartJobTests
         End Try
     End Sub
 
-    ' J27: File > Exit, answered Yes, runs the clean-up at close: it stops the timers, marks this station offline in
+    ' File > Exit, answered Yes, runs the clean-up at close: it stops the timers, marks this station offline in
     ' the chat list, takes it out of the network hosts, stores the program mode and releases in Net.ini the two exams
     ' opened from the tree (node, then File > Open). With a report window open, the question names it and asks
     ' to close, not to save. The test cancels the close after the program's own handler and afterwards puts the

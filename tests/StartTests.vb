@@ -1,6 +1,6 @@
 <Collection("Program")>
 Public Class StartTests
-    ' J1: the program starts unlicensed: the licence dialog is shown, the key server refuses, and the main
+    ' The program starts unlicensed: the licence dialog is shown, the key server refuses, and the main
     ' window comes up with its texts, the three program-mode tabs and a new data folder with its ini file.
     <Fact>
     Public Sub StartsUnlicensedWithDataFolderTextsAndTabs()
@@ -17,7 +17,7 @@ Public Class StartTests
              End Sub)
     End Sub
 
-    ' J1: an exam given on the command line is what the window shows when the start has ended. The program
+    ' An exam given on the command line is what the window shows when the start has ended. The program
     ' is started as its users start it, with the path of an exam saved here; the licence dialog is closed
     ' as a user closes it.
     <Fact>

@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 
 Public Class SystemHelpersTests
 
-    ' J1/J21: the password hash kept in the registry (REG_BINARY) reads back as it was written,
+    ' The password hash kept in the registry (REG_BINARY) reads back as it was written,
     ' also through the action number 3 that ChangePwd passes; a missing value reads as "".
     <Fact>
     Public Sub PasswordHashRoundTripsThroughTheRegistry()
@@ -20,7 +20,7 @@ Public Class SystemHelpersTests
         End Try
     End Sub
 
-    ' J7/J14: a key pressed and let go before the query counts once (the Ctrl+P guard of the
+    ' A key pressed and let go before the query counts once (the Ctrl+P guard of the
     ' print, the old Escape cleared before the 3D view); ClearKeyBuffer forgets it.
     <Fact>
     Public Sub KeyPressedSinceLastQueryCountsOnce()
@@ -37,7 +37,7 @@ Public Class SystemHelpersTests
         Assert.False(GetAsyncKeyState_(Keys.P))
     End Sub
 
-    ' J3/J26: the viewing distance is given in cm, and in inches where the country uses them.
+    ' The viewing distance is given in cm, and in inches where the country uses them.
     <Fact>
     Public Sub ViewingDistanceInTheCountrysUnit()
         Dim saved As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
