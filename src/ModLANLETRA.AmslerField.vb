@@ -470,7 +470,7 @@ Partial Module ModLANLETRA
 
     ''' <summary>
     ''' Sets field idx of currentPatValues (anhaengen appends instead). "%INIT%" stands for the
-    ''' zero result, the same text ModLANLETRA.5 writes for an eye without values.
+    ''' zero result, the same text ModLANLETRA.TreeAdd writes for an eye without values.
     ''' </summary>
     Public Sub chgCurrentPatValues(ByVal idx As Integer, ByVal wert As String, Optional ByVal anhaengen As Boolean = False)
         Try
