@@ -51,7 +51,7 @@ Public Class LanguageTests
         MyDocFolder = "/data/LANLETRA-Dateien\"
         MyDocFolderLocal = "/home/u/LANLETRA-Dateien\"
         setFilesNFolder()
-        ' Properties.3 looks for the vault of a new data folder as <folder>Tresor.aes.
+        ' Properties.Save looks for the vault of a new data folder as <folder>Tresor.aes.
         Assert.Equal(MyDocFolder & "Tresor.aes", MyAESTresor)
         Assert.Equal(MyDocFolder & "Net.ini", NETini)
         Assert.Equal(MyDocFolder & "OCT.ini", OCTini)
