@@ -39,6 +39,17 @@ Public Class EvaluationJobTests
         Handler(frm, "TreeView1_MouseUp", frm.TreeView1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
     End Sub
 
+    ' Saves the patient's exams, selects the patient and opens the trend graph from the context menu's "evaluate".
+    Private Shared Function EvaluatePatient(frm As Form1, patient As String, ParamArray daysAgo() As Integer) As Grafik
+        Return OnUi(Function()
+                        SelectNode(frm, SaveExams(frm, patient, daysAgo))
+                        Dim tooFew As Windows.Forms.Timer = AnswerDialog("frmDialog", Sub(f) f.Close())
+                        frm.PatientenAuswertenToolStripMenuItem.PerformClick()
+                        tooFew.Stop()
+                        Return Application.OpenForms.OfType(Of Grafik)().FirstOrDefault()
+                    End Function)
+    End Function
+
     ' Answers the next modal dialog of the given type through the given action, on the UI thread.
     Private Shared Function AnswerDialog(typeName As String, answer As Action(Of Form)) As Windows.Forms.Timer
         Dim t As New Windows.Forms.Timer With {.Interval = 300}
@@ -103,14 +114,7 @@ Public Class EvaluationJobTests
         Dim before As Date = Date.UtcNow.AddSeconds(-1)
         Dim g As Grafik = Nothing
         Try
-            g = OnUi(Function()
-                         Dim pat As TreeNode = SaveExams(frm, "Trend, Tina", 90, 60, 30)
-                         SelectNode(frm, pat)
-                         Dim tooFew As Windows.Forms.Timer = AnswerDialog("frmDialog", Sub(f) f.Close())
-                         frm.PatientenAuswertenToolStripMenuItem.PerformClick()
-                         tooFew.Stop()
-                         Return Application.OpenForms.OfType(Of Grafik)().FirstOrDefault()
-                     End Function)
+            g = EvaluatePatient(frm, "Trend, Tina", 90, 60, 30)
             Assert.NotNull(g)
             Assert.Equal(3, g.xDatum.Length)
             Assert.Equal(3, g.RAMeta.Length)
@@ -141,13 +145,7 @@ Public Class EvaluationJobTests
         Dim frm = ProgramStart.Window()
         Dim g As Grafik = Nothing
         Try
-            g = OnUi(Function()
-                         SelectNode(frm, SaveExams(frm, "Jahre, Jana", 2000, 30))
-                         Dim tooFew As Windows.Forms.Timer = AnswerDialog("frmDialog", Sub(f) f.Close())
-                         frm.PatientenAuswertenToolStripMenuItem.PerformClick()
-                         tooFew.Stop()
-                         Return Application.OpenForms.OfType(Of Grafik)().FirstOrDefault()
-                     End Function)
+            g = EvaluatePatient(frm, "Jahre, Jana", 2000, 30)
             Assert.NotNull(g)
             Dim shot As Bitmap = OnUi(Function()
                                           g.PB1.Refresh()
