@@ -589,15 +589,6 @@ Partial Module ModLANLETRA
         Return sb.ToString
     End Function
 
-    ''' <summary>
-    ''' Value of the idx-th field of a structure (GetFields order), Nothing outside the range.
-    ''' </summary>
-    Public Function getValueFromStruct(ByVal struktur As Object, ByVal idx As Integer) As Object
-        Dim f() As Reflection.FieldInfo = struktur.GetType().GetFields()
-        If idx < 0 Or idx > UBound(f) Then Return Nothing
-        Return f(idx).GetValue(struktur)
-    End Function
-
 #End Region
 
 #Region "MacuFix"

@@ -400,8 +400,8 @@ Public Class StammPat
     End Sub
     Private Function addTreeviewAdr(ByVal sdt As StammPatDataStrk, ByVal refreshTV As Boolean, ByVal sortTV As Boolean,
                                     Optional ByVal andSelect As Boolean = False) As Boolean
-        Dim newNode As TreeNode = Nothing, znode As TreeNode = Nothing, retval As Boolean = True, ii As Integer = 0, ppp As Integer = 0
-        Dim cnode As Integer = 0, sortchild As Boolean = False
+        Dim newNode As TreeNode = Nothing, znode As TreeNode = Nothing, retval As Boolean = True, ii As Integer = 0
+        Dim sortchild As Boolean = False
         If IsNothing(sdt.KdNr) Then Return False
         If sdt.deleted Then Return False
         Try
@@ -434,18 +434,9 @@ Public Class StammPat
                 Else
                     newNode = TreeView1.Nodes(ii - 1)
                     newNode.Text = getName(sdt.NachName, sdt.Vorname)
-                    cnode = newNode.Nodes.Count
-                    ' Counts down because children are removed inside the loop. All children are
-                    ' removed here and added again below, so updating a record does not keep old
-                    ' values or duplicate its lines.
-                    For ppp = cnode To 1 Step -1
-                        znode = newNode.Nodes(ppp - 1)
-                        znode.Remove()
-                        Dim nString As String = ""
-                        For ppp2 = 0 To sdt.GetType().GetFields().Count
-                            If cvtNothingStr(getValueFromStruct(sdt, ppp2)) = znode.Text.ToString Then znode.Remove()
-                        Next
-                    Next
+                    ' All children are removed here and added again below, so updating a record does
+                    ' not keep old values or duplicate its lines.
+                    newNode.Nodes.Clear()
                 End If
 
                 ' Each child's key names the field it shows. DragDrop passes these keys to
@@ -1003,29 +994,9 @@ L0:
                     rmvMasterData(rcvdnode.KdNr)
                     rmvMasterDataKdNrRef(rcvdnode.KdNr)
 
-                    Dim ldchild As Boolean = False
-                    For jj = 0 To dragNode.Nodes.Count - 1
-                        ' The number line is the child with image 1, as addTreeviewAdr adds it.
-                        If dragNode.Nodes(jj).ImageIndex = 1 Then ldchild = True
-                        If ldchild Then Exit For
-                    Next
-                    If Not ldchild Then
-                        dragNode.Remove()
-                        dropNode.EnsureVisible()
-                        tvw.SelectedNode = dropNode
-                    Else
-                        dragNode.Nodes(jj).Remove()
-                        If dragNode.Nodes.Count > 0 Then
-                            If dragNode.Nodes(0).ImageIndex = 1 Then
-                                dragNode.Tag = dragNode.Nodes(0).Text
-                                dragNode.EnsureVisible()
-                                tvw.SelectedNode = dragNode
-                            End If
-                            dragNode.Remove()
-                        Else
-                            dragNode.Remove()
-                        End If
-                    End If
+                    ' The dragged customer is marked deleted above, so its node goes, with or without
+                    ' its number line.
+                    dragNode.Remove()
                     dropNode.EnsureVisible()
                     tvw.SelectedNode = dropNode
                     Application.DoEvents()

@@ -224,7 +224,6 @@ Public Class AmslerTests
         Assert.Equal("Muster", s.NachName) : Assert.Equal("Eva", s.Vorname)
         Assert.Equal("Muster, Eva", formatNameText("muster ,  eva", 3))
         Assert.Equal("Mu****, Ev*", MaskAText("Muster, Eva", 2, -1, "*"))
-        Assert.Null(getValueFromStruct(initStammPatData(), initStammPatData().GetType().GetFields().Count))
     End Sub
 
 End Class
