@@ -9,9 +9,6 @@ Public Class frmParameter
         InitializeComponent()
         Me.Opacity = WinOpacity ' set the form opacity
 
-        Dim i As Integer
-        Dim oPaperSize As System.Drawing.Printing.PaperSize
-
         Try
             ' === set RightToLeft for labeling/Controls ====
             r2lControls(Me)
@@ -29,15 +26,7 @@ Public Class frmParameter
             End If
             End With
             ' paper directly from the printer
-            i = 0
-            ' Sizes come from PrintDocument1's own settings, which follow the printer picked in
-            ' cboPrinters and are reloaded when another printer is picked.
-            cboPageSizes.Items.Clear()
-            For i = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
-                oPaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
-                ' you can also add/modify/delete from the created array of paper sizes 
-                cboPageSizes.Items.Add(oPaperSize.PaperName & " (" & oPaperSize.Height & " x " & oPaperSize.Width & ")")
-            Next
+            fillPageSizes()
 
         Catch ex As Exception
             WriteLog("frmParameter.New: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
@@ -61,12 +50,24 @@ Public Class frmParameter
         If cboPrinters.SelectedItem Is Nothing Then Return
         Try
             PrintDocument1.PrinterSettings.PrinterName = cboPrinters.SelectedItem.ToString
-            cboPageSizes.Items.Clear()
-            For Each oPaperSize As System.Drawing.Printing.PaperSize In PrintDocument1.PrinterSettings.PaperSizes
-                cboPageSizes.Items.Add(oPaperSize.PaperName & " (" & oPaperSize.Height & " x " & oPaperSize.Width & ")")
-            Next
+            fillPageSizes()
         Catch ex As Exception
             WriteLog("frmParameter.cboPrinters_SelectedIndexChanged: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Sizes come from PrintDocument1's own settings, which follow the printer picked in
+    ''' cboPrinters and are reloaded when another printer is picked.
+    ''' </summary>
+    Private Sub fillPageSizes()
+        Dim i As Integer
+        Dim oPaperSize As System.Drawing.Printing.PaperSize
+        cboPageSizes.Items.Clear()
+        For i = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
+            oPaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
+            ' you can also add/modify/delete from the created array of paper sizes 
+            cboPageSizes.Items.Add(oPaperSize.PaperName & " (" & oPaperSize.Height & " x " & oPaperSize.Width & ")")
+        Next
     End Sub
 End Class
