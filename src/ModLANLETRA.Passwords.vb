@@ -75,10 +75,11 @@ Partial Module ModLANLETRA
                                 End If
                                 Dim s As String = getCurrentPatValues(1)
                                 nn = 0
-                                If s.Length > 0 Then
+                                If s.Length > 0 And frm.TreeView1.Nodes(NodeIndex).Nodes(SubNodeIndex).Nodes.Count > 0 Then
                                     ' The scan stops at the last child index so Nodes(nn) stays in
-                                    ' range. With no children, Nodes(0) raises an error, which the
-                                    ' handler logs before resuming.
+                                    ' range. A node without children is skipped: Nodes(0) would
+                                    ' raise an error in the While condition, and Resume Next would
+                                    ' loop through it for ever.
                                     While Left_(frm.TreeView1.Nodes(NodeIndex).Nodes(SubNodeIndex).Nodes(nn).Text, 2) <> St(46) And nn < (frm.TreeView1.Nodes(NodeIndex).Nodes(SubNodeIndex).Nodes.Count - 1)
                                         nn += +1
                                     End While
