@@ -94,7 +94,7 @@ Partial Module ModLANLETRA
 
                                 s = getCurrentPatValues(0)
                                 nn = 0
-                                If s.Length > 0 Then
+                                If s.Length > 0 And frm.TreeView1.Nodes(NodeIndex).Nodes(SubNodeIndex).Nodes.Count > 0 Then
                                     While Left_(frm.TreeView1.Nodes(NodeIndex).Nodes(SubNodeIndex).Nodes(nn).Text, 2) <> St(47) And nn < (frm.TreeView1.Nodes(NodeIndex).Nodes(SubNodeIndex).Nodes.Count - 1)
                                         nn += +1
                                     End While
@@ -188,6 +188,8 @@ ErrorHandler:
                                     ' mismatch leaves the result at -1.
                                     If aesKey.SequenceEqual(TextString2ByteArray(DecryptAES(GetFileBinary(MyAESTresor), TextString2ByteArray(typedinPwd2, CodePages.UTF8), 256), CodePages.UTF8)) Then
                                         ChangePwd = 0
+                                        ' The copy under the old password would still open the key.
+                                        Kill_(tmpPwdFile, 3, True)
                                     End If
                                 End If
                             End If

@@ -88,8 +88,8 @@ Public Class StartJobTests
     End Sub
 
     ' Tools > Change password with the old password and the new one typed twice: the vault is
-    ' encrypted anew with the new password and still holds the data key, and the registry keeps the
-    ' new password's hash.
+    ' encrypted anew with the new password and still holds the data key, the registry keeps the
+    ' new password's hash, and no copy of the vault under the old password is left.
     <Fact>
     Public Sub ChangePasswordEncryptsTheVaultWithTheNewPassword()
         Dim frm = ProgramStart.Window()
@@ -111,6 +111,7 @@ Public Class StartJobTests
                                    End Sub)
             Assert.Equal("datenschluessel", clsCrypto.DecryptAES(GetFileBinary(MyAESTresor), TextString2ByteArray("neu", CodePages.UTF8), 256))
             Assert.Equal(hashOf("neu"), wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Lesen, ""))
+            Assert.False(FileEx(tmpPwdFile, False))
         Finally
             File.Delete(MyAESTresor)
             MyAESTresor = oldTresor : aesKey = oldKey
