@@ -266,13 +266,12 @@ ender:
             If FiNa.Length = 0 Then
                 iniret2 = GetTextFile(TreeViewLockFile)
                 If iniret2.Length = 0 Then Return False
-                ' Ownership is judged by UserDomainName alone; the lock file holds only that name,
-                ' so any session reporting the same domain name counts as the owner.
-                If iniret2 = System.Environment.UserDomainName.ToString Then Return True
+                ' The lock file holds domain and user of the session that wrote it.
+                If iniret2 = CurrentUserAndHost Then Return True
                 Return False
             End If
             ret = clsNetwork.GetFileOwner(FiNa)
-            If ret = System.Environment.UserDomainName.ToString Then Return True
+            If ret = CurrentUserAndHost Then Return True
             Return False
         Catch ex As Exception
             WriteLog("ModLANLETRA.lockNettreeviewIsMe: " & ex.StackTrace & vbNewLine & ex.Message, logmode)
@@ -313,7 +312,7 @@ ender:
                 End If
             End While
 90:         TreeviewLoad(tv, TreeViewBackupFile, aesKey, il, app4eyesFont, app4eyesFont.Height * 1.25)
-100:        PutTextFile(TreeViewLockFile, System.Environment.UserDomainName.ToString)
+100:        PutTextFile(TreeViewLockFile, CurrentUserAndHost)
 110:        GetTViewData(Nothing, Nothing)
             Return True
         Catch ex As Exception

@@ -138,7 +138,8 @@ Public Class PatientsJobTests
 
     ' View > Refresh rebuilds the tree from the exam files (each exam node tagged with its file name
     ' relative to the data folder, as the openers join it: MyDocFolder & Tag); an exam hidden from the
-    ' menu leaves the tree at once (the tree lock reloads the tree first) and stays out after a rebuild.
+    ' menu leaves the tree at once (the tree lock reloads the tree first) and stays out after a rebuild;
+    ' while another user of the domain holds the tree lock, Refresh leaves the tree and his lock alone.
     <Fact>
     Public Sub TreeRebuildsFromTheExamFilesAndHidesAnExam()
         Dim frm = ProgramStart.Window()
@@ -166,6 +167,16 @@ Public Class PatientsJobTests
                      frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
                      Assert.DoesNotContain(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Berta")
                      Assert.Contains(frm.TreeView1.Nodes.Cast(Of TreeNode), Function(n) n.Text = "Baumann, Bruno")
+
+                     ' Another user of this domain takes the tree lock at his station.
+                     Dim thisUser As String = CurrentUserAndHost
+                     CurrentUserAndHost = Environment.UserDomainName & "\anderer"
+                     lockNetTreeview(frm.TreeView1, frm.ImageList1, 20)
+                     CurrentUserAndHost = thisUser
+                     frm.ListeNeuAufbauenToolStripMenuItem.PerformClick()
+                     Assert.Equal(Environment.UserDomainName & "\anderer", GetTextFile(TreeViewLockFile))
+                     Kill_(TreeViewLockFile)
+                     dontunlockTVlock = False
                  End Sub)
         Finally
             OnUi(Sub() Reset(frm))
