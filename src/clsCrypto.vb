@@ -33,7 +33,7 @@ Public Class clsCrypto
     '
     Private Shared Blocksize As Int32 = 1024 * 16 * 4  ' best kept a multiple of the AES block size
 
-    Public Shared CryptDeli As String = "=|="   ' separator between the AES blocks, not part of the base64 alphabet
+    Public Shared CryptDeli As String = "=|="   ' separator between the AES blocks, whose raw bytes can hold it too
     Public Shared RSAKeyLength As Int32 = 2048
     Public Enum HashLen
         b256 = 256
@@ -575,7 +575,9 @@ Public Class clsCrypto
                 While cnt < bytes
                     cnt2 = 0
                     While cnt2 + cnt < bytes - Len(CryptDeli) + 1
-                        If bigDecBin(cnt + cnt2) = Asc(Mid(CryptDeli, 1, 1)) And bigDecBin(cnt + cnt2 + 1) = Asc(Mid(CryptDeli, 2, 1)) And bigDecBin(cnt + cnt2 + 2) = Asc(Mid(CryptDeli, 3, 1)) Then
+                        ' An AES block is a whole number of 16-byte blocks, so the separator's bytes inside
+                        ' one (any byte value can occur there) don't end it.
+                        If bigDecBin(cnt + cnt2) = Asc(Mid(CryptDeli, 1, 1)) And bigDecBin(cnt + cnt2 + 1) = Asc(Mid(CryptDeli, 2, 1)) And bigDecBin(cnt + cnt2 + 2) = Asc(Mid(CryptDeli, 3, 1)) And cnt2 Mod 16 = 0 Then
                             Exit While
                         End If
                         cnt2 += 1
