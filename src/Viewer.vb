@@ -58,6 +58,7 @@ Public Class Viewer
             ' the working copy here before FormClosed deletes it; the pauses give them time to let
             ' go.
             Me.WebBrowser1.Navigate("")
+            If Me.PB1.Image IsNot Nothing Then Me.PB1.Image.Dispose()
             Me.PB1.Image = Nothing
             Pause2(200)
             Me.PB1 = Nothing
@@ -366,6 +367,7 @@ Ende:
                     Kill_(showPicFinaDecrypt, 3, True)
                 Else
                     Me.PB1.BackColor = System.Drawing.Color.Empty
+                    Me.PB1.Image.Dispose()
                     Me.PB1.Image = Nothing
                     Me.PB1.Invalidate()
                     PB1.Refresh()
@@ -428,6 +430,7 @@ Ende:
             ' drawn at its own pixel size at the page's top-left.
             _image = Global.System.Drawing.Image.FromFile(GetLongPath(RealFileOnDisk))
             e.Graphics.DrawImage(_image, 0, 0)
+            _image.Dispose()
         Catch ex As Exception
             WriteLog("Viewer.PrintImage: " & ex.StackTrace & Chr(13) & Chr(10) & ex.Message, logmode, 0, 0, True)
         End Try
