@@ -299,6 +299,9 @@ catch_:
             End If
             ' Stores the path relative to MyDocFolder under the same key Viewer_Load reads.
             RetVal = WriteToIniFile(OCTini, "OCTs", showPicFina, Replace(ploadFile, MyDocFolder, ""), 3L, False, ByteArray2TextString(aesKey, 1, CodePages.UTF8), 0)
+            ' The working copy shown so far is released and deleted before the new one takes its name.
+            If PB1.Image IsNot Nothing Then PB1.Image.Dispose() : PB1.Image = Nothing
+            Kill_(showPicFinaDecrypt, 3, True)
             showPicFinaDecrypt = ploadFile_Orig & GetFileExt(ploadFile_Orig, True, True)
             CopyFile(ploadFile_Orig, showPicFinaDecrypt, False, False, False, True, aesKey)
             ' Same GraphFilter test as in Viewer_Load, with the branches in reverse order.

@@ -278,15 +278,36 @@ Public Class EvaluationJobTests
         End Try
     End Sub
     ' A level-2 tree entry opens the OCT viewer; with nothing stored for it the viewer asks for a file at
-    ' once, keeps an encrypted copy beside the data, shows it and prints it; opened again it shows the stored copy.
+    ' once, keeps an encrypted copy beside the data, shows it and prints it; another image added in its
+    ' place takes the place of the first one's working copy; opened again it shows the stored copy.
     <Fact>
     Public Sub OctViewerAddsShowsAndPrintsAnImage()
         Dim frm = ProgramStart.Window()
         Dim png As String = Path.Combine(Path.GetTempPath(), "oct_" & Guid.NewGuid.ToString("N") & ".png")
+        Dim png2 As String = Path.Combine(Path.GetTempPath(), "oct2_" & Guid.NewGuid.ToString("N") & ".png")
         Using b As New Bitmap(60, 40)
             Graphics.FromImage(b).Clear(Color.Red)
             b.Save(png, Imaging.ImageFormat.Png)
+            b.Save(png2, Imaging.ImageFormat.Png)
         End Using
+        ' Bytes after the picture's end, chosen so that its encrypted copy holds the block separator "=|="
+        ' inside the block (as a larger image does now and then).
+        Dim key As Byte() = OnUi(Function() aesKey), data As Byte() = File.ReadAllBytes(png)
+        For seed As Integer = 0 To 100000
+            Dim tail(59999) As Byte
+            Call New Random(seed).NextBytes(tail)
+            Dim c As Byte() = clsCrypto.EncryptStringToBytes_Aes(System.Text.Encoding.GetEncoding(1252).GetString(data.Concat(tail).ToArray()), key)
+            If Enumerable.Range(1, c.Length - 3).Any(Function(i) i Mod 16 <> 0 AndAlso c(i) = 61 AndAlso c(i + 1) = 124 AndAlso c(i + 2) = 61) Then
+                File.WriteAllBytes(png, data.Concat(tail).ToArray())
+                Exit For
+            End If
+        Next
+        ' the file dialog: its name typed in, Open clicked
+        Dim pick = Function(fileName As String) AnswerDialog("DialogForm", Sub(f)
+                                                                                Dim fd As Object = f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
+                                                                                CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), ComboBox).Text = fileName
+                                                                                CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), Button).PerformClick()
+                                                                            End Sub)
         Dim before As Date = Date.UtcNow.AddSeconds(-1)
         Try
             OnUi(Sub()
@@ -295,17 +316,17 @@ Public Class EvaluationJobTests
                      ' into the entry's text, of which the image's key is made.
                      frm.OCTAnzeigenToolStripMenuItem.PerformClick()
                      ProgramStart.KeepDialogs = True
-                     ' the file dialog: its name typed in, Open clicked
-                     AnswerDialog("DialogForm", Sub(f)
-                                                    Dim fd As Object = f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
-                                                    CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), ComboBox).Text = png
-                                                    CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), Button).PerformClick()
-                                                End Sub)
+                     pick(png)
                      frm.OCTAnzeigenToolStripMenuItem.PerformClick()
-                     ProgramStart.KeepDialogs = False
                      Dim v As Viewer = Application.OpenForms.OfType(Of Viewer)().Last()
                      Assert.NotNull(v.PB1.Image)
                      v.DruckenToolStripMenuItem.PerformClick()
+                     Dim workingCopy As String = Path.Combine(MyDocFolder.Replace("\", "/"), "OCTs", Path.GetFileName(png) & ".png")
+                     Assert.True(File.Exists(workingCopy))
+                     pick(png2)
+                     v.NeuesOCTHinzufügenToolStripMenuItem.PerformClick()
+                     ProgramStart.KeepDialogs = False
+                     Assert.False(File.Exists(workingCopy))
                      v.Close()
                      frm.OCTAnzeigenToolStripMenuItem.PerformClick()
                      v = Application.OpenForms.OfType(Of Viewer)().Last()
