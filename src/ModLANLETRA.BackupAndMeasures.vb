@@ -17,7 +17,7 @@ Partial Module ModLANLETRA
 
 
     '#############################################################################
-    Public Sub backItUp(ByRef frm As Form1, ByVal PutPath As String)
+    Public Function backItUp(ByRef frm As Form1, ByVal PutPath As String) As Boolean
         '#############################################################################
         '2017-02-16
         Dim tFiles() As String
@@ -63,7 +63,7 @@ Partial Module ModLANLETRA
                     Erfolg = False
                 End If
             Next
-            Call addFilesToArchiv(strBackupFile1, tFiles, frm.ToolStripProgressBar1, True)
+            If Not addFilesToArchiv(strBackupFile1, tFiles, frm.ToolStripProgressBar1, True) Then Erfolg = False
             Application.DoEvents()
 
             ' A second archive is written only when the local folder differs from the document
@@ -72,19 +72,22 @@ Partial Module ModLANLETRA
                 ' if laufwerk <> lokal and folder <> me then do it
                 strBackupFile2 = AddSlash(PutPath, False, "\", True) & strBackupFile2
                 tFiles = GetSubFiles(MyDocFolderLocal, "*.*", 10, True, False)
-                Call addFilesToArchiv(strBackupFile2, tFiles, frm.ToolStripProgressBar1, True)
+                If Not addFilesToArchiv(strBackupFile2, tFiles, frm.ToolStripProgressBar1, True) Then Erfolg = False
             End If
 
             frm.ToolStripProgressBar1.Visible = False
-            Call WriteToIniFile(iniFile, "System", "BackupLastDate", Now.ToString, 3, False, "", 0)
+            ' Only a complete backup counts for the reminder.
+            If Erfolg Then Call WriteToIniFile(iniFile, "System", "BackupLastDate", Now.ToString, 3, False, "", 0)
 
         Catch ex As Exception
+            Erfolg = False
             Call WriteLog("ModLANLETRA.backItUp: " & ex.StackTrace & vbNewLine & ex.Message, logmode, 0, 0, True)
         Finally
             frm.ToolStripStatusLabel1.Text = OldStatus
             Call ScreenMousePointer(frm, MousePointer.normal)
         End Try
-    End Sub
+        Return Erfolg
+    End Function
 
     '#############################################################################
     Public Sub restoreItAll(ByRef frm As Form1, ByVal PutPath As String)

@@ -385,8 +385,11 @@ StartErr:
         ' Cancelling the dialog neither backs up nor shows the confirmation.
         If Fd.ShowDialog() = DialogResult.OK Then
 
-            backItUp(frm, Fd.SelectedPath.ToString)
-            MsgBox_(mellanoFontMSG, St(252), frm, MessageBoxButtons.OK, " ", MessageBoxIcon.Asterisk)
+            If backItUp(frm, Fd.SelectedPath.ToString) Then
+                MsgBox_(mellanoFontMSG, St(252), frm, MessageBoxButtons.OK, " ", MessageBoxIcon.Asterisk)
+            Else
+                MsgBox_(mellanoFontMSG, St(41), frm, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation)
+            End If
         End If
     End Sub
 

@@ -244,8 +244,8 @@ Public Class PatientsJobTests
     End Sub
 
     ' File > Backup writes the data archive into the folder chosen in the dialog and notes the
-    ' folder and the date for the next automatic backup and the reminder; File > Restore brings back from it
-    ' a file deleted since.
+    ' folder and the date for the next automatic backup and the reminder (a folder that is gone gives
+    ' no "complete"); File > Restore brings back from it a file deleted since.
     <Fact>
     Public Sub BackupMenuWritesTheDataArchiveAndRestoreBringsItBack()
         Dim frm = ProgramStart.Window()
@@ -264,6 +264,17 @@ Public Class PatientsJobTests
         Assert.Single(zips)
         Assert.Contains("LANLETRA.ini", System.Text.Encoding.UTF8.GetString(File.ReadAllBytes(zips(0))))
         Assert.Equal(Now.Date, CDate(ReadFromIniFile(iniFile, "System", "BackupLastDate", "", IniRetVal.Text)).Date)
+        Assert.Equal(OnUi(Function() St(252)), frmDialog.Message)
+
+        ' The stored folder is gone (its drive taken away): no archive can be written, and the backup is
+        ' not reported as complete.
+        OnUi(Sub() WriteToIniFile(iniFile, "System", "BackupPath", bak & "_weg", 3, False, "", 0))
+        WithModal(Of Form)(Sub() frm.DatensicherungToolStripMenuItem.PerformClick(),
+                           Sub(dlg)
+                               dlg.DialogResult = DialogResult.OK
+                               dlg.Close()
+                           End Sub)
+        Assert.Equal(OnUi(Function() St(41)), frmDialog.Message)
 
         ' Restore: Yes to the question, the backup folder in the folder dialog, OK to the message. The restart
         ' that follows can't be done in the test runner's domain (it has no entry assembly) and is logged.
