@@ -197,7 +197,8 @@ ErrorHandler:        WriteLog("frmSetup.LoadSetupHelpPages: " & Err.Description,
             If curPageNo = 0 Then btnback.Enabled = False
         End If
         Text = St(180) & " " & St(345) & DelimDP & curPageNo + 1
-        selectNShowProperties()
+        ' Page 0's password step belongs to the wizard's start (Shown), not to a step back.
+        If curPageNo > 0 Then selectNShowProperties()
     End Sub
     Private Sub btnEnd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEnd.Click
         Me.Close()

@@ -71,18 +71,22 @@ Public Class StartJobTests
     End Sub
 
     ' Tools > Setup wizard opens the wizard on its second page, which brings up the settings
-    ' dialog on its tab for that page.
+    ' dialog on its tab for that page; Back to the first page asks nothing (a Cancel there ended
+    ' the program).
     <Fact>
     Public Sub SetupWizardMenuOpensTheWizardWithItsSettingsPage()
         Dim frm = ProgramStart.Window()
-        Dim wizardPage As Integer = -1
+        Dim wizardPage As Integer = -1, n As Integer = DialogCount()
         WithModal(Of Properties)(Sub() frm.SetupWizardToolStripMenuItem.PerformClick(),
                                  Sub(props)
                                      wizardPage = frmSetup.curPageNo
-                                     Assert.Contains(Application.OpenForms.OfType(Of frmSetup)(), Function(f) f.Visible)
+                                     Dim wizard As frmSetup = Application.OpenForms.OfType(Of frmSetup)().First(Function(f) f.Visible)
                                      props.Close()
+                                     wizard.BeginInvoke(Sub() wizard.btnback.PerformClick())
                                  End Sub)
         Assert.Equal(1, wizardPage)
+        Assert.Equal(0, frmSetup.curPageNo)
+        Assert.All(DialogsSince(n), Sub(d) Assert.StartsWith("frmSetup", d))
         Assert.Equal(1, Properties.propertyTab)
         Assert.False(OnUi(Function() Application.OpenForms.OfType(Of frmSetup)().Any()))
     End Sub
