@@ -194,11 +194,11 @@ Module modXML
                 If pBar IsNot Nothing AndAlso pBar.Visible Then
                     pBarAdd(5, pBar)
                 End If
-                ' This reader checks the signature only for downloadable files. The other three
-                ' check it whenever CheckForIsSigned is True.
-                If CheckForIsSigned AndAlso Not clsCrypto.IsXMLSigned(FiNa) Then
-                    Throw New Exception("No / Wrong signature")
-                End If
+            End If
+            ' As in the other three readers, the signature is checked whenever CheckForIsSigned is
+            ' True, for a local file too.
+            If CheckForIsSigned AndAlso Not clsCrypto.IsXMLSigned(FiNa) Then
+                Throw New Exception("No / Wrong signature")
             End If
             Do While rda.Read
                 If pBar IsNot Nothing AndAlso pBar.Visible Then
