@@ -244,7 +244,9 @@ Partial Module ModLANLETRA
                         Else
                             SourceArray(i + j) += dataDelim & "false"
                         End If
-                        If i + j + 1 > UBound(SourceArray) Then
+                        ' The list view holds one slot; each further item needs one more, or the
+                        ' controls after it run past the end.
+                        If j + 1 < CType(ctl, ListView).Items.Count Then
                             ReDim Preserve SourceArray(UBound(SourceArray) + 1)
                         End If
                     Next
