@@ -265,7 +265,7 @@ Partial Module ModLANLETRA
             WriteLog("modLANLETRA.GetControlsContent: " & ex.StackTrace & vbCrLf & ex.Message)
         Finally
             i = 0
-            Do While SourceArray(i) IsNot Nothing And i < UBound(SourceArray)
+            Do While i < UBound(SourceArray) AndAlso SourceArray(i) IsNot Nothing
                 i += 1
             Loop
             If i < UBound(SourceArray) Then ReDim Preserve SourceArray(i - 1)
