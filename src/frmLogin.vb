@@ -225,6 +225,10 @@ L0:
             End If
 
             PasswordTextBox.Text = "     "
+            ' Nothing was typed in: what an earlier use of the dialog left (a data-folder password) must not
+            ' reach ChangePwd, which would write its hash and reload the key with it.
+            typedinPwd = ""
+            typedinPwd2 = ""
 
             Me.Close()
         Catch ex As Exception
