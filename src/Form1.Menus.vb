@@ -26,6 +26,9 @@ Partial Public Class Form1
         If ChangePwd() = 0 Then
             MsgBox_(mellanoFontMSG, St(426), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Exclamation, 0)
         End If
+        ' The dialog's Cancel sets stopProgram, which ends the start and the wizard; here the program
+        ' goes on, and its close must still ask and save.
+        stopProgram = False
     End Sub
 
     Private Sub PatientenMailToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PatientenMailToolStripMenuItem.Click

@@ -91,8 +91,10 @@ Public Class StartJobTests
         Assert.False(OnUi(Function() Application.OpenForms.OfType(Of frmSetup)().Any()))
     End Sub
 
-    ' Tools > Change password with the old password and the new one typed twice: the vault is
-    ' encrypted anew with the new password and still holds the data key, the registry keeps the
+    ' Tools > Change password, cancelled, leaves the program running on (with stopProgram set, its
+    ' close would neither ask nor save) and the password and key as they were, whatever an earlier
+    ' dialog left; with the old password and the new one typed twice the vault
+    ' is encrypted anew with the new password and still holds the data key, the registry keeps the
     ' new password's hash, and no copy of the vault under the old password is left.
     <Fact>
     Public Sub ChangePasswordEncryptsTheVaultWithTheNewPassword()
@@ -106,6 +108,11 @@ Public Class StartJobTests
             PutFileBinary(MyAESTresor, clsCrypto.EncryptAES(TextString2ByteArray("datenschluessel", CodePages.UTF8), TextString2ByteArray("alt", CodePages.UTF8), 256), True)
             aesKey = TextString2ByteArray("datenschluessel", CodePages.UTF8)
             wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Schreiben, hashOf("alt"))
+            typedinPwd = "ordner" ' as File > Settings leaves it after a move of the data folder
+            WithModal(Of frmLogin)(Sub() frm.chgPasswordToolStripMenuItem.PerformClick(), Sub(dlg) dlg.Cancel.PerformClick())
+            Assert.False(stopProgram)
+            Assert.Equal(hashOf("alt"), wrkRegEntry(&H80000001, subKey, "PasswordHash", 3, ArbeiteMit.Lesen, ""))
+            Assert.Equal(TextString2ByteArray("datenschluessel", CodePages.UTF8), aesKey)
             WithModal(Of frmLogin)(Sub() frm.chgPasswordToolStripMenuItem.PerformClick(),
                                    Sub(dlg)
                                        dlg.PasswordTextBox.Text = "alt"
