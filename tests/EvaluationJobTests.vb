@@ -296,9 +296,10 @@ Public Class EvaluationJobTests
         For seed As Integer = 0 To 100000
             Dim tail(59999) As Byte
             Call New Random(seed).NextBytes(tail)
-            Dim c As Byte() = clsCrypto.EncryptStringToBytes_Aes(System.Text.Encoding.GetEncoding(1252).GetString(data.Concat(tail).ToArray()), key)
+            Dim picture As Byte() = data.Concat(tail).ToArray()
+            Dim c As Byte() = clsCrypto.EncryptStringToBytes_Aes(System.Text.Encoding.GetEncoding(1252).GetString(picture), key)
             If Enumerable.Range(1, c.Length - 3).Any(Function(i) i Mod 16 <> 0 AndAlso c(i) = 61 AndAlso c(i + 1) = 124 AndAlso c(i + 2) = 61) Then
-                File.WriteAllBytes(png, data.Concat(tail).ToArray())
+                File.WriteAllBytes(png, picture)
                 Exit For
             End If
         Next

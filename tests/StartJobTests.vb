@@ -93,9 +93,9 @@ Public Class StartJobTests
 
     ' Tools > Change password, cancelled, leaves the program running on (with stopProgram set, its
     ' close would neither ask nor save) and the password and key as they were, whatever an earlier
-    ' dialog left; with the old password and the new one typed twice the vault
-    ' is encrypted anew with the new password and still holds the data key, the registry keeps the
-    ' new password's hash, and no copy of the vault under the old password is left.
+    ' dialog left; with the old password and the new one typed twice the vault is encrypted anew
+    ' with the new password and still holds the data key, the registry keeps the new password's
+    ' hash, and no copy of the vault under the old password is left.
     <Fact>
     Public Sub ChangePasswordEncryptsTheVaultWithTheNewPassword()
         Dim frm = ProgramStart.Window()
